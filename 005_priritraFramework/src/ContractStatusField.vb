@@ -1,0 +1,42 @@
+Friend NotInheritable Class ContractStatusField
+  Inherits CachedFieldBase
+
+  Public Sub New(ByVal aspectRootNamespace As String)
+    MyBase.New(aspectRootNamespace, False)
+  End Sub
+
+  Protected Overrides Function __ned049ccacd016e122614bdd2(ByVal referencedTable As DataNode) As String
+    Return Me.FieldName
+  End Function
+
+  ''' <summary>
+  ''' Yields "Y" only when the referenced table has contract_id and the last record returned by the
+  ''' search has system status "O". An empty search or a missing contract_id yields "N".
+  ''' </summary>
+  Protected Overrides Function CreateField(ByVal referencedTable As DataNode) As EntityField
+
+    Dim bFound As Boolean = False
+
+    If referencedTable.HasNamedValue("contract_id") Then
+      Dim oneContractId As Integer = -1
+      Dim oneContractStatus As ContractRecord
+      For Each oneContractStatus In New ContractSearch(oneContractId, referencedTable.Owner, EntityList.QualifyListName("OneContract"))
+        Dim x As String = oneContractStatus.GetRecord().GetItemValue(DataNode.QualifyVirtual("cm_contract", "system_status_code")).ToString
+        ' Each pass overwrites bFound, so earlier records do not affect the result.
+        bFound = (x = "O")
+      Next
+    End If
+
+    If bFound = True Then
+      Return New TextProperty(Me.FieldName, "Y")
+    Else
+      Return New TextProperty(Me.FieldName, "N")
+    End If
+
+  End Function
+
+  Public Overrides Function __n495baba572cb3ddfb5e0fbc0() As String
+    Return DateTimeValue.FormatShortDate(CDate(Me.GetValue()))
+  End Function
+
+End Class

@@ -1,0 +1,5 @@
+''' <summary>
+''' Declares no members and no base class.
+''' </summary>
+Friend Class Placeholder
+End Class
