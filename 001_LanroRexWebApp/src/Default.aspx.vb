@@ -10,7 +10,7 @@ Partial Public Class _Default
     ''' whole page.
     ''' </summary>
     Protected Overrides Sub InitializeCulture()
-        priritra.Framework.ContractManager.ContractManagerPublic.a(Session)
+        priritra.Framework.ContractManager.ContractManagerPublic.ReleaseSession(Session)
         MyBase.InitializeCulture()
     End Sub
 
@@ -25,7 +25,7 @@ Partial Public Class _Default
 
     Protected Sub Page_PreInit(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreInit
 
-        priritra.Framework.ContractManager.ContractManagerPublic.a(titletag, Session, Page, Request, Response, Application, mainPanel, webappscripts, webappmischtml, webappmiscdivisions, webappcustomstyles, submitProtectContainer)
+        priritra.Framework.ContractManager.ContractManagerPublic.RenderPage(titletag, Session, Page, Request, Response, Application, mainPanel, webappscripts, webappmischtml, webappmiscdivisions, webappcustomstyles, submitProtectContainer)
 
     End Sub
 

@@ -12,7 +12,7 @@ Public Class Global_asax
     ''' </summary>
     Sub Session_Start(ByVal sender As Object, ByVal e As EventArgs)
         ' Fires when the session is started
-        priritra.Framework.ContractManager.ContractManagerPublic.a(Session, Request, Application)
+        priritra.Framework.ContractManager.ContractManagerPublic.ProcessRequest(Session, Request, Application)
     End Sub
 
     ''' <summary>

@@ -17,6 +17,6 @@ Public Class InstallCheck
 
     <WebMethod()> _
     Public Function CanAccessConfig() As Boolean
-        Return priritra.Framework._zaQ9bsww.b("CEG3")
+        Return priritra.Framework.LicenceService.CanLoadConfigFile("CEG3")
     End Function
 End Class

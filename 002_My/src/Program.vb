@@ -12,7 +12,7 @@ Module Program
             End If
         Next
         Try
-            priritra.Framework.ContractManager.ContractManagerPublic.Process(command)
+            priritra.Framework.ContractManager.ContractManagerPublic.ProcessDatabase(command)
         Catch ex As Exception
             result = "Error: " & ex.ToString
             Dim LogResult As Boolean = WriteEventLog(ex.Message, "Eagle", EventLogEntryType.Error, "Application")

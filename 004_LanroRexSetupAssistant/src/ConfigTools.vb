@@ -285,31 +285,31 @@ Module ConfigTools
     Private Function getNewSettingFromOption(ByVal oneActivationOpt As String) As ConfigSetting
         Select Case oneActivationOpt
             Case "CLIENTCODE"
-                confClientCode = New ConfigSetting("ClientCode")
+                confClientCode = LicenceService.FindConfigSetting("ClientCode")
                 Return confClientCode
 
             Case "CLIENTNAME"
-                confClientName = New ConfigSetting("ClientName")
+                confClientName = LicenceService.FindConfigSetting("ClientName")
                 Return confClientName
 
             Case "PRODUCTLICENCE"
-                confProductLicence = New ConfigSetting(confClientCode, ProductCode)
+                confProductLicence = LicenceService.CreateLicenceSetting(confClientCode, ProductCode)
                 Return confProductLicence
 
             Case "DATABASE"
-                confDatabase = New ConfigSetting("Database")
+                confDatabase = LicenceService.FindConfigSetting("Database")
                 Return confDatabase
 
             Case "FEATURELIST"
-                confFeatureList = New ConfigSetting(confClientCode, ProductCode)
+                confFeatureList = LicenceService.CreateProductKeySetting(confClientCode, ProductCode)
                 Return confFeatureList
 
             Case "DBCHOICE"
-                confDatabaseServerChoice = New ConfigSetting("DBCHOICE")
+                confDatabaseServerChoice = LicenceService.FindConfigSetting("DBCHOICE")
                 Return confDatabaseServerChoice
 
             Case "STARTUPACTION"
-                confStartupAction = New ConfigSetting("STARTUPACTION")
+                confStartupAction = LicenceService.FindConfigSetting("STARTUPACTION")
                 Return confStartupAction
 
             Case Else
@@ -321,13 +321,13 @@ Module ConfigTools
         Dim msg As String = ""
         ' The earlier arguments call LoadConfig, so ualInfo is populated before UalValue is
         ' evaluated. The Boolean result is discarded here.
-        LicenceTools.ValidateLicence(ClientCode, ProductCode, LicenceKey, UalKey, UalValue, msg)
+        LicenceService.CheckLicence(ClientCode, ProductCode, LicenceKey, UalKey, UalValue, msg)
         Return msg
     End Function
 
     Public Function IsLicenceValid() As Boolean
         Dim msg As String = ""
-        Return LicenceTools.ValidateLicence(ClientCode, ProductCode, LicenceKey, UalKey, UalValue, msg)
+        Return LicenceService.CheckLicence(ClientCode, ProductCode, LicenceKey, UalKey, UalValue, msg)
     End Function
 
     ''' <summary>

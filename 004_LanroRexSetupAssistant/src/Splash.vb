@@ -17,7 +17,7 @@ Friend NotInheritable Class Splash
         Me.startupMode = startupMode
         Me.showStartupPrompt = showStartupPrompt
         pnlPrompts.Visible = showStartupPrompt
-        lblVersion.Text = priritra.Framework.LanroRexBootStrapper.ApplicationVersion()
+        lblVersion.Text = priritra.Framework.LicenceService.GetVersion()
     End Sub
 
     Private Sub Splash_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load

@@ -22,7 +22,7 @@ Class TaskActivation
         ' If either prerequisite is not Valid, including Invalid, the result is Unknown rather
         ' than Invalid.
         If (IsValid(databaseUpgrade.Status) And IsValid(productLicence.Status)) Then
-            If (priritra.Framework._zaQ9bsww.c()) Then
+            If (priritra.Framework.LicenceService.ValidateDefaultProfile()) Then
                 _status = SetupTaskStatus.Valid
             Else
                 _status = SetupTaskStatus.Invalid

@@ -14,7 +14,7 @@ Friend Class TaskDatabaseConnection
         ' Starts as Invalid, so only a verified, non-empty connection string becomes Valid.
         _status = SetupTaskStatus.Invalid
         If Not String.IsNullOrEmpty(ConfigTools.DatabaseConnectionString) Then
-            If DBTools.VerifyConnection(ConfigTools.DatabaseConnectionString) Then
+            If DBTools.VerifyConnection(ConfigTools.DatabaseConnectionString, Nothing, Nothing) Then
                 _status = SetupTaskStatus.Valid
                 ' The server choice changes only when the string contains ".JET." or "SQLOLEDB".
                 ' Otherwise the earlier choice is kept.

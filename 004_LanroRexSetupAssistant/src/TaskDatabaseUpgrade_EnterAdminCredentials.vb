@@ -98,7 +98,7 @@ Public Class TaskDatabaseUpgrade_EnterAdminCredentials
                                                                         Me.txtSqlServerMasterLoginId.Text,
                                                                         Me.txtSqlServerMasterPassword.Text)
 
-        If DBTools.VerifyConnection(Me._appConnectionString, iLoginTimeout:=5, sError:=userLoginFailure) Then
+        If DBTools.VerifyConnection(Me._appConnectionString, timeoutSeconds:=5, message:=userLoginFailure) Then
             ' Declining keeps the dialog open with no result.
             If NotificationTools.ConfirmOkCancel("The database will be upgraded now") Then
                 Me.DialogResult = Windows.Forms.DialogResult.OK

@@ -22,7 +22,7 @@ Class TaskEmailServer : Inherits SetupTask
             Dim securityLogin As String = ""
             Dim securityPassword As String = ""
 
-            EmailSettingsTools.GetEmailSettings(smtpServer, fromEmailAddress, requireSsl, securityLogin, securityPassword, fromEmailPassword)
+            LicenceService.ReadConfigSettings(smtpServer, fromEmailAddress, requireSsl, securityLogin, securityPassword, fromEmailPassword)
 
             If String.IsNullOrEmpty(smtpServer) Or String.IsNullOrEmpty(fromEmailAddress) Then
                 _status = SetupTaskStatus.Invalid

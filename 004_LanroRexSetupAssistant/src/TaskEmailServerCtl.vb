@@ -82,7 +82,7 @@ Friend Class TaskEmailServerCtl
             smtpRequireLogin = ""
             ' The flag comes back as a string. Only "Y" ticks the box; empty or any other value
             ' leaves it unticked.
-            priritra.Framework.EmailServerSettings.LoadSettings(txtEmailServer.Text, txtEmailReplyAddress.Text, smtpRequireLogin, _
+            priritra.Framework.LicenceService.ReadConfigSettings(txtEmailServer.Text, txtEmailReplyAddress.Text, smtpRequireLogin, _
                                        txtLogin.Text, txtPassword.Text, txtDomain.Text)
             ' Setting Checked raises CheckedChanged, which shows or hides the credentials panel.
             chkSmtpRequireLogin.Checked = (smtpRequireLogin = "Y")
@@ -103,7 +103,7 @@ Friend Class TaskEmailServerCtl
     ''' <summary>
     ''' Responds to entry/change in the reply-to field by updating SAVE button visibility.
     ''' </summary>
-    Private Sub txtEmailReplyAddress_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub txtEmailReplyAddress_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles txtEmailReplyAddress.TextChanged
         UpdateVisibleButtons()
     End Sub
 
@@ -190,7 +190,7 @@ Friend Class TaskEmailServerCtl
         smtpRequireLogin = "N"
         If chkSmtpRequireLogin.Checked Then smtpRequireLogin = "Y"
 
-        priritra.Framework.EmailServerSettings.SaveSettings(txtEmailServer.Text, txtEmailReplyAddress.Text, smtpRequireLogin, _
+        priritra.Framework.LicenceService.ReadSmtpSettings(txtEmailServer.Text, txtEmailReplyAddress.Text, smtpRequireLogin, _
                                    SmtpLoginId, SmtpPassword, SmtpDomain, errtext)
         ' An empty or Nothing errtext means the save worked. Only then are the other tasks
         ' rechecked.

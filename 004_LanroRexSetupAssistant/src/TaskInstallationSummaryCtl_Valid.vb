@@ -10,7 +10,8 @@ Friend Class TaskInstallationSummaryCtl_Valid
     End Sub
 
     Private Sub linkRunLanroRex_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles linkRunLanroRex.LinkClicked
-        Dim frm As New frmOpenApp
+        ' The default instance carries the -USER name set at startup.
+        Dim frm As frmOpenApp = My.Forms.frmOpenApp
         frm.ShowDialog()
     End Sub
 End Class

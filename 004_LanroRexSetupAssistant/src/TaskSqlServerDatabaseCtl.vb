@@ -1,4 +1,4 @@
-Imports LanroRex.ConfigTools.DatabaseServerChoiceType
+Imports LanroRex.SetupAssistant.ConfigTools.DatabaseServerChoiceType
 Imports Microsoft.SqlServer.Management.Smo
 Imports System.Data.SqlClient
 
@@ -22,7 +22,7 @@ Public Class TaskSqlServerDatabaseCtl
 
         ' A stored Access choice on a 64-bit system is switched to SQL Server, and the panel stays
         ' open so the new choice still has to be confirmed.
-        If LanroRex.ConfigTools.DatabaseServerChoice = ConfigTools.DatabaseServerChoiceType.MsAccess Then
+        If ConfigTools.DatabaseServerChoice = ConfigTools.DatabaseServerChoiceType.MsAccess Then
 
             'MS Access can't be used on a 64 bit system
             If priritra.Framework.ProcessorInfo.Is64BitOperatingSystem Then
@@ -34,7 +34,7 @@ Public Class TaskSqlServerDatabaseCtl
                 pnlConfirmChoice.Visible = False
             End If
 
-        ElseIf LanroRex.ConfigTools.DatabaseServerChoice = ConfigTools.DatabaseServerChoiceType.SqlServer Then
+        ElseIf ConfigTools.DatabaseServerChoice = ConfigTools.DatabaseServerChoiceType.SqlServer Then
             rdoUseSqlServer.Checked = True
             pnlConfirmChoice.Visible = False
         Else

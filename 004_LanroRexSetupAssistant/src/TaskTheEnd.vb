@@ -15,7 +15,7 @@ Friend Class TaskTheEnd
 
             'HACK: make sure that we didn't just do a fresh installation. Setup will always return this invalid URL in that case, and we don't
             'want to mark the task as complete when this happens.
-            Dim testUrl As String = priritra.Framework.LanroRexConfig.ApplicationPhysicalUri
+            Dim testUrl As String = priritra.Framework.LicenceService.GetDefaultDatabaseName()
             ' A fresh installation always reports this placeholder address, so it counts as
             ' unconfigured and the summary task is marked Invalid too, keeping both steps
             ' incomplete.

@@ -37,7 +37,7 @@ Class TaskTheEndCtl
     End Sub
 
     Private Sub linkLabel_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles linkLabel.LinkClicked
-        Dim f As New frmOpenApp
+        Dim f As frmOpenApp = My.Forms.frmOpenApp
         f.ShowDialog()
     End Sub
 
@@ -66,7 +66,7 @@ Class TaskTheEndCtl
         End If
         If Not newUrl.EndsWith("?") And Not newUrl.EndsWith("&") Then newUrl += "?"
         Dim msg As String = Nothing
-        priritra.Framework.AcknowledgementUrlTools.SaveAcknowledgementUrl(newUrl, msg)
+        priritra.Framework.LicenceService.ReadAckUrl(newUrl, msg)
         ' An empty msg means the save succeeded; otherwise the text stays in the box for
         ' correction.
         If String.IsNullOrEmpty(msg) Then

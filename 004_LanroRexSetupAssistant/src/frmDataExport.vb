@@ -15,7 +15,7 @@ Public Class frmDataExport
         Me.Cursor = Cursors.WaitCursor
 
         ' The folder text is passed as typed, with no check here.
-        Dim count As Integer = priritra.Framework.Contracts.ExportData(TextBox1.Text, ConfigTools.DatabaseConnectionString)
+        Dim count As Integer = priritra.Framework.LicenceService.ValidateDefaultDatabase(TextBox1.Text, ConfigTools.DatabaseConnectionString)
 
         NotificationTools.InformationPrompt(count.ToString & " contract record(s) were saved")
 
@@ -33,7 +33,7 @@ Public Class frmDataExport
     Private Sub cmdSendToSupport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Me.Cursor = Cursors.WaitCursor
 
-        Dim xml As System.Xml.XmlDocument = priritra.Framework.Contracts.GetContractsAsXml(TextBox1.Text, ConfigTools.DatabaseConnectionString)
+        Dim xml As System.Xml.XmlDocument = priritra.Framework.LicenceService.GetAppLogConfig(TextBox1.Text, ConfigTools.DatabaseConnectionString)
         NotificationTools.InformationPrompt(xml.OuterXml)
 
         Me.Cursor = Cursors.Default

@@ -50,7 +50,7 @@ Friend Class frmExecuteScript
             ' When the Close button is shown, the user closes the form. Otherwise requestClose
             ' lets the timer close it.
             If cmdClose.Visible = True Then
-                cmdClose.Enabled = True
+                Me.Invoke(New MethodInvoker(Sub() cmdClose.Enabled = True))
             Else
                 requestClose = True
             End If
@@ -58,7 +58,7 @@ Friend Class frmExecuteScript
     End Sub
 
     Private Sub ExecuteOneScript(ByVal scriptConf As scriptConfig)
-        Text = Text & "."
+        Me.Invoke(New MethodInvoker(Sub() Text = Text & "."))
         Dim p As New System.Diagnostics.Process
 
         Select Case scriptConf.scriptType
@@ -95,7 +95,7 @@ Friend Class frmExecuteScript
         p.WaitForExit()
 
         ' Each script adds one dot to the caption before it starts and another when it finishes.
-        Text = Text & "."
+        Me.Invoke(New MethodInvoker(Sub() Text = Text & "."))
     End Sub
 
     Private Sub DoClose()

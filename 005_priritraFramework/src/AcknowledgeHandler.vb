@@ -5,7 +5,7 @@
 Friend NotInheritable Class AcknowledgeHandler
     Inherits FormDefinition
 
-    Public Sub ProcessAcknowledge(ByVal request As System.Web.HttpRequest, ByVal response As System.Web.HttpResponse, ByVal eventName As String, ByVal procName As String, ByVal targetId As String, ByVal eventArgument As String, ByVal parentSession As SessionContext)
+    Public Overrides Sub ExecuteCommand(ByVal request As System.Web.HttpRequest, ByVal response As System.Web.HttpResponse, ByVal eventName As String, ByVal procName As String, ByVal targetId As String, ByVal eventArgument As String, ByVal parentSession As SessionContext)
 
         ' The event name is upper-cased, so "acknowledge" in any case matches; every other event
         ' name is ignored.
@@ -43,4 +43,12 @@ Friend NotInheritable Class AcknowledgeHandler
         End Select
     End Sub
 
+End Class
+
+''' <summary>
+''' The session's command handler (SessionContext.Layout): ScreenBase passes it the commands of a
+''' postback.
+''' </summary>
+Friend MustInherit Class FormDefinition
+    Public MustOverride Sub ExecuteCommand(ByVal request As System.Web.HttpRequest, ByVal response As System.Web.HttpResponse, ByVal eventName As String, ByVal procName As String, ByVal targetId As String, ByVal eventArgument As String, ByVal parentSession As SessionContext)
 End Class

@@ -12,7 +12,7 @@ Friend NotInheritable Class ActionItem
         MyBase.New(sessionContext, parent)
     End Sub
 
-    Public Overrides Sub __n0d524de41ffde15d7ca21490(ByVal ctrlContainer As System.Web.UI.WebControls.WebControl)
+    Public Overrides Sub BuildControl(ByVal ctrlContainer As System.Web.UI.WebControls.WebControl)
 
         RenderPicklist(ctrlContainer, _messages, New PicklistColumn() {New PicklistColumn("Message", DataNode.QualifyWithHash("messages", "message"), PicklistColumn.ColumnAlignment.Left)})
 
@@ -157,7 +157,7 @@ Friend NotInheritable Class ActionItem
         Return False
     End Function
 
-    Public Overrides Function __nebe1f93e314d4136d8c750ec() As Boolean
+    Public Overrides Function IsVisible() As Boolean
 
         _messages = New XmlListEntity(Permissions.GetCurrentConnection(), _
            EntityList.QualifyListName("Messages"), "messages")

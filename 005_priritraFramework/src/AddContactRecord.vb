@@ -17,7 +17,7 @@ Friend NotInheritable Class AddContactRecord
     End Sub
 
 
-    Public Overrides Sub __nf229519eddc4974fc07d7b8e()
+    Public Overrides Sub InitializeScreen()
         Dim auxName = "Role/Name"
         Dim auxNameVal = Record.GetQualifiedName("contact_name")
         AddField(New TextFieldControl(auxName, auxNameVal, Record, True, 100, Session, Me))
@@ -25,7 +25,7 @@ Friend NotInheritable Class AddContactRecord
         AddField(New EditableField("Note", Record.GetQualifiedName("contact_note"), Record, True, 0, Session, Me))
     End Sub
 
-    Public Overrides Sub __neabb67132803a8cb30e4ab95()
+    Public Overrides Sub OnReturned()
         Definition.State = RecordState.Page
         Dim newContacts As EntityList
         ' The pending contact list is kept on the contract and created on first use, so each later

@@ -10,7 +10,7 @@ Friend NotInheritable Class AddressField
         MyBase.New(addressFieldName, False)
     End Sub
 
-    Protected Overrides Function __ned049ccacd016e122614bdd2(ByVal record As DataNode) As String
+    Protected Overrides Function GetCacheKey(ByVal record As DataNode) As String
         Return ""
     End Function
 

@@ -38,9 +38,9 @@ Friend NotInheritable Class AppLogView
 
   End Function
 
-  Protected Overrides Function CreateDefaultRecord() As DataNode
+  Protected Overrides Function GetFirstContent() As DataNode
     ' New rows for this view are ApplicationLogEntry records on the current connection.
-    CreateDefaultRecord = New ApplicationLogEntry(Context.GetCurrentConnection())
+    GetFirstContent = New ApplicationLogEntry(Context.GetCurrentConnection())
   End Function
 
   ''' <summary>

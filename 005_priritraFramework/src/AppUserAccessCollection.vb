@@ -13,7 +13,7 @@ Friend NotInheritable Class AppUserAccessCollection
         Me._currentUser = currentUser
 
         ' The query is limited to the current user's user_id.
-        Me._queryBuilder.bod("user_id", CompareOperator.Equals, Me._currentUser.FindItem(Me._currentUser.GetQualifiedName("user_id"), False))
+        Me._queryBuilder.AddCondition("user_id", CompareOperator.Equals, Me._currentUser.FindItem(Me._currentUser.GetQualifiedName("user_id"), False))
     End Sub
 
     Protected Overrides Function CreateEntity(ByVal dataReader As IDataReader) As DataFieldBase

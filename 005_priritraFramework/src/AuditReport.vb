@@ -70,7 +70,7 @@ Friend NotInheritable Class AuditReport
 	''' the Audit History subreport. Report data comes from the recordsets assigned in
 	''' OnReportLoaded.
 	''' </summary>
-	Protected Overrides Function __n753a3b26403184cebc6eef28() As System.Xml.XmlDocument
+	Protected Overrides Function GetC1Doc() As System.Xml.XmlDocument
 		Dim sb As New StringBuilder
 		' The XML declaration must be the very first text, so nothing may be appended before it.
 		sb.AppendLine("<?xml version=""1.0""?><Reports>")

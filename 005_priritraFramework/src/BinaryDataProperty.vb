@@ -18,7 +18,7 @@ Friend NotInheritable Class BinaryDataProperty
         ' The name comes from the namespace URI, matching ToXmlNode, which writes FieldName as the
         ' namespace and its last token as the element name.
         FieldName = node.NamespaceURI
-        __n8bb8e447a5ac0eeab1c07b5b(Convert.FromBase64String(node.InnerText))
+        SetValue(Convert.FromBase64String(node.InnerText))
     End Sub
 
     Public Overrides Function CloneForParent(ByVal parent As DataNode) As EntityField

@@ -27,7 +27,7 @@ Friend NotInheritable Class BusUnitList
         Me._queryBuilder.AddCondition( _
             "is_bus_unit", CompareOperator.Equals, New TextProperty("dummy", "Y"))
         ' Also limits the list to the given user's security groups.
-        Me._queryBuilder.AddListCondition("sec_group_id", aUser.GetSecurityGroups())
+        Me._queryBuilder.AppendInClause("sec_group_id", aUser.GetBusinessUnits())
 
     End Sub
 
@@ -36,10 +36,10 @@ Friend NotInheritable Class BusUnitList
         MyBase.New(aConnection, aListName)
 
         ' The groups come from the user's filter for this form id and filter key.
-        Dim lGroups As EntityList = aUser.GetUserFilter(aFormId, aFilterKey)
+        Dim lGroups As EntityList = aUser.GetValidLists(aFormId, aFilterKey)
         Me._queryBuilder.AddCondition( _
             "is_bus_unit", CompareOperator.Equals, New TextProperty("dummy", "Y"))
-        Me._queryBuilder.AddListCondition("sec_group_id", lGroups)
+        Me._queryBuilder.AppendInClause("sec_group_id", lGroups)
 
     End Sub
 
@@ -54,7 +54,7 @@ Friend NotInheritable Class BusUnitList
         End If
 
         ' Joins sec_group_id to cm_contract_type_bu bus_unit_id over aGroups.
-        Me._queryBuilder.AddJoinCondition("sec_group_id", DataNode.QualifyWithHash("cm_contract_type_bu", "bus_unit_id"), aGroups)
+        Me._queryBuilder.AppendInClauseFor("sec_group_id", DataNode.QualifyWithHash("cm_contract_type_bu", "bus_unit_id"), aGroups)
         If aRecLvl.HasValue Then _queryBuilder.EndGroup()
 
     End Sub

@@ -18,7 +18,7 @@ Friend NotInheritable Class ChildContractEditor
 
     End Sub
 
-    Public Overrides Sub __nf229519eddc4974fc07d7b8e()
+    Public Overrides Sub InitializeScreen()
 
         ' The picker is added unless MasterRequirement is "N". An empty value still shows it.
         If Me.getMasterRequirements <> "N" Then
@@ -82,7 +82,7 @@ Friend NotInheritable Class ChildContractEditor
 
     End Sub
 
-    Public Overrides Sub __neabb67132803a8cb30e4ab95()
+    Public Overrides Sub OnReturned()
 
     End Sub
 

@@ -38,7 +38,7 @@ Friend Class ColumnDefinition
         ' These three are overwritten by every update, whatever its object type.
         Me.IsFlagged = crcRDT.HasDefaultValue
         Me.Remarks = crcRDT.DefaultValue
-        Me.IsIndexed = crcRDT.IsIndexed
+        Me.IsIndexed = crcRDT.DefaultValueQuoted
 
         Select Case crcRDT.ObjectType
             Case NodeKind.Column

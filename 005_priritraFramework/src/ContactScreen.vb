@@ -13,7 +13,7 @@ Friend NotInheritable Class ContactScreen
         Return "Contact Maintenance Screen"
     End Function
 
-    Public Overrides Sub PopulateFields()
+    Public Overrides Sub InitializeScreen()
         Dim l_control As EditField
 
         ' The counterparty is shown through a contract value cell with the editable flag False, so

@@ -127,7 +127,7 @@ Friend NotInheritable Class ContactsPage
             ' check, excluding the default group.
             If Session.Policy.IsEnterpriseEdition() Then
                 Dim viewStruct As String = DataNode.QualifyName("co_organisation") & "/locks/View"
-                Dim availableBusUnits As New BusUnitList(Session.GetCurrentConnection(), EntityList.QualifyListName("BusinessUnits"), Session.Options.ako(viewStruct, ""), SecurityGroup.GroupScope.accessible)
+                Dim availableBusUnits As New BusUnitList(Session.GetCurrentConnection(), EntityList.QualifyListName("BusinessUnits"), Session.Options.GetValidLists(viewStruct, ""), SecurityGroup.GroupScope.accessible)
                 availableBusUnits.ExcludeDefaultGroup()
                 availableBusUnits.Load()
                 availableOrgs = New OrganisationRecord(Session.GetCurrentConnection(), EntityList.QualifyListName("AccessibleOrgs"), availableBusUnits)

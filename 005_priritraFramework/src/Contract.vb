@@ -27,7 +27,7 @@ Friend NotInheritable Class ContractCoverSheetReport
         _contractId = contractID
 
         ' The sec_user_id option is cast to Integer, which throws if it is not numeric.
-        Dim rsProperties As New ContractSearch(CType(AppContext.Options.GetRawValue("sec_user_id"), Integer), AppContext.GetCurrentConnection(), EntityList.QualifyListName("Contract"))
+        Dim rsProperties As New ContractSearch(CType(_owner.Options.GetRawValue("sec_user_id"), Integer), _owner.GetCurrentConnection(), EntityList.QualifyListName("Contract"))
 
         rsProperties.FilterContractId(_contractId)
         rsProperties.Load()
@@ -62,7 +62,7 @@ Friend NotInheritable Class ContractCoverSheetReport
         End If
         _contractId = CType(ds.GetRawValue("contract_id"), Integer)
 
-        Dim rsProperties As New XmlListEntity(AppContext.GetCurrentConnection(), EntityList.QualifyListName("Contract"), "cm_contract")
+        Dim rsProperties As New XmlListEntity(_owner.GetCurrentConnection(), EntityList.QualifyListName("Contract"), "cm_contract")
         rsProperties.SetListKeyNamespace(ds.GetQualifiedName("contract_id"))
         ' The node itself becomes the only list item; nothing is reloaded from storage.
         rsProperties.AddItem(ds)
@@ -95,7 +95,7 @@ Friend NotInheritable Class ContractCoverSheetReport
     End Sub
 
 
-    Protected Overrides Function GetReportDefinition() As System.Xml.XmlDocument
+    Protected Overrides Function GetC1Doc() As System.Xml.XmlDocument
 
         Dim definitionBuilder As New System.Text.StringBuilder
 
@@ -133,7 +133,7 @@ Friend NotInheritable Class ContractCoverSheetReport
         definitionBuilder.AppendLine("<Field><Name>Title</Name><Section>0</Section><Text>title</Text><Calculated>-1</Calculated><Left>2280</Left><Top>" & top.ToString & "</Top><Width>8265</Width><Height>285</Height><Font><Name>Verdana</Name><Size>12</Size></Font></Field>")
 
         ' The Business Unit row appears only when the policy enables business units.
-        If AppContext.Policy.IsBusinessUnitEnabled() Then
+        If _owner.Policy.IsEnterpriseEdition() Then
             top += 400
             definitionBuilder.AppendLine("<Field><Name>Field15</Name><Section>0</Section><Text>Business Unit</Text><Left>135</Left><Top>" & top.ToString & "</Top><Width>1995</Width><Height>285</Height><Font><Bold>-1</Bold><Name>Verdana</Name><Size>12</Size></Font></Field>")
             definitionBuilder.AppendLine("<Field><Name>BusinessUnit</Name><Section>0</Section><Text>BusinessUnit</Text><Calculated>-1</Calculated><Left>2280</Left><Top>" & top.ToString & "</Top><Width>8265</Width><Height>285</Height><Font><Name>Verdana</Name><Size>12</Size></Font></Field>")

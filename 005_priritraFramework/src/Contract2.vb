@@ -71,7 +71,7 @@ Friend NotInheritable Class Contract2
     ' bus_unit_id comes from the first Edit lock only. If the user has no such lock, it stays
     ' unset and the required rule on bus_unit_id is not met.
     Dim rcLockRow As DataFieldBase
-    Dim rouContractEdit As EntityList = roCurrentInstance.GetLinkedList(QualifyName("cm_contract") & "/locks/Edit", "")
+    Dim rouContractEdit As EntityList = roCurrentInstance.GetValidLists(QualifyName("cm_contract") & "/locks/Edit", "")
     For Each rcLockRow In rouContractEdit
       SetValue("bus_unit_id", rcLockRow.GetRecord().FindItem(rcLockRow.GetRecord().GetQualifiedName("sec_group_id"), False).GetValue())
       Exit For
@@ -380,8 +380,8 @@ Friend NotInheritable Class Contract2
     ' The cache is used only for contracts not created as new.
     coOtherPartyName._useCache = Me.State <> RecordState.There_Is_No_Default_View
     RegisterDefinition(coOtherPartyName)
-    Dim coMasterContract As MasterContractColumn
-    coMasterContract = New MasterContractColumn("cm_contract", "master_contract_id")
+    Dim coMasterContract As ContractNameLookup
+    coMasterContract = New ContractNameLookup("cm_contract", "master_contract_id")
     RegisterDefinition(coMasterContract)
     RegisterDefinition(New ContractRelationLabel)
 
@@ -401,7 +401,7 @@ Friend NotInheritable Class Contract2
     If HasValue(EntityList.QualifyListName("ContractSchedules")) Then
       ' Get the existing subtable
       Dim rcRelationship As XmlBackedProperty = DirectCast(FindItem(EntityList.QualifyListName("ContractSchedules"), False), XmlBackedProperty)
-      rcRelationship.ReplaceValue(roRelatedCollection)
+      rcRelationship.SetValue(roRelatedCollection)
     Else
       Dim rcRelationship As XmlBackedProperty = New XmlBackedProperty(EntityList.QualifyListName("ContractSchedules"), CType(roRelatedCollection, EntityList))
       AddChild(rcRelationship)
@@ -423,7 +423,7 @@ Friend NotInheritable Class Contract2
     If HasValue(EntityList.QualifyListName("ContractRoles")) Then
       ' Get the existing subtable
       Dim rcRelationship As XmlBackedProperty = DirectCast(FindItem(EntityList.QualifyListName("ContractRoles"), False), XmlBackedProperty)
-      rcRelationship.ReplaceValue(roRelatedCollection)
+      rcRelationship.SetValue(roRelatedCollection)
     Else
       Dim rcRelationship As XmlBackedProperty = New XmlBackedProperty(EntityList.QualifyListName("ContractRoles"), roRelatedCollection)
       SetItemValue(EntityList.QualifyListName("ContractRoles"), rcRelationship)
@@ -445,7 +445,7 @@ Friend NotInheritable Class Contract2
     If HasValue(EntityList.QualifyListName("ContractDocuments")) Then
       ' Get the existing subtable
       Dim rcRelationship As XmlBackedProperty = DirectCast(FindItem(EntityList.QualifyListName("ContractDocuments"), False), XmlBackedProperty)
-      rcRelationship.ReplaceValue(roRelatedCollection)
+      rcRelationship.SetValue(roRelatedCollection)
     Else
       Dim rcRelationship As XmlBackedProperty = New XmlBackedProperty(EntityList.QualifyListName("ContractDocuments"), roRelatedCollection)
       SetItemValue(EntityList.QualifyListName("ContractDocuments"), rcRelationship)
@@ -467,7 +467,7 @@ Friend NotInheritable Class Contract2
     If HasValue(EntityList.QualifyListName("ContractTextFields")) Then
       ' Get the existing subtable
       Dim rcRelationship As XmlBackedProperty = DirectCast(FindItem(EntityList.QualifyListName("ContractTextFields"), False), XmlBackedProperty)
-      rcRelationship.ReplaceValue(roRelatedCollection)
+      rcRelationship.SetValue(roRelatedCollection)
     Else
       Dim rcRelationship As XmlBackedProperty = New XmlBackedProperty(EntityList.QualifyListName("ContractTextFields"), roRelatedCollection)
       SetItemValue(EntityList.QualifyListName("ContractTextFields"), rcRelationship)

@@ -82,7 +82,7 @@ Partial Friend NotInheritable Class ContractDetailReport
     ''' Builds the C1Report definition as XML text. The text is parsed only once, after the
     ''' placeholders are replaced.
     ''' </summary>
-    Protected Overrides Function GetReportDefinition() As XmlDocument
+    Protected Overrides Function GetC1Doc() As XmlDocument
         Dim doc As XmlDocument
         Dim sb As New StringBuilder()
         ' The Name element is left open here, so the escaped title must be appended next.

@@ -136,7 +136,7 @@ Friend NotInheritable Class ContractDocumentLoader
 		Return False
 	End Function
 
-	Public Overrides Sub __nf9a13575b28be951dd49dbce()
+	Public Overrides Sub PostCommit()
 
 		' The listing is created on first use so the cast below always finds a DocumentListing.
 		If _session.HasValue(EntityList.QualifyListName("ContractDocuments")) = False Then
@@ -181,7 +181,7 @@ Friend NotInheritable Class ContractDocumentLoader
 		End If
 	End Sub
 
-	Public Overrides Function __n64b5704a602fa1eece3f7269() As ItemCollection
+	Public Overrides Function GetMessages() As ItemCollection
 		Dim cc As New DataPersister(_userContext.GetCurrentConnection(), False)
 		Return cc.ApplyChanges()
 	End Function

@@ -51,7 +51,7 @@ Friend NotInheritable Class ContractEditPage
     Me.Record.AddChild(New OtherPartyNameMap())
     Me.CheckLocks()
     ' To add a contract the current user must have add permission on the cm_contract table.
-    If Me.Session.Options.akh(DataNode.QualifyName("cm_contract") & "/locks/Add", "", 0) Then
+    If Me.Session.Options.controlVisible(DataNode.QualifyName("cm_contract") & "/locks/Add", "", 0) Then
       ' The user has access to this screen so add a lock for contract entry
       Me.ContractLock = New WizardControl(Me, Me, Me.Session)
       ' The wizard control is shown, not this page, so the wizard wraps the entry screen.
@@ -173,7 +173,7 @@ Friend NotInheritable Class ContractEditPage
   ''' from AttachBusinessUnitList, do not stack duplicate sections. With no contract type selected,
   ''' all three flags stay False.
   ''' </summary>
-  Public Overrides Sub __nf229519eddc4974fc07d7b8e()
+  Public Overrides Sub InitializeScreen()
 
     Me.ResetSections()
 
@@ -340,10 +340,10 @@ Friend NotInheritable Class ContractEditPage
 
     ' The Edit lock decides the broad list in every mode. The options are then read from the lock
     ' of the current mode.
-    If Me.Session.Options.akh(Me.Definition.GetNamespacedName() & "/locks/Edit", "", 0) Then
+    If Me.Session.Options.controlVisible(Me.Definition.GetNamespacedName() & "/locks/Edit", "", 0) Then
       ' The user is allowed to view all business units.
-      lkCtrl = New BusUnitList(Me.Session.GetCurrentConnection(), EntityList.QualifyListName("RestrictedBusUnitList"), Me.Session.Options.ako(lockid, ""), SecurityGroup.GroupScope.Units)
-      lkCtrl1 = New SecurityGroup(Me.Session.GetCurrentConnection(), EntityList.QualifyListName("BusUnitGroupList"), Me.Session.Options.ako(lockid, ""), SecurityGroup.GroupScope.Groups)
+      lkCtrl = New BusUnitList(Me.Session.GetCurrentConnection(), EntityList.QualifyListName("RestrictedBusUnitList"), Me.Session.Options.GetValidLists(lockid, ""), SecurityGroup.GroupScope.Units)
+      lkCtrl1 = New SecurityGroup(Me.Session.GetCurrentConnection(), EntityList.QualifyListName("BusUnitGroupList"), Me.Session.Options.GetValidLists(lockid, ""), SecurityGroup.GroupScope.Groups)
     Else
       ' The user is restricted to business units that the current user can access.
       lkCtrl = New BusUnitList(Me.Session.GetCurrentConnection(), EntityList.QualifyListName("RestrictedBusUnitList"))
@@ -388,7 +388,7 @@ Friend NotInheritable Class ContractEditPage
 
 #Region " Page events "
 
-  Public Sub OnPreRender() Implements IContractPage.OnPreRender
+  Public Sub OnPreRender() Implements IContractPage.SaveChanges
 
   End Sub
 
@@ -396,15 +396,15 @@ Friend NotInheritable Class ContractEditPage
   ''' Refreshes the unit choices first, because they depend on the record's type and unit. Only then
   ''' are the sections rebuilt.
   ''' </summary>
-  Public Sub AttachBusinessUnitList() Implements IContractPage.AttachBusinessUnitList
+  Public Sub AttachBusinessUnitList() Implements IContractPage.LoadData
     ' Refresh the business unit choices before rebuilding the sections.
     If Me.Session.Policy.IsEnterpriseEdition() Then
       Me.BusinessUnitField.SetItems(Me.GetBusinessUnitList())
     End If
-    Me.__nf229519eddc4974fc07d7b8e()
+    Me.InitializeScreen()
   End Sub
 
-  Public Sub OnUnload() Implements IContractPage.OnUnload
+  Public Sub OnUnload() Implements IContractPage.CancelChanges
 
   End Sub
 
@@ -412,7 +412,7 @@ Friend NotInheritable Class ContractEditPage
 
 #Region " Wizard implementation "
 
-  Public Function GetWizardTitle() As String Implements IContractPage.GetWizardTitle
+  Public Function GetWizardTitle() As String Implements IContractPage.GetTitle
     Return "Contract Entry Wizard"
   End Function
 
@@ -541,7 +541,7 @@ Friend NotInheritable Class ContractEditPage
 
   End Sub
 
-  Public Function GetParentRecord() As DataNode Implements IContractPage.GetParentRecord
+  Public Function GetParentRecord() As DataNode Implements IContractPage.GetTargetObject
     Return Me.Definition
   End Function
 
@@ -549,7 +549,7 @@ Friend NotInheritable Class ContractEditPage
 
 #Region " IContractPage implementation "
 
-  Public Function GetContractRecord() As DataNode Implements IContractPage.GetContractRecord
+  Public Function GetContractRecord() As DataNode Implements IContractPage.GetDataNode
     Return Me.Record
   End Function
 
@@ -566,8 +566,8 @@ Friend NotInheritable Class ContractEditPage
     If Me.PossibleTypes Is Nothing Then
       If Me.Session.Policy.IsEnterpriseEdition() Then
         Dim lockid As String = DataNode.QualifyName("cm_contract") & "/locks/Add"
-        If Me.Session.Options.akh(lockid, "", 0) Then
-          Me.PossibleTypes = New ContractTypeCollection(Me.Session.GetCurrentConnection(), EntityList.QualifyListName("PossibleContractTypes"), Me.Session.Options.ako(lockid, ""), True)
+        If Me.Session.Options.controlVisible(lockid, "", 0) Then
+          Me.PossibleTypes = New ContractTypeCollection(Me.Session.GetCurrentConnection(), EntityList.QualifyListName("PossibleContractTypes"), Me.Session.Options.GetValidLists(lockid, ""), True)
         End If
         Me.PossibleTypes.Load()
       Else
@@ -582,7 +582,7 @@ Friend NotInheritable Class ContractEditPage
 
 #Region " Method to allow us to declare the panel set. "
 
-  Public Function BuildPanels(ByVal rowid As Object) As System.Collections.IEnumerable Implements IContractPage.BuildPanels
+  Public Function BuildPanels(ByVal rowid As Object) As System.Collections.IEnumerable Implements IContractPage.GetSteps
     ' Create the list of panels to manage the collection of attributes for this contract
     Me.Panels = New Microsoft.VisualBasic.Collection
 
@@ -620,7 +620,7 @@ Friend NotInheritable Class ContractEditPage
 
 #End Region
 
-  Public Overrides Function __nb63a41c70e84811598efaf54() As Boolean
+  Public Overrides Function IsDeleteAllowed() As Boolean
     Return False
   End Function
 

@@ -22,7 +22,7 @@ Friend NotInheritable Class ContractEventHistoryReport
         MyBase.New("Contract Event History", priorScreen)
         ContractId = selectedContractId
 
-        Dim historySource As ContractSearch = New ContractSearch(CInt(AppContext.Options.GetRawValue("sec_user_id")), AppContext.GetCurrentConnection(), EntityList.QualifyListName("Contract"))
+        Dim historySource As ContractSearch = New ContractSearch(CInt(_owner.Options.GetRawValue("sec_user_id")), _owner.GetCurrentConnection(), EntityList.QualifyListName("Contract"))
         ' Set before Load so that only this contract's rows are loaded.
         historySource.FilterContractId(ContractId)
         historySource.Load()
@@ -46,7 +46,7 @@ Friend NotInheritable Class ContractEventHistoryReport
 
         ContractId = CInt(listItem.GetRawValue("contract_id"))
 
-        Dim recordSource As XmlListEntity = New XmlListEntity(AppContext.GetCurrentConnection(), EntityList.QualifyListName("Contract"), "cm_contract")
+        Dim recordSource As XmlListEntity = New XmlListEntity(_owner.GetCurrentConnection(), EntityList.QualifyListName("Contract"), "cm_contract")
         ' The key namespace comes from the item's own qualified contract_id name, and is set
         ' before AddItem adds the item.
         recordSource.SetListKeyNamespace(listItem.GetQualifiedName("contract_id"))
@@ -59,14 +59,14 @@ Friend NotInheritable Class ContractEventHistoryReport
     ''' title, BusinessUnit, event_id, ...), so the recordsets must expose those names.
     ''' </summary>
     Protected Overrides Sub OnReportLoaded()
-        ' "PropertiesSubreport" must match the sub-report field's Name in GetReportXml. Renaming
+        ' "PropertiesSubreport" must match the sub-report field's Name in GetC1Doc. Renaming
         ' it in one place breaks the lookup here.
         CType(_report.Fields("PropertiesSubreport").Subreport, C1Report).DataSource.Recordset = New EventRecordset(Me.ReportSource)
         _report.DataSource.Recordset = New ContractRecordset(Me.ReportSource)
     End Sub
 
     ''' <summary>
-    ''' Kept equal to the master report's Name in GetReportXml. The XML also holds a second report,
+    ''' Kept equal to the master report's Name in GetC1Doc. The XML also holds a second report,
     ''' "Contract History Detail".
     ''' </summary>
     Protected Overrides Function GetTemplateName() As String
@@ -77,7 +77,7 @@ Friend NotInheritable Class ContractEventHistoryReport
     ''' Builds a C1Report definition holding two reports. Sizes are twips (1440 per inch), so a
     ''' width of 10545 is about 7.3 in and a margin of 750 about 0.52 in.
     ''' </summary>
-    Protected Overrides Function GetReportXml() As System.Xml.XmlDocument
+    Protected Overrides Function GetC1Doc() As System.Xml.XmlDocument
         Dim reportDefinition As System.Xml.XmlDocument
         Dim contractRptDefn As New System.Text.StringBuilder()
 

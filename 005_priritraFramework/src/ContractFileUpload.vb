@@ -36,7 +36,7 @@ Friend NotInheritable Class ContractFileUpload
 
     End Sub
 
-    Public Overrides Sub __nf229519eddc4974fc07d7b8e()
+    Public Overrides Sub InitializeScreen()
         Dim prompt As String = "Browse for the file you wish to load"
         Dim fieldName As String = _uploadRecord.GetQualifiedName("document")
 

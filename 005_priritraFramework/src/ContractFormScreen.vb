@@ -54,7 +54,7 @@ Friend Class ContractFormScreen
         Return "Contract Summary Entry"
     End Function
 
-    Public Overrides Function __n64b5704a602fa1eece3f7269() As ItemCollection
+    Public Overrides Function GetMessages() As ItemCollection
         Dim lPersister As DataPersister
 
         lPersister = New DataPersister(Screen.GetCurrentConnection(), False)

@@ -21,7 +21,7 @@ NotInheritable Class ContractDetailsPage
     ''' Adds a table containing the header information
     ''' </summary>
     ''' <param name="control">the control to which the table will be added</param>
-    Protected Overrides Sub AddContentToTable(ByVal control As WebControl)
+    Protected Overrides Sub AddMainContent(ByVal control As WebControl)
 
         ' The capacity of 5000 only sizes the first buffer. The builder grows if the markup is
         ' longer.
@@ -56,7 +56,7 @@ NotInheritable Class ContractDetailsPage
         ' Add Start Date
         sb.Append("<tr style=""vertical-align: top;"">")
         sb.Append("<td>" & FormatLargeLabel("Start Date") & "</td>")
-        sb.Append("<td>" & FormatLargeValue(Me.Record.GetDisplayValue(DataNode.QualifyVirtual("cm_contract", "start_date")).ToString()) & "</td>")
+        sb.Append("<td>" & FormatLargeValue(Me.Record.GetEvaluatedString(DataNode.QualifyVirtual("cm_contract", "start_date")).ToString()) & "</td>")
         sb.Append("</tr>")
 
         ' Add contract ID
@@ -223,7 +223,7 @@ NotInheritable Class ContractDetailsPage
         Return "style=""font-family: Verdana, Arial, Helvetica; font-size: 9pt; font-weight: normal; background-color: f1f1f1;"""
     End Function
 
-    Protected Overrides Sub AddContentToCell(ByVal cellControl As TableCell)
+    Protected Overrides Sub AddExtraFunctions(ByVal cellControl As TableCell)
         ' Add Table
         Dim tmpTable As New Table()
         cellControl.Controls.Add(tmpTable)
@@ -239,13 +239,13 @@ NotInheritable Class ContractDetailsPage
         tmpCell.Controls.Add(oneButton)
         ' The View and Edit buttons are enabled from the "<qualified name>/locks/View" and
         ' "/locks/Edit" access paths, checked against the record's business unit.
-        oneButton.Enabled = Session.Options.HasAccess(DataNode.QualifyName(Record.GetName2()) + "/locks/View", "", Record.GetBusUnitId())
+        oneButton.Enabled = Session.Options.controlVisible(DataNode.QualifyName(Record.GetName2()) + "/locks/View", "", Record.GetBusUnitId())
         Dim editButton As New ScreenFunctionButton("Edit", "Edit this contract", "edit", "0")
         tmpCell = New TableCell
         tmpCell.CssClass = "screenfunctioncell"
         tmpRow.Cells.Add(tmpCell)
         tmpCell.Controls.Add(editButton)
-        editButton.Enabled = Session.Options.HasAccess(DataNode.QualifyName(Record.GetName2()) + "/locks/Edit", "", Record.GetBusUnitId())
+        editButton.Enabled = Session.Options.controlVisible(DataNode.QualifyName(Record.GetName2()) + "/locks/Edit", "", Record.GetBusUnitId())
         tmpCell = New TableCell
         tmpCell.CssClass = "screenfunctioncell"
         tmpRow.Cells.Add(tmpCell)
@@ -296,7 +296,7 @@ NotInheritable Class ContactsField
         _activeOnly = activeOnly
     End Sub
 
-    Protected Overrides Function GetIdColumn(ByVal row As DataNode) As String
+    Protected Overrides Function GetCacheKey(ByVal row As DataNode) As String
         Return Nothing
     End Function
 
@@ -357,7 +357,7 @@ NotInheritable Class ContractValueCell
         ' A column with no value is treated as an empty string, so the escaping and link checks
         ' below never see a missing value.
         If Entity.HasValue(Me.ColumnName) Then
-            oneColumnDatavalue = Entity.GetDisplayValue(Me.ColumnName)
+            oneColumnDatavalue = Entity.GetEvaluatedString(Me.ColumnName)
         Else
             oneColumnDatavalue = ""
         End If

@@ -59,7 +59,7 @@ Friend NotInheritable Class ContractGrid
     Return col
   End Function
 
-  Protected Overrides Function __n37c4e1db564196d02be8eccd() As DataNode
+  Protected Overrides Function GetFirstContent() As DataNode
     Return Nothing
   End Function
 

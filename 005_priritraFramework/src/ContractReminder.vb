@@ -65,7 +65,7 @@ Friend NotInheritable Class ContractReminder
         GetDescription = GetSourceTag()
     End Function
 
-    Public Sub SetCurrentEvent(ByVal pEvent As WorkflowScheduleEvent) Implements IScriptGenerator.SetCurrentEvent
+    Public Sub SetCurrentEvent(ByVal pEvent As WorkflowScheduleEvent) Implements IScriptGenerator.AddErrorHandler
         Me._schedule = pEvent
     End Sub
 
@@ -195,7 +195,7 @@ Friend NotInheritable Class ContractReminder
 
             ' Only the first linked source event is reported because the loop exits after one
             ' entry. If none is found, no escalation note is added.
-            lCollection = New ScheduleEventQuery(Owner, EntityList.QualifyListName("EscalatedFrom"), CInt(_schedule.GetRawValue("escalate_from_id")), ScheduleEventQuery.QueryMode.Default)
+            lCollection = New ScheduleEventQuery(Owner, EntityList.QualifyListName("EscalatedFrom"), CInt(_schedule.GetRawValue("escalate_from_id")), ScheduleEventQuery.na.EventId)
             lCollection.Load()
             For Each lEntry In lCollection
                 lSourceEvent = CType(lEntry.GetRecord(), WorkflowScheduleEvent)
@@ -593,7 +593,7 @@ Friend NotInheritable Class ContractReminder
     ''' Loads the contract named by the reminder's source_ref and adds the role and role-type lists.
     ''' Role lookups and message building all read _reminder, so this has to be called first.
     ''' </summary>
-    Public Sub SetReminder(ByVal pReminder As ScheduleEntity) Implements IScriptGenerator.SetReminder
+    Public Sub SetReminder(ByVal pReminder As ScheduleEntity) Implements IScriptGenerator.AddLog
         Dim lReader As IDataReader
         Dim lDAO As QueryBuilder
 

@@ -3,14 +3,14 @@ Friend NotInheritable Class ContractReports
 
     ''' <summary>
     ''' The cover sheet and event history reports are always registered. The audit report is added
-    ''' only when Session.Policy.cvw() returns true.
+    ''' only when the database is ready.
     ''' </summary>
     Public Sub New(ByVal bo As DataNode, ByVal parent As ScreenBase, ByVal ctx As SessionContext)
         MyBase.New(DataNode.QualifyName("cm_contract"), parent, ctx)
 
         RegisterReportEntry(New ContractCoverSheetReport(bo, ctx), False)
         RegisterReport(New ContractEventHistoryReport(bo, ctx))
-        If Session.Policy.cvw() Then
+        If Session.Policy.IsDatabaseReady() Then
             ' The audit report is built from the contract's own key, tag, name and kind.
             RegisterReport(New AuditReport(bo.FindIntValue().Value, bo.GetSourceTag(), bo.GetName2(), bo.GetKind(), ctx))
         End If

@@ -194,3 +194,11 @@ Friend NotInheritable Class ContractRoleField
 
 
 End Class
+
+''' <summary>
+''' An edit field made of other edit fields, each shown as its own column.
+''' </summary>
+Friend Interface IFieldContainer
+  Function GetChildren() As System.Collections.IEnumerable
+  Function GetHighlightColumnIndex() As Integer
+End Interface

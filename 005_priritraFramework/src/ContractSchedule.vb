@@ -9,7 +9,7 @@ Friend NotInheritable Class ContractSchedule
 		MyBase.New(name, False)
 	End Sub
 
-	Protected Overrides Function __ned049ccacd016e122614bdd2(ByVal record As DataNode) As String
+	Protected Overrides Function GetCacheKey(ByVal record As DataNode) As String
 		Return FieldName
 	End Function
 
@@ -50,7 +50,7 @@ Friend NotInheritable Class ContractSchedule
 
 	End Function
 
-	Public Overrides Function __n495baba572cb3ddfb5e0fbc0() As String
+	Public Overrides Function GetValueText() As String
 		Return DateTimeValue.FormatShortDate(CType(GetValue(), Date))
 	End Function
 

@@ -46,7 +46,7 @@ Friend NotInheritable Class ContractScheduleField
 
     End Function
 
-    Public Overrides Function GetValueString() As String
+    Public Overrides Function GetValueText() As String
         Return DateTimeValue.FormatShortDate(CDate(GetValue()))
 
     End Function

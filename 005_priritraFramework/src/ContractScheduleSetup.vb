@@ -175,17 +175,18 @@ Friend NotInheritable Class ContractScheduleSetup
         Return "Contract Schedule Setup"
     End Function
 
-    Public Overrides Function IsHidden() As Boolean
-        ' The step is hidden whenever the text field list is not enabled.
-        Return Not _textFieldList.get_Enabled()
+    Public Overrides Function IsComplete() As Boolean
+        ' Finish is offered here whenever the text field list, the step after this one, is not
+        ' enabled.
+        Return Not _textFieldList.Enabled
     End Function
 
-    Public Overrides Sub Unload()
+    Public Overrides Sub OnDeactivate()
         _scriptLoader.RemoveScriptFile("WorkflowFunctions.js")
         _scriptLoader.RemoveScriptFile("OtherPartyEntry.js")
     End Sub
 
-    Public Overrides Function SaveChanges() As ItemCollection
+    Public Overrides Function GetMessages() As ItemCollection
         Dim persister As New DataPersister(_workflowContext.GetCurrentConnection(), False)
         persister.AddEntry(_reportContext)
         Dim skipList(0) As String

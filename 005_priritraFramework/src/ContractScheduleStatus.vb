@@ -12,7 +12,7 @@ Friend NotInheritable Class ContractScheduleStatus
         ReferenceId = intCurSchedId
     End Sub
 
-    Protected Overrides Function __ned049ccacd016e122614bdd2(ByVal eInstRow As DataNode) As String
+    Protected Overrides Function GetCacheKey(ByVal eInstRow As DataNode) As String
         Return FieldName
     End Function
 
@@ -52,7 +52,7 @@ Friend NotInheritable Class ContractScheduleStatus
         End If
     End Function
 
-    Public Overrides Function __n495baba572cb3ddfb5e0fbc0() As String
+    Public Overrides Function GetValueText() As String
         Return DateTimeValue.FormatShortDate(CDate(GetValue()))
     End Function
 End Class

@@ -22,7 +22,7 @@ Friend NotInheritable Class ContractSearchDataSource
         Dim textTypes As New SelectableList(session.GetCurrentConnection(), EntityList.QualifyListName("NumericTypes"))
 
         ' Text types used by the user's contracts
-        textTypes.AddContractTextFilter(session.Options.akn(), session.Options)
+        textTypes.AddContractTextFilter(session.Options.GetBusinessUnits(), session.Options)
         textTypes.FilterByEntryModeEqual()
 
         textTypes.Load()
@@ -37,7 +37,7 @@ Friend NotInheritable Class ContractSearchDataSource
         textTypes = New SelectableList(session.GetCurrentConnection(), EntityList.QualifyListName("NonNumericTypes"))
 
         ' Text types used by the user's contracts
-        textTypes.AddContractTextFilter(session.Options.akn(), session.Options)
+        textTypes.AddContractTextFilter(session.Options.GetBusinessUnits(), session.Options)
         textTypes.FilterByEntryModeNotEqual()
 
         textTypes.Load()
@@ -50,7 +50,7 @@ Friend NotInheritable Class ContractSearchDataSource
         ' Schedule types are limited by the user's business units, and each gets its own detail
         ' report.
         Dim scheduleTypes As New ScheduleType2(session.GetCurrentConnection(), EntityList.QualifyListName("ScheduleTypes"))
-        scheduleTypes.ApplyBusUnitSecurity(session.Options.akn(), session.Options)
+        scheduleTypes.ApplyBusUnitSecurity(session.Options.GetBusinessUnits(), session.Options)
         scheduleTypes.AddSimpleDateFilter()
         scheduleTypes.Load()
 

@@ -51,7 +51,7 @@ Friend NotInheritable Class ContractSearchPage
             ' _businessUnitSource is only assigned in enterprise edition. Every use of it on this
             ' page sits behind an IsEnterpriseEdition check, or, in CreateContractTypeFilter, an
             ' else branch that builds its own unit list.
-            Me._businessUnitSource = Session.Options.ako(DataNode.QualifyName("cm_contract") & "/locks/View", "")
+            Me._businessUnitSource = Session.Options.GetValidLists(DataNode.QualifyName("cm_contract") & "/locks/View", "")
         End If
         Me.AddColumn(FieldKind2.Virtual, DataNode.QualifyVirtual("cm_contract", "start_date"), "Start Date")
         Me.AddColumn(FieldKind2.Standard, "master_contract_id", "Master#")
@@ -66,7 +66,7 @@ Friend NotInheritable Class ContractSearchPage
         Me._records = search
         ' The mode is restored from _searchModeSelector so that it survives across screens. The
         ' "simplemode" and "advancedmode" actions store it there.
-        If _searchModeSelector.GetValue2() = SearchModeSelector.SearchMode.simplemode Then
+        If _searchModeSelector.GetValue2() = SearchMode.simple Then
             SetSimpleMode()
         Else
             SetAdvancedMode()
@@ -309,11 +309,11 @@ Friend NotInheritable Class ContractSearchPage
 
             Case "simplemode"
                 Me.SetSimpleMode()
-                _searchModeSelector.SetValue(SearchModeSelector.SearchMode.simplemode)
+                _searchModeSelector.SetValue(SearchMode.simple)
 
             Case "advancedmode"
                 Me.SetAdvancedMode()
-                _searchModeSelector.SetValue(SearchModeSelector.SearchMode.advancedmode)
+                _searchModeSelector.SetValue(SearchMode.advanced)
         End Select
 
     End Sub
@@ -910,7 +910,7 @@ Friend NotInheritable Class ContractSearchPage
             ' Init filter
             Dim SecurityLocation As String = DataNode.QualifyName("cm_contract") & "/locks/View"
 
-            Dim units As BusUnitList = New BusUnitList(Me.Session.GetCurrentConnection(), EntityList.QualifyListName("BusinessUnits"), Me.Session.Options.ako(SecurityLocation, ""), SecurityGroup.GroupScope.All)
+            Dim units As BusUnitList = New BusUnitList(Me.Session.GetCurrentConnection(), EntityList.QualifyListName("BusinessUnits"), Me.Session.Options.GetValidLists(SecurityLocation, ""), SecurityGroup.GroupScope.All)
 
             units.ExcludeDefaultGroup()
             units.Load()
@@ -1141,7 +1141,7 @@ Friend NotInheritable Class ContractSearchPage
             End If
 
             ' Init filter
-            Dim users As SecUserList = New SecUserList(Me.Session.GetCurrentConnection(), EntityList.QualifyListName("Users"), CType(Me.Session.Options.akn(), EntityList))
+            Dim users As SecUserList = New SecUserList(Me.Session.GetCurrentConnection(), EntityList.QualifyListName("Users"), CType(Me.Session.Options.GetBusinessUnits(), EntityList))
             users.FilterActiveUsers()
             users.Load()
 

@@ -5,7 +5,7 @@ Friend NotInheritable Class ContractStatusField
     MyBase.New(aspectRootNamespace, False)
   End Sub
 
-  Protected Overrides Function __ned049ccacd016e122614bdd2(ByVal referencedTable As DataNode) As String
+  Protected Overrides Function GetCacheKey(ByVal referencedTable As DataNode) As String
     Return Me.FieldName
   End Function
 
@@ -35,7 +35,7 @@ Friend NotInheritable Class ContractStatusField
 
   End Function
 
-  Public Overrides Function __n495baba572cb3ddfb5e0fbc0() As String
+  Public Overrides Function GetValueText() As String
     Return DateTimeValue.FormatShortDate(CDate(Me.GetValue()))
   End Function
 

@@ -38,7 +38,7 @@ Friend NotInheritable Class ContractStatusTypeScreen2
     ''' <summary>
     ''' Draw the web screen for a Contract Status Type Maintenance screen (view, edit or add).
     ''' </summary>
-    Public Overrides Sub DrawScreen()
+    Public Overrides Sub InitializeScreen()
         Const THELABEL As String = "Description"
         Dim strField As String = DataNode.QualifyWithHash("cm_status_type", "status_descr")
         AddField(New TextFieldControl(THELABEL, strField, Record, True, 50, Session, Me))
@@ -58,10 +58,10 @@ Friend NotInheritable Class ContractStatusTypeScreen2
                     sURL = Definition.GetNamespacedName() & "/locks/Edit"
             End Select
             _restrictedBusUnits = New BusUnitList(Session.GetCurrentConnection(), EntityList.QualifyListName("RestrictedBusUnitList"), _
-                                                  Session.Options.GetAccessKey(sURL, ""), SecurityGroup.GroupScope.None)
+                                                  Session.Options.GetValidLists(sURL, ""), SecurityGroup.GroupScope.None)
             ' The user restriction and the default group exclusion are applied before Load, so the
             ' loaded list already omits those units.
-            _restrictedBusUnits.RestrictToUser(Session.Options, True)
+            _restrictedBusUnits.AddLimitingExpression(Session.Options, True)
             _restrictedBusUnits.ExcludeDefaultGroup()
             _restrictedBusUnits.Load()
 

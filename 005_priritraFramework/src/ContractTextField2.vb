@@ -340,7 +340,7 @@ Friend NotInheritable Class ContractTextField2
         Me.AddListEntry(New RecordFilterChain(Me, rValidateDropDown, lookupToDropDown))
 
         Dim validateDecimal As New NumericValueRule(Me, Me.GetQualifiedName("numeric_value"))
-        validateDecimal.all = Me.GetQualifiedName("text_type_id")
+        validateDecimal._displayNameKey = Me.GetQualifiedName("text_type_id")
         Dim lookupToDecimal As New NoEntryModeRule
         ' The numeric, range and significant figure checks run for every "N" entry, mandatory or
         ' not.

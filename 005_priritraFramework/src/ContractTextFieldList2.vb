@@ -55,7 +55,7 @@ Friend NotInheritable Class ContractTextFieldList2
         Return result
     End Function
 
-    Protected Overrides Function GetTemplateRecord() As DataNode
+    Protected Overrides Function GetFirstContent() As DataNode
         ' No template record is supplied for new rows.
         Return Nothing
     End Function

@@ -43,7 +43,7 @@ Friend NotInheritable Class ContractTotalsComparer
 		Return m_title
 	End Function
 
-	Protected Overrides Function GetReportDefinition() As XmlDocument
+	Protected Overrides Function GetC1Doc() As XmlDocument
 
 		Dim template As New StringBuilder
 

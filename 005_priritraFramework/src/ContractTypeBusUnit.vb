@@ -9,6 +9,15 @@ Friend NotInheritable Class ContractTypeBusUnit
 	End Sub
 
 	''' <summary>
+	''' Lists the rows of one contract type; the rows OnAfterLoad adds get that contract type.
+	''' </summary>
+	Public Sub New(ByVal pobjParentContext As DbConnectionSettings, ByVal pstrKey As String, ByVal contractTypeId As Integer)
+		Me.New(pobjParentContext, pstrKey)
+		_contractTypeId = contractTypeId
+		_queryBuilder.AddCondition("contract_type_id", CompareOperator.Equals, New XmlFieldValue("dummy", contractTypeId))
+	End Sub
+
+	''' <summary>
 	''' Hides stored rows whose selectionOption is "N". The rows OnAfterLoad adds are not affected,
 	''' because they are added after the query.
 	''' </summary>

@@ -16,7 +16,7 @@ Friend NotInheritable Class ContractTypeScreen
 
   End Sub
 
-  Public Overrides Sub __nf229519eddc4974fc07d7b8e()
+  Public Overrides Sub InitializeScreen()
 
     Dim pnlSummary As FieldCollection = Me.AddSection("Summary", "Summary details of contract type")
 
@@ -33,7 +33,7 @@ Friend NotInheritable Class ContractTypeScreen
     Dim pnlBu As FieldCollection = Nothing
     ' pnlBu stays Nothing unless cvr is set. The business-unit block below uses the same test, so
     ' it never adds to a Nothing panel.
-    If Session.Policy.cvr Then
+    If Session.Policy.IsEnterpriseEdition() Then
       pnlBu = AddSection("Business Units", "Define which business units may use this contract type")
     End If
 
@@ -45,7 +45,7 @@ Friend NotInheritable Class ContractTypeScreen
       oBuEditForm = Nothing
 
       ' oBuEditForm is only loaded under cvr. The later loop over it uses the same guard.
-      If Session.Policy.cvr Then
+      If Session.Policy.IsEnterpriseEdition() Then
         Dim oParentNode As SecurityGroup = Nothing
         Dim session_id As String = ""
         ' Only CreateNew and Edit set session_id. Any other mode passes an empty string.
@@ -239,7 +239,7 @@ Friend NotInheritable Class ContractTypeScreen
     pnlStatuses.AddItem(c)
 
     'Availability of contract type
-    If Session.Policy.cvr Then
+    If Session.Policy.IsEnterpriseEdition() Then
 
       Dim ow As EntityList
       ow = CType(Me.Record.GetItemValue(EntityList.QualifyListName("selectedBusinessUnits")), EntityList)
@@ -289,8 +289,8 @@ Friend NotInheritable Class ContractTypeScreen
     If Me._roleList Is Nothing Then
       Me._roleList = New RoleTypeRepository(Me.Session.GetCurrentConnection, EntityList.QualifyListName("PossibleRoles"))
       Dim oColumns As String = DataNode.QualifyName("cm_role_type") + "/locks/View"
-      If Me.Session.Policy.cvr Then
-        Me._roleList.AddBusinessUnitCondition(Me.Session.Options.ako(oColumns, ""))
+      If Me.Session.Policy.IsEnterpriseEdition() Then
+        Me._roleList.AddBusinessUnitCondition(Me.Session.Options.GetValidLists(oColumns, ""))
       End If
       Me._roleList.Load()
     End If
@@ -303,7 +303,7 @@ Friend NotInheritable Class ContractTypeScreen
       Dim oColumns As String = DataNode.QualifyName("wf_sched_type") + "/locks/View"
       ' Schedule dates are always filtered by business unit, regardless of cvr, unlike the other
       ' lookups.
-      Me._dateScheduleList.AddBusUnitFilter(Me.Session.Options.ako((oColumns), ""))
+      Me._dateScheduleList.AddBusUnitFilter(Me.Session.Options.GetValidLists((oColumns), ""))
       Me._dateScheduleList.Load()
     End If
     Return Me._dateScheduleList
@@ -314,8 +314,8 @@ Friend NotInheritable Class ContractTypeScreen
     If Me._textFieldList Is Nothing Then
       Me._textFieldList = New SelectableList(Me.Session.GetCurrentConnection, EntityList.QualifyListName("PossibleTextFields"))
       Dim oColumns As String = DataNode.QualifyName("cm_text_type") + "/locks/View"
-      If Me.Session.Policy.cvr Then
-        Me._textFieldList.FilterByBusinessUnit(Me.Session.Options.ako((oColumns), ""))
+      If Me.Session.Policy.IsEnterpriseEdition() Then
+        Me._textFieldList.FilterByBusinessUnit(Me.Session.Options.GetValidLists((oColumns), ""))
       End If
       Me._textFieldList.Load()
     End If
@@ -325,10 +325,10 @@ Friend NotInheritable Class ContractTypeScreen
   Protected Function GetPossibleStatusTypes() As StatusType
 
     If Me._statusTypeList Is Nothing Then
-      Me._statusTypeList = New StatusType(Me.Session.GetCurrentConnection, EntityList.QualifyListName("PossibleStatusTypes"), Session.Policy.cvu)
+      Me._statusTypeList = New StatusType(Me.Session.GetCurrentConnection, EntityList.QualifyListName("PossibleStatusTypes"), Session.Policy.CheckEnterpriseLicence())
       Dim oColumns As String = DataNode.QualifyName("cm_status_type") + "/locks/View"
-      If Me.Session.Policy.cvr Then
-        Me._statusTypeList.FilterByBusinessUnit(Me.Session.Options.ako((oColumns), ""))
+      If Me.Session.Policy.IsEnterpriseEdition() Then
+        Me._statusTypeList.FilterByBusinessUnit(Me.Session.Options.GetValidLists((oColumns), ""))
       End If
       Me._statusTypeList.Load()
 

@@ -11,7 +11,7 @@ Friend NotInheritable Class ContractTypeScreen2
         MyBase.AddColumn(FieldKind2.Description, "", "Contract Type")
         ' The Business Unit column appears only when the policy uses business units, so the column
         ' set varies by installation.
-        If Session.Policy.UsesBusinessUnits() Then MyBase.AddColumn(FieldKind2.Text, "bus_unit_id", "Business Unit")
+        If Session.Policy.IsEnterpriseEdition() Then MyBase.AddColumn(FieldKind2.Text, "bus_unit_id", "Business Unit")
         MyBase.AddColumn(FieldKind2.SelectColumn, "", "")
         MyBase._records = New ContractTypeCollection(Session.GetCurrentConnection(), EntityList.QualifyListName("AllContractTypes"))
         MyBase._records.Load()

@@ -50,7 +50,7 @@ Friend NotInheritable Class ContractTypeSelector
     Return "Contract Type Selection"
   End Function
 
-  Public Overrides Sub ApplySelection()
+  Public Overrides Sub PostCommit()
     Dim lStatuses As ContractTypeStatus2
     ' contract_type_id must already be set and found in ContractTypes.
     Dim lRecord As ContractTypeRecord2 = CType(ContractTypes.GetByKey(Session.GetRawValue("contract_type_id").ToString()).GetRecord(), ContractTypeRecord2)
@@ -66,7 +66,7 @@ Friend NotInheritable Class ContractTypeSelector
     UpdateDependentItems()
   End Sub
 
-  Public Overrides Sub Refresh()
+  Public Overrides Sub HandleAutoPostBack()
     UpdateDependentItems()
   End Sub
 
@@ -110,7 +110,7 @@ Friend NotInheritable Class ContractTypeSelector
     End If
   End Sub
 
-  Public Overrides Function Save() As ItemCollection
+  Public Overrides Function GetMessages() As ItemCollection
     Dim lPersister As New DataPersister(Context.GetCurrentConnection(), False)
     lPersister.AddEntry(Session)
     Dim lSkipList As String() = New String() {DataNode.QualifyWithHash("cm_contract", "contract_type_id")}

@@ -18,7 +18,7 @@ Friend NotInheritable Class ContractTypeTextField
 
     End Function
 
-    Protected Overloads Overrides Function __ned049ccacd016e122614bdd2(ByVal record As DataNode) As String
+    Protected Overloads Overrides Function GetCacheKey(ByVal record As DataNode) As String
         ' Same value for every record.
         Return "X"
     End Function

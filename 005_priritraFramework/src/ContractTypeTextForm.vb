@@ -50,11 +50,11 @@ Friend NotInheritable Class ContractTypeTextForm
 	End Sub
 
 	Protected Overrides Function CreateNewEntity() As DataFieldBase
-		Return (New ContractTypeTextEntity(Me._database))
+		Return (New ContractTypeTextEntity2(Me._database))
 	End Function
 
 	Protected Overrides Function CreateEntity(ByVal reader As System.Data.IDataReader) As DataFieldBase
-		Return (New ContractTypeTextEntity(Me._database, reader))
+		Return (New ContractTypeTextEntity2(Me._database, reader))
 	End Function
 
 	Protected Overrides Function CreateInstance() As EntityList
@@ -76,4 +76,32 @@ Friend NotInheritable Class ContractTypeTextForm
 		End If
 	End Sub
 
+End Class
+
+''' <summary>
+''' List entry of ContractTypeTextForm: a cm_contract_type_text row as a ContractTypeTextEntity,
+''' keyed by text_type_id.
+''' </summary>
+Friend NotInheritable Class ContractTypeTextEntity2
+	Inherits DataFieldBase
+
+	Public Sub New(ByVal cb As DbConnectionSettings, ByVal dataReader As IDataReader)
+		MyBase.New(cb, "cm_contract_type_text", dataReader)
+	End Sub
+
+	Public Sub New(ByVal cb As DbConnectionSettings)
+		MyBase.New(cb, "cm_contract_type_text")
+	End Sub
+
+	Protected Overrides Function CreateEmptyRecord() As DataNode
+		Return New ContractTypeTextEntity(Me.Connection)
+	End Function
+
+	Protected Overrides Function CreateRecord(ByVal dataReader As IDataReader) As DataNode
+		Return New ContractTypeTextEntity(Me.Connection, dataReader)
+	End Function
+
+	Public Overrides Function GetKeyName() As String
+		Return DataNode.QualifyWithHash("cm_contract_type_text", "text_type_id")
+	End Function
 End Class

@@ -22,7 +22,7 @@ Friend NotInheritable Class ContractRoleSelectorPage
     ''' Builds one inactive radio list: rows come from the contract's roles, choices from the
     ''' allowable roles, and rows start at "N" unless marked.
     ''' </summary>
-    Public Overrides Sub __nf229519eddc4974fc07d7b8e()
+    Public Overrides Sub InitializeScreen()
         Dim selectedPrompt As String = ""
         Dim selectedKey As String = EntityList.QualifyListName("ContractRoles")
         Dim definition As ObjectDefinition = Record
@@ -119,7 +119,7 @@ Friend NotInheritable Class ContractRoleSelectorPage
 
     End Sub
 
-    Public Overrides Sub __neabb67132803a8cb30e4ab95()
+    Public Overrides Sub OnReturned()
 
     End Sub
 End Class

@@ -76,9 +76,9 @@ Friend NotInheritable Class LockCollection
         ' filter, so locks of every type load.
         Select Case lockType
             Case LockMode.FieldLock
-                _queryBuilder.bod("lock_type", CompareOperator.Equals, New TextProperty("dummy", "F"))
+                _queryBuilder.AddCondition("lock_type", CompareOperator.Equals, New TextProperty("dummy", "F"))
             Case LockMode.DateLock
-                _queryBuilder.bod("lock_type", CompareOperator.Equals, New TextProperty("dummy", "D"))
+                _queryBuilder.AddCondition("lock_type", CompareOperator.Equals, New TextProperty("dummy", "D"))
         End Select
     End Sub
 
@@ -86,14 +86,14 @@ Friend NotInheritable Class LockCollection
         MyBase.New(database, xmlNamespace, "sec_lock", "sec_lock_group_id", LoadMode.Normal, "lock_descr", LoadMode.Normal)
         Select Case lockType
             Case LockMode.FieldLock
-                _queryBuilder.bod("lock_type", CompareOperator.Equals, New TextProperty("dummy", "F"))
+                _queryBuilder.AddCondition("lock_type", CompareOperator.Equals, New TextProperty("dummy", "F"))
             Case LockMode.DateLock
-                _queryBuilder.bod("lock_type", CompareOperator.Equals, New TextProperty("dummy", "D"))
+                _queryBuilder.AddCondition("lock_type", CompareOperator.Equals, New TextProperty("dummy", "D"))
         End Select
         ' The namespace and reference filters apply whatever lockType is, including when no type
         ' filter was added.
-        _queryBuilder.bod("lock_ns", CompareOperator.Equals, New TextProperty("dummy", lockNamespace))
-        _queryBuilder.bod("lock_ref", CompareOperator.Equals, New TextProperty("dummy", lockRef))
+        _queryBuilder.AddCondition("lock_ns", CompareOperator.Equals, New TextProperty("dummy", lockNamespace))
+        _queryBuilder.AddCondition("lock_ref", CompareOperator.Equals, New TextProperty("dummy", lockRef))
     End Sub
 
     Protected Overrides Function CreateNewEntity() As DataFieldBase

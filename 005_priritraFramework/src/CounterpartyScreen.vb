@@ -18,7 +18,7 @@ Friend NotInheritable Class CounterpartyScreen
 		Return "Counterparty Maintenance Screen"
 	End Function
 
-	Public Overrides Sub GetColumns()
+	Public Overrides Sub InitializeScreen()
 		AddField(New ContractValueCell("ID#", Record.GetQualifiedName("organisation_id"), Record, True, 50, Session, Me))
 		AddField(New TextFieldControl("Name", Record.GetQualifiedName("name"), Record, True, 50, Session, Me))
 		AddField(New TextFieldControl("Also Known As", Record.GetQualifiedName("aka"), Record, True, 50, Session, Me))
@@ -53,7 +53,7 @@ Friend NotInheritable Class CounterpartyScreen
 		AddField(New EditableField("Note", Record.GetQualifiedName("organisation_note"), Record, True, 0, Session, Me))
 		' Users with restricted business-unit access choose the business unit here; other users
 		' never see this field.
-		If Session.Policy.HasRestrictedBusinessUnitAccess() Then
+		If Session.Policy.IsEnterpriseEdition() Then
 
 			Dim l_bus_unit_list As BusUnitList
 			Dim l_xsheet_location As String
@@ -74,12 +74,12 @@ Friend NotInheritable Class CounterpartyScreen
 			'add RestrictedBusUnitList list
 			l_bus_unit_list = New BusUnitList(Session.GetCurrentConnection(), _
 								EntityList.QualifyListName("RestrictedBusUnitList"), _
-								Session.Options.GetSetting(l_xsheet_location, ""), _
+								Session.Options.GetValidLists(l_xsheet_location, ""), _
 								SecurityGroup.GroupScope.All)
 
 			' Options and the default-group exclusion are set before Load so the loaded list
 			' reflects them.
-			l_bus_unit_list.ApplyOptions(Session.Options, True)
+			l_bus_unit_list.AddLimitingExpression(Session.Options, True)
 			l_bus_unit_list.ExcludeDefaultGroup()
 			l_bus_unit_list.Load()
 
@@ -98,7 +98,7 @@ Friend NotInheritable Class CounterpartyScreen
 
 		' Users without restricted access have no business unit field, so bus_unit_id is set to 7
 		' for them at load. Restricted users keep the value they pick.
-		If Not Session.Policy.HasRestrictedBusinessUnitAccess() Then
+		If Not Session.Policy.IsEnterpriseEdition() Then
 			Record.SetValue("bus_unit_id", 7)
 		End If
 

@@ -33,7 +33,7 @@ Friend NotInheritable Class CounterpartySelectionSection
     ' key for the contract type.
     roContractType = DirectCast(_contractTypeList.GetByKey(_contract.GetRawValue("contract_type_id").ToString()).GetRecord(), ContractTypeRecord2)
 
-    Dim roList2 As New OrganisationRecord(_session.GetCurrentConnection(), EntityList.QualifyListName("PossibleOtherParties"), CType(_session.Options.CacheCopy(), EntityList))
+    Dim roList2 As New OrganisationRecord(_session.GetCurrentConnection(), EntityList.QualifyListName("PossibleOtherParties"), CType(_session.Options.GetBusinessUnits(), EntityList))
     roList2.FilterByActive(True)
     roList2.Load()
 
@@ -61,7 +61,7 @@ Friend NotInheritable Class CounterpartySelectionSection
 
   End Function
 
-  Public Overrides Function BuildFilterControl() As ItemCollection
+  Public Overrides Function GetMessages() As ItemCollection
     Dim roFilter As DataPersister
 
     roFilter = New DataPersister(_session.GetCurrentConnection(), False)
@@ -72,7 +72,7 @@ Friend NotInheritable Class CounterpartySelectionSection
     ' must match the key used for the text field above.
     roFilter.SetSkipList(New String() {"http://www.priritra.com/ns/data/dummy#OtherPartyName"})
 
-    BuildFilterControl = roFilter.ApplyChanges()
+    GetMessages = roFilter.ApplyChanges()
 
   End Function
 End Class

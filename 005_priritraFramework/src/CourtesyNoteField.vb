@@ -8,7 +8,7 @@ Friend NotInheritable Class CourtesyNoteField
         MyBase.New(DataNode.QualifyVirtual("co_contact", "OrgCourtesyNoteAllowed"), False)
     End Sub
 
-    Protected Overrides Function __ned049ccacd016e122614bdd2(ByVal record As DataNode) As String
+    Protected Overrides Function GetCacheKey(ByVal record As DataNode) As String
         Return ""
     End Function
 

@@ -31,8 +31,8 @@ Friend NotInheritable Class CultureSelector
         Next
 
         ' A configured UI culture takes precedence
-        If Not uiCultureSet AndAlso ConfigurationManager.AppSettings("OverrideUICulture") <> "" Then
-            Dim overrideUICulture As String = ConfigurationManager.AppSettings("OverrideUICulture")
+        If Not uiCultureSet AndAlso System.Configuration.ConfigurationManager.AppSettings("OverrideUICulture") <> "" Then
+            Dim overrideUICulture As String = System.Configuration.ConfigurationManager.AppSettings("OverrideUICulture")
             If overrideUICulture = "IIS" Then
                 ' "IIS" records the choice but leaves the thread UI culture unchanged. Because a
                 ' UI culture is now recorded, SetCulture will not replace it.
@@ -44,8 +44,8 @@ Friend NotInheritable Class CultureSelector
         End If
 
         ' A configured culture takes precedence
-        If Not cultureSet AndAlso ConfigurationManager.AppSettings("OverrideCulture") <> "" Then
-            Dim overrideCulture As String = ConfigurationManager.AppSettings("OverrideCulture")
+        If Not cultureSet AndAlso System.Configuration.ConfigurationManager.AppSettings("OverrideCulture") <> "" Then
+            Dim overrideCulture As String = System.Configuration.ConfigurationManager.AppSettings("OverrideCulture")
             If overrideCulture = "IIS" Then
                 SetUICulture(overrideCulture, "IIS UI Culture Setting Used")
                 ' "IIS" keeps the thread's current culture and UI culture.
@@ -84,7 +84,7 @@ Friend NotInheritable Class CultureSelector
     Public Sub SetCulture(ByVal cultureName As String, ByVal source As String)
         _culture = cultureName
         If Not String.IsNullOrEmpty(cultureName) And cultureName <> "IIS" Then
-            Dim useUserOverride As Boolean = ConfigurationManager.AppSettings("ApplyCustomCultureSettings") = "Y"
+            Dim useUserOverride As Boolean = System.Configuration.ConfigurationManager.AppSettings("ApplyCustomCultureSettings") = "Y"
             Thread.CurrentThread.CurrentCulture = New CultureInfo(cultureName, useUserOverride)
             ' The UI culture follows the culture only when none has been chosen yet, so a
             ' configured UI culture is kept.
@@ -101,7 +101,7 @@ Friend NotInheritable Class CultureSelector
     Public Sub SetUICulture(ByVal cultureName As String, ByVal source As String)
         _uiCulture = cultureName
         If Not String.IsNullOrEmpty(cultureName) And cultureName <> "IIS" Then
-            Dim useUserOverride As Boolean = ConfigurationManager.AppSettings("ApplyCustomCultureSettings") = "Y"
+            Dim useUserOverride As Boolean = System.Configuration.ConfigurationManager.AppSettings("ApplyCustomCultureSettings") = "Y"
             Thread.CurrentThread.CurrentUICulture = New CultureInfo(cultureName, useUserOverride)
         End If
         UICultureSource = source

@@ -397,9 +397,9 @@ Friend MustInherit Class DataNode
             Dim obj As EntityField = FindItem(ID, False)
             If TypeOf obj Is CachedFieldBase Then
                 Dim prop As CachedFieldBase = DirectCast(obj, CachedFieldBase)
-                ret = prop.GetCachedField(Me).ToStringValue()
+                ret = prop.GetCachedField(Me).GetValueText()
             Else
-                ret = obj.ToStringValue()
+                ret = obj.GetValueText()
             End If
         Else
             ret = ""

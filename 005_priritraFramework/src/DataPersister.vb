@@ -783,3 +783,11 @@ Friend NotInheritable Class DataPersister
     End Class
 
 End Class
+
+''' <summary>
+''' Work queued with DataPersister.AddAfterSaveAction; it runs inside the transaction after the rows
+''' are written.
+''' </summary>
+Friend MustInherit Class AfterSaveAction
+    Public MustOverride Sub Execute()
+End Class

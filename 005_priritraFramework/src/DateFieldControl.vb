@@ -9,6 +9,8 @@ Imports System.Web
 Friend NotInheritable Class DateFieldControl
     Inherits EditField
     Public NoWrap As Boolean = True
+    ' When True the time of day follows the date in the display.
+    Public IncludeTime As Boolean = False
 
     Public Sub New(ByVal name As String, ByVal label As String, ByVal record As DataNode, ByVal allowEdit As Boolean, ByVal session As SessionContext, ByVal screen As ScreenBase)
         MyBase.New(name, label, record, allowEdit, session, screen)
@@ -37,6 +39,7 @@ Friend NotInheritable Class DateFieldControl
             Dim value As Date = CDate(Entity.GetItemValue(ColumnName))
             ' Long date format of the current culture; an absent value gives an empty span.
             text = value.ToLongDateString
+            If Me.IncludeTime Then text = text & " " & value.ToShortTimeString
         Else
             text = ""
         End If

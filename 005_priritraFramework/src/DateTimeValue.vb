@@ -20,7 +20,7 @@ Friend NotInheritable Class DateTimeValue
         Me.FieldName = b.NamespaceURI
         ' CDate parses using the current culture and throws InvalidCastException on empty or
         ' unparsable text.
-        Me.__n8bb8e447a5ac0eeab1c07b5b(CDate(b.InnerText))
+        Me.SetValue(CDate(b.InnerText))
     End Sub
 
     ''' <summary>
@@ -50,7 +50,7 @@ Friend NotInheritable Class DateTimeValue
         Return cjr
     End Function
 
-    Public Overrides Function __n495baba572cb3ddfb5e0fbc0() As String
+    Public Overrides Function GetValueText() As String
         Dim dt As Object = Me.GetValue()
         ' A missing value formats as an empty string.
         If dt Is Nothing Then Return ""

@@ -26,7 +26,7 @@ Friend NotInheritable Class DatesSection
     ''' <summary>
     ''' Returns Nothing, so rows here have no separate detail record.
     ''' </summary>
-    Protected Overrides Function GetDetailRecord() As DataNode
+    Protected Overrides Function GetFirstContent() As DataNode
         Return Nothing
     End Function
 

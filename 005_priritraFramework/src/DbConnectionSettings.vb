@@ -4,8 +4,16 @@
 ''' </summary>
 Friend Class DbConnectionSettings
     Public Enum ProviderKind
+        None = 0
         SQLCLIENT = 1
         ACCESS = 2
+        SqlServer = SQLCLIENT
+        ADOSQL = SQLCLIENT
+        BASE = SQLCLIENT
+        ProjectDefinitionMode = SQLCLIENT
+        ADOMS = ACCESS
+        OleDb = ACCESS
+        SnData = ACCESS
     End Enum
     Private _connection As String
     Public Key As String

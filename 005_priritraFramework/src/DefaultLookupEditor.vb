@@ -55,10 +55,10 @@ Friend NotInheritable Class DefaultLookupEditor
     Return -1
   End Function
 
-  Public Sub AddScheduleEvent(ByVal pEvent As WorkflowScheduleEvent) Implements IScriptGenerator.AddScheduleEvent
+  Public Sub AddScheduleEvent(ByVal pEvent As WorkflowScheduleEvent) Implements IScriptGenerator.AddErrorHandler
   End Sub
 
-  Public Sub AddScheduleEntity(ByVal pEntity As ScheduleEntity) Implements IScriptGenerator.AddScheduleEntity
+  Public Sub AddScheduleEntity(ByVal pEntity As ScheduleEntity) Implements IScriptGenerator.AddLog
   End Sub
 
   Public Function BuildCreateScript(ByVal pDropFirst As Boolean, ByVal pItem As FormItem) As String Implements IScriptGenerator.BuildCreateScript

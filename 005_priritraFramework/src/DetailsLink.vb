@@ -35,7 +35,7 @@ Friend Class DetailsLink
 
         ' With no rows, the selection controls are built before the fields are read.
         If Session.GetRowCount() = 0 Then
-            Session.BuildSelectionControls()
+            Session.InitializeScreen()
         End If
 
         ' Any single non-empty label turns on the caption column for every row, so rows keep the

@@ -91,3 +91,35 @@ Friend NotInheritable Class DocumentEntity
     End Sub
 
 End Class
+
+''' <summary>
+''' The document column of a doc_document row read without it: the bytes are read by the row's
+''' document_id when the value is asked for.
+''' </summary>
+Friend NotInheritable Class DocumentContentField
+    Inherits CachedFieldBase
+
+    Public Sub New()
+        MyBase.New(DataNode.QualifyWithHash("doc_document", "document"), False)
+    End Sub
+
+    Protected Overrides Function GetCacheKey(ByVal record As DataNode) As String
+        Return FieldName
+    End Function
+
+    Protected Overrides Function CreateField(ByVal record As DataNode) As EntityField
+        Dim query As New QueryBuilder(record.Owner)
+        query.AddSelectColumn("document")
+        query.SetFrom("doc_document")
+        query.AddCondition("document_id", CompareOperator.Equals, record.FindItem(record.GetQualifiedName("document_id"), False))
+        Dim reader As IDataReader = query.ExecuteReader()
+        Dim content As Object = Nothing
+        ' No row, or a null document, gives a field without a value.
+        If reader.Read() AndAlso Not reader.IsDBNull(0) Then
+            content = reader.GetValue(0)
+        End If
+        reader.Close()
+        Return New BinaryDataProperty(FieldName, content)
+    End Function
+
+End Class

@@ -8,14 +8,14 @@ Friend NotInheritable Class DocumentHandler
         MyBase.New("Document", objNode, objParent, objSession)
     End Sub
 
-    Protected Overrides Sub SendDocument(ByVal objContainer As System.Web.UI.WebControls.WebControl)
+    Protected Overrides Sub AddMainContent(ByVal objContainer As System.Web.UI.WebControls.WebControl)
         Dim bytData As Byte()
         Dim strFileName As String
         Dim strParts As String()
         Dim strExtension As String
         Dim strContentType As String
         Dim objResponse As System.Web.HttpResponse = objContainer.Page.Response
-        strFileName = CurrentNode.GetRawValue("filename").ToString()
+        strFileName = Record.GetRawValue("filename").ToString()
         ' The extension is the text after the last dot, upper-cased. "report.final.pdf" gives
         ' "PDF", and a name with no dot gives "".
         strParts = strFileName.Split(".".ToCharArray())
@@ -72,7 +72,7 @@ Friend NotInheritable Class DocumentHandler
         ' Anything already buffered is cleared, so the document bytes are the only body content.
         objResponse.ClearContent()
         ' The document column must hold a byte array, or CType throws.
-        bytData = CType(CurrentNode.GetItemValue(CurrentNode.GetQualifiedName("document")), Byte())
+        bytData = CType(Record.GetItemValue(Record.GetQualifiedName("document")), Byte())
         objResponse.AppendHeader("content-length", bytData.Length.ToString())
         objResponse.ContentType = "application/octet-stream"
         ' "attachment" makes the browser download the file under its stored file name.

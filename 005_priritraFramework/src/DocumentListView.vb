@@ -1,6 +1,10 @@
 Friend NotInheritable Class DocumentListView
 	Inherits ListViewBase
 
+	Public Sub New(ByVal title As String, ByVal record As DataNode, ByVal context As SessionContext, ByVal screen As ScreenBase)
+		MyBase.New(title, EntityList.QualifyListName("ContractDocuments"), record, True, True, context, screen)
+	End Sub
+
 	Protected Overrides Function BuildGroup(ByVal a As DataNode, ByVal b As String) As Microsoft.VisualBasic.Collection
 
 		Dim c As Microsoft.VisualBasic.Collection
@@ -33,8 +37,8 @@ Friend NotInheritable Class DocumentListView
 
 	End Function
 
-	Protected Overrides Function GetSelectedRecord() As DataNode
-		' This list has no selected row.
+	Protected Overrides Function GetFirstContent() As DataNode
+		' This list has no entry row.
 		Return Nothing
 	End Function
 

@@ -264,7 +264,7 @@ Friend MustInherit Class EditField
         jsc.AddInlineScript("ClickableEditFieldMovement", script.ToString())
     End Sub
 
-    Public Function MatchesDefinition(ByVal parameters As QueryParameters) As Boolean
+    Public Function MatchesDefinition(ByVal parameters As QueryParameters) As Boolean Implements IEditFieldHost.MatchesDefinition
         Return OnMatchesDefinition(parameters)
     End Function
 
@@ -295,4 +295,18 @@ Friend MustInherit Class EditField
         Public Value As String
     End Structure
 
+End Class
+
+''' <summary>
+''' Something a message (QueryParameters) can belong to: ItemCollection.Filter keeps the messages it
+''' matches.
+''' </summary>
+Friend Interface IEditFieldHost
+    Function MatchesDefinition(ByVal parameters As QueryParameters) As Boolean
+End Interface
+
+''' <summary>
+''' Type of EditField.Formatter, which nothing sets or reads.
+''' </summary>
+Friend Class FieldFormatter
 End Class

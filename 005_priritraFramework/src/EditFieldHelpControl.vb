@@ -17,7 +17,7 @@ Friend NotInheritable Class EditFieldHelpControl
         Dim helpText As New Literal()
         Dim text As String
         If Entity.HasValue(ColumnName) Then
-            text = Entity.__nee28dada3851aa6be0652771(ColumnName).ToString()
+            text = Entity.GetItemValue(ColumnName).ToString()
         Else
             text = ""
         End If

@@ -11,7 +11,7 @@ Friend NotInheritable Class EditHandlerFactory
         MyBase.New("edit")
     End Sub
 
-    Public Overrides Sub __n05d7595760a61636e617efbe(ByVal r As HttpRequest, ByVal pAction As String, ByVal pObjectType As String, ByVal pKey As String, ByVal pSession As SessionContext, ByVal pParent As ScreenBase, ByVal pAttach As Boolean)
+    Public Overrides Sub ProcessRequest(ByVal r As HttpRequest, ByVal pAction As String, ByVal pObjectType As String, ByVal pKey As String, ByVal pSession As SessionContext, ByVal pParent As ScreenBase, ByVal pAttach As Boolean)
         ' Stays Nothing for unknown types and for the wizard branch. In that case no template is
         ' set.
         Dim screen As ScreenBase = Nothing

@@ -393,7 +393,7 @@ Friend MustInherit Class EditScreen
                         WorkedOut = False
                         Dim myDal As New DataPersister(Session.GetCurrentConnection(), True, Session.Options.FindIntValue)
                         myDal.QueueEntry(Record, True)
-                        myDal.SetSkipList(myRep.GetSkipFields)
+                        myDal.SetSkipList(myRep.GetColumnNames)
                         IsDeleting = False 'off to begin with
                         Messages = myDal.ApplyChanges
 
@@ -566,7 +566,7 @@ Friend MustInherit Class EditScreen
 
                 'add the "Delete" button
                 If Mode = ScreenMode.Edit And Not TypeOf Me Is NamedFormBase And IsDeleteAllowed() Then
-                    If Session.Options.HasPermission(DataNode.QualifyName(Definition.GetName2) & "/locks/Delete", "", Record.GetBusUnitId) Then
+                    If Session.Options.controlVisible(DataNode.QualifyName(Definition.GetName2) & "/locks/Delete", "", Record.GetBusUnitId) Then
                         myButton = New ScreenFunctionButton("Delete", "Delete this record", "delete", position, "Are you sure you wish to delete?")
                         myCell2 = New System.Web.UI.WebControls.TableCell
                         myCell2.CssClass = "screenfunctioncell"
@@ -775,11 +775,11 @@ Friend MustInherit Class EditScreen
     Public Sub CheckLocks()
         Select Case Mode
             Case ScreenMode.DisplayOnly
-                If Not Session.Options.HasPermission(DataNode.QualifyName(Record.GetName2) & "/locks/View", "", Record.GetBusUnitId) Then DenyAccess()
+                If Not Session.Options.controlVisible(DataNode.QualifyName(Record.GetName2) & "/locks/View", "", Record.GetBusUnitId) Then DenyAccess()
             Case ScreenMode.Edit
-                If Not Session.Options.HasPermission(DataNode.QualifyName(Record.GetName2) & "/locks/Edit", "", Record.GetBusUnitId) Then DenyAccess()
+                If Not Session.Options.controlVisible(DataNode.QualifyName(Record.GetName2) & "/locks/Edit", "", Record.GetBusUnitId) Then DenyAccess()
             Case ScreenMode.CreateNew
-                If Not Session.Options.HasPermission(DataNode.QualifyName(Record.GetName2) & "/locks/Add", "", Record.GetBusUnitId) Then DenyAccess()
+                If Not Session.Options.controlVisible(DataNode.QualifyName(Record.GetName2) & "/locks/Add", "", Record.GetBusUnitId) Then DenyAccess()
         End Select
     End Sub
 

@@ -170,7 +170,7 @@ Friend NotInheritable Class AssignedRenderer
     End Function
 
     Protected Function BuildUserSelect() As String
-        Dim users As New SecUserList(Context.GetCurrentConnection(), "Users", CType(Context.Options.akn(), EntityList))
+        Dim users As New SecUserList(Context.GetCurrentConnection(), "Users", CType(Context.Options.GetBusinessUnits(), EntityList))
         ' Only active users are offered.
         users.FilterActiveUsers()
         users.Load()
@@ -408,8 +408,8 @@ Friend NotInheritable Class DetailsPanel
         End If
     End Function
 
-    Public Overrides Function __ndeb1b3a847bff459c3cf6738() As Boolean
-        __ndeb1b3a847bff459c3cf6738 = False
+    Public Overrides Function IsComplete() As Boolean
+        IsComplete = False
     End Function
 
     Private Sub setRoleTypes()
@@ -464,7 +464,7 @@ Friend NotInheritable Class DetailsPanel
         End If
     End Sub
 
-    Public Overrides Function __n64b5704a602fa1eece3f7269() As ItemCollection
+    Public Overrides Function GetMessages() As ItemCollection
         ' Only the role at the current index is saved, with mandatory and role_ref left out of the
         ' write. With no roles, an empty persister is applied.
         If Me._lastIndex > -1 Then

@@ -67,7 +67,7 @@ Friend NotInheritable Class NumericValueRule
         If _displayNameKey Is Nothing Then
             Return String.Format(_messageFormat, Context.GetSourceTag())
         Else
-            Return String.Format(_messageFormat, Context.GetDisplayName(_displayNameKey))
+            Return String.Format(_messageFormat, Context.ResolveName(_displayNameKey))
         End If
     End Function
 
@@ -341,7 +341,7 @@ Friend NotInheritable Class ContractRoleList
     ''' <summary>
     ''' Keying by contract id keeps each contract's role list in its own cache entry.
     ''' </summary>
-    Protected Overrides Function OnBuildRestriction(ByVal source As DataNode) As String
+    Protected Overrides Function GetCacheKey(ByVal source As DataNode) As String
         '--- Key the list by the contract it belongs to
         Return "ContractRoles" & source.GetText("contract_id")
     End Function

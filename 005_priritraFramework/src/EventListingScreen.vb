@@ -143,7 +143,7 @@ Partial Friend NotInheritable Class EventListingScreen
         End If
     End Sub
 
-    Protected Overrides Function __ndfea1227f3f6b16e91c0b4c5() As Boolean
+    Protected Overrides Function ShowScreenCounter() As Boolean
         Return False
     End Function
 

@@ -15,7 +15,7 @@ Friend NotInheritable Class EventTypeList
   Public Sub New(ByVal pDatabase As DbConnectionSettings, ByVal pNamespace As String, ByVal pEventTypeId As Integer)
     MyBase.New(pDatabase, pNamespace, "wf_event_type", "event_type_id", LoadMode.Deferred)
     ' Restricts the list to the single given event type id.
-    _queryBuilder.bod("event_type_id", CompareOperator.Equals, New XmlFieldValue("dummy", pEventTypeId))
+    _queryBuilder.AddCondition("event_type_id", CompareOperator.Equals, New XmlFieldValue("dummy", pEventTypeId))
   End Sub
 
 #End Region

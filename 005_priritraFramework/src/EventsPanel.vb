@@ -22,6 +22,14 @@ Friend NotInheritable Class EventsPanel
 #Region "Methods"
 
     ''' <summary>
+    ''' A parentId of -1 means there is no process, so no events link is shown.
+    ''' </summary>
+    Public Sub New(ByVal parentId As Integer, ByVal record As DataNode, ByVal context As SessionContext, ByVal screen As ScreenBase)
+        MyBase.New("Events", "events", record, False, context, screen)
+        If parentId <> -1 Then intParentID = parentId
+    End Sub
+
+    ''' <summary>
     ''' This field posts no value, so there is nothing to load.
     ''' </summary>
     Public Overrides Sub LoadPostedValue(ByVal objPage As System.Web.HttpRequest)

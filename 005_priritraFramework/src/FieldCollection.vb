@@ -28,7 +28,7 @@ Friend Class FieldCollection
             End If
         End If
         aElement.RegisterClientScripts(Owner)
-        aElement.ParentDefinition(Owner)
+        aElement.RegisterStartupScripts(Owner)
         ' The column name keys both the ordered Collection and the Hashtable, so the two must stay
         ' in step.
         Items.Add(aElement, aElement.ColumnName)

@@ -10,11 +10,13 @@ Friend NotInheritable Class FunctionKeyCollection
     Public Enum FunctionKeyKind
         User
         Group
+        Standard = User
     End Enum
 
     Public Enum FunctionKeyScope
         UserTypes
         GroupTypes
+        All = UserTypes
     End Enum
 
     Public Enum KeyMode
@@ -48,7 +50,7 @@ Friend NotInheritable Class FunctionKeyCollection
 
     ''' <summary>
     ''' Keys with lock_type "D" on strLockNS/strLockRef. For UserTypes, key_ref must be the user's
-    ''' user_id. For GroupTypes, the group comes from getAclGroupType and key_ref is not filtered.
+    ''' user_id. For GroupTypes, the group comes from GetValidLists and key_ref is not filtered.
     ''' </summary>
     Public Sub New(ByVal objPB As DbConnectionSettings, ByVal strMainTableName As String, ByVal objUser As UserRecord2, ByVal strLockNS As String, ByVal strLockRef As String, ByVal intAclType As FunctionKeyScope)
         MyBase.New(objPB, strMainTableName, "sec_key")
@@ -62,7 +64,7 @@ Friend NotInheritable Class FunctionKeyCollection
                 _queryBuilder.AddCondition("key_ref", CompareOperator.Equals, New TextProperty("dummyKeyXmlns", strKeyRef))
             Case FunctionKeyScope.GroupTypes
                 strKeyNS = DataNode.QualifyWithHash("sec_group", "sec_group_id")
-                _queryBuilder.addFilterEqual("sec_group_id", objUser.getAclGroupType(strLockNS, strLockRef))
+                _queryBuilder.AppendInClause("sec_group_id", objUser.GetValidLists(strLockNS, strLockRef))
 
         End Select
         _queryBuilder.AddCondition("key_ns", CompareOperator.Equals, New TextProperty("dummyKeyXmlns", strKeyNS))

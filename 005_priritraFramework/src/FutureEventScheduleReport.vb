@@ -24,7 +24,7 @@ Friend NotInheritable Class FutureEventScheduleReport
 	End Sub
 
 	'create the xml for the report
-	Protected Overrides Function GetReportDefinition() As System.Xml.XmlDocument
+	Protected Overrides Function GetC1Doc() As System.Xml.XmlDocument
 		' Builds a C1Report definition as one string. Every fragment must stay well-formed XML, or
 		' LoadXml at the end fails.
 		Dim strXml As String

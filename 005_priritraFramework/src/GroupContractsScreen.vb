@@ -13,13 +13,13 @@ Friend NotInheritable Class GroupContractsScreen
 
     End Sub
 
-    Public Overrides Sub RenderList(ByVal aContainer As System.Web.UI.WebControls.WebControl)
+    Public Overrides Sub BuildControl(ByVal aContainer As System.Web.UI.WebControls.WebControl)
         ' Shares the "MyContracts" list name with the personal contracts screen.
         Dim lContracts As New ContractSearch(CInt(Permissions.Options.GetRawValue("user_id")), Permissions.GetCurrentConnection(), EntityList.QualifyListName("MyContracts"))
         lContracts.FilterStatusType("O")
         ' The business unit filter applies only when the policy uses business units. It uses the
         ' user's view filter for cm_contract.
-        If Permissions.Policy.HasBusinessUnits() Then lContracts.FilterBusinessUnit(Permissions.Options.GetUserFilter(DataNode.QualifyName("cm_contract") & "/locks/View", ""))
+        If Permissions.Policy.IsEnterpriseEdition() Then lContracts.FilterBusinessUnit(Permissions.Options.GetValidLists(DataNode.QualifyName("cm_contract") & "/locks/View", ""))
         Dim lSetting As New Int32Converter(Permissions)
         ' The cap comes from the same Int32Converter setting that the OPTIONS action edits. Keep
         ' the two types identical.
@@ -74,7 +74,7 @@ Friend NotInheritable Class GroupContractsScreen
 
             Case "OPTIONS"
                 Dim lFilterList As New List(Of ConfigurableSetting)
-                ' Must be the same setting type that RenderList reads, or saved options will not
+                ' Must be the same setting type that BuildControl reads, or saved options will not
                 ' change the cap.
                 lFilterList.Add(New Int32Converter(Permissions))
 

@@ -11,6 +11,9 @@ Friend NotInheritable Class GroupMaintenanceScreen
     Friend Enum GroupType
         SG = 0
         BusUnit = 1
+        Security = SG
+        SecurityGroup = SG
+        BusinessUnit = BusUnit
     End Enum
 
     '//- for now manage sec_functions via setting appropriate FunctionLocks 
@@ -34,7 +37,7 @@ Friend NotInheritable Class GroupMaintenanceScreen
         Return strName
     End Function
 
-    Public Overrides Sub BuildDataControls()
+    Public Overrides Sub InitializeScreen()
         Dim qfdDescr As String
         ' Business units get a name (30 characters) and a reminder sender address (50 characters).
         ' Security groups get only a name.
@@ -47,7 +50,7 @@ Friend NotInheritable Class GroupMaintenanceScreen
         End If
 
 
-        If Session.Policy.IsBusinessUnitEnabled() Then
+        If Session.Policy.IsEnterpriseEdition() Then
             '//- populate the business unit combobox
             Dim cd As BusUnitList = Nothing
             Dim cid As String = ""
@@ -60,7 +63,7 @@ Friend NotInheritable Class GroupMaintenanceScreen
                 cid = Definition.GetNamespacedName() + "/locks/Edit"
             End If
 
-            cd = New BusUnitList(Session.GetCurrentConnection(), EntityList.QualifyListName("BusUnitList"), Session.Options.GetLocks(cid, ""), SecurityGroup.GroupScope.ViewFilter)
+            cd = New BusUnitList(Session.GetCurrentConnection(), EntityList.QualifyListName("BusUnitList"), Session.Options.GetValidLists(cid, ""), SecurityGroup.GroupScope.ViewFilter)
             ' The default group is left out of the business unit choices.
             cd.ExcludeDefaultGroup()
             cd.Load()
@@ -99,7 +102,7 @@ Friend NotInheritable Class GroupMaintenanceScreen
         End If
 
         ' Function-key changes go through the same persister as the group itself.
-        dae.SaveAll(Record.FindItem(EntityList.QualifyListName("GroupFunctionKeys"), False).GetDiscreteUpdate(), bCreate)
+        dae.SaveAll(Record.FindItem(EntityList.QualifyListName("GroupFunctionKeys"), False).GetValue(), bCreate)
 
         'massive hack to fix a scoping problem.
         'the groups function are stored in the presence of an entry in the link table, but not the link table bit with the value of 1
@@ -132,14 +135,14 @@ Friend NotInheritable Class GroupMaintenanceScreen
     End Sub
 
     ''' <summary>
-    ''' Saving and cancelling both return to the previous screen.
+    ''' Saving and deleting both return to the previous screen.
     ''' </summary>
     Protected Overrides Sub OnSaveCompleted()
-        Session.Options.PopScreen()
+        NavigateBack()
     End Sub
 
-    Protected Overrides Sub OnSaveCancelled()
-        Session.Options.PopScreen()
+    Protected Overrides Sub OnDeleteCompleted()
+        NavigateBack()
     End Sub
 
     Protected Overrides Function HasUserLicenceLimit() As Boolean

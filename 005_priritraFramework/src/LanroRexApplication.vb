@@ -65,7 +65,7 @@ Friend NotInheritable Class LanroRexApplication
 	Public Function IsFullTextSearchEnabled() As Boolean
 		' Needs the SQL Server provider and the FullTextSearch app setting exactly "Y". A missing
 		' setting counts as off.
-		Return Me.Owner.Provider = DbConnectionSettings.ProviderKind.SqlServer And ConfigurationManager.AppSettings("FullTextSearch") = "Y"
+		Return Me.Owner.Provider = DbConnectionSettings.ProviderKind.SqlServer And System.Configuration.ConfigurationManager.AppSettings("FullTextSearch") = "Y"
 	End Function
 
 End Class

@@ -37,7 +37,7 @@ Friend NotInheritable Class FieldTypeChangeValidator
 
             Dim contractTexts As New ContractText2(Me.oldContractText.Owner, EntityList.QualifyListName("existingText"))
             contractTexts.FilterByTextType(CInt(Me.newContractText.GetRawValue("text_type_id")))
-            contractTexts.SortColumn = DataNode.QualifyWithHash("cm_contract_text", "contract_id")
+            contractTexts.m_headerTextTypeIdCol = DataNode.QualifyWithHash("cm_contract_text", "contract_id")
             contractTexts.Load()
             For Each contractText As ContractText In contractTexts
                 Dim value As String
@@ -87,11 +87,11 @@ Friend NotInheritable Class FieldTypeChangeValidator
 
             Dim contractTexts As New ContractText2(Me.oldContractText.Owner, EntityList.QualifyListName("existingText"))
             contractTexts.FilterByTextType(CInt(Me.newContractText.GetRawValue("text_type_id")))
-            contractTexts.SortColumn = DataNode.QualifyWithHash("cm_contract_text", "contract_id")
+            contractTexts.m_headerTextTypeIdCol = DataNode.QualifyWithHash("cm_contract_text", "contract_id")
             contractTexts.Load()
             For Each contractText As ContractText In contractTexts
                 Dim value As String = contractText.GetRecord().GetSourceTag()
-                Dim valueIntl As String = NumericField.NormalizeValue(value)
+                Dim valueIntl As String = NumericField.StripNonNumeric(value)
                 ' The emptiness test is on the raw value, so an empty entry is skipped rather than
                 ' reported as non-numeric.
                 If Not String.IsNullOrEmpty(value) Then
@@ -166,7 +166,7 @@ Friend NotInheritable Class FieldTypeChangeValidator
             If maxLength > 0 Then
                 Dim contractTexts As New ContractText2(Me.oldContractText.Owner, EntityList.QualifyListName("existingText"))
                 contractTexts.FilterByTextType(CInt(Me.newContractText.GetRawValue("text_type_id")))
-                contractTexts.SortColumn = DataNode.QualifyWithHash("cm_contract_text", "contract_id")
+                contractTexts.m_headerTextTypeIdCol = DataNode.QualifyWithHash("cm_contract_text", "contract_id")
                 contractTexts.Load()
                 For Each contractText As ContractText In contractTexts
                     Dim value As String = contractText.GetRecord().GetSourceTag()
@@ -230,7 +230,7 @@ Friend NotInheritable Class SecurityPagePanel
     Sub New(ByVal sSortExpression As String, ByVal sSortDirection As String, ByVal dataset As DataNode, ByVal parentReg As SessionContext, ByVal menu As EditScreen, ByVal s As LockCollection, ByVal objecttype As String)
         MyBase.New(sSortExpression, sSortDirection, dataset, parentReg, menu)
         ' Lock groups are loaded once, at construction, from the session's current connection.
-        ' InitializeControls uses them to group the permission list.
+        ' InitializeScreen uses them to group the permission list.
         Me._lockGroups = New SecLockGroupList(Me.Session.GetCurrentConnection(), EntityList.QualifyListName("LockGroups"))
         Me._lockGroups.Load()
         Me._pageContext = s
@@ -267,7 +267,7 @@ Friend NotInheritable Class SecurityPagePanel
         End If
     End Sub
 
-    Public Overrides Sub InitializeControls()
+    Public Overrides Sub InitializeScreen()
         Dim Title As String = ""
         Dim Functionkey As String = EntityList.QualifyListName("UserFunctionKeys")
         Dim read_only As Boolean = True
@@ -338,10 +338,10 @@ Friend NotInheritable Class ContractStartDateColumn
     End Function
 
 
-    Public Overrides Function GetFormattedValue() As String
+    Public Overrides Function GetValueText() As String
         ' This assumes GetValue converts to a date, which holds when CreateField produced a
         ' DateTimeValue.
-        Return DateTimeValue.FormatDate(CDate(Me.GetValue()))
+        Return DateTimeValue.FormatShortDate(CDate(Me.GetValue()))
     End Function
 
 End Class
@@ -433,14 +433,14 @@ Friend MustInherit Class ScreenFunctionPanel
     Inherits ScreenBase
 
     Protected _title As String
-    Protected _record As DataNode
+    Protected Record As DataNode
 
     Protected MustOverride Sub AddMainContent(ByVal container As WebControl)
 
     Public Sub New(ByVal title As String, ByVal record As DataNode, ByVal parent As ScreenBase, ByVal context As SessionContext)
         MyBase.New(parent, context)
         Me._title = title
-        Me._record = record
+        Me.Record = record
     End Sub
 
     Protected Overrides Sub AddScreenContent(ByVal container As WebControl)
@@ -499,7 +499,7 @@ Friend MustInherit Class ScreenFunctionPanel
 
     Public Overrides Function GetScreenTitle() As String
         ' A title "Contact", path "12" and source tag "Main" give "Contact 12-Main".
-        Return Me._title & " " & Me._record.GetPath() & "-" & Me._record.GetSourceTag()
+        Return Me._title & " " & Me.Record.GetPath() & "-" & Me.Record.GetSourceTag()
     End Function
 
     Protected Overrides Function ShowStandardButtons() As Boolean

@@ -153,25 +153,25 @@ Public Class LicenceService
     ''' </summary>
     Public Shared Function ValidateDefaultProfile() As Boolean
         Dim controller As New LanroRexApplication("default")
-        Return ActivationChecker.axw(controller)
+        Return ActivationChecker.IsActivated(controller)
     End Function
 
     Public Shared Function TryGetDefaultProfileMessage(ByRef msg As String) As Boolean
         Dim controller As New LanroRexApplication("default")
 
-        Return ActivationChecker.axr(controller, msg)
+        Return ActivationChecker.ActivateOnline(controller, msg)
     End Function
 
     Public Shared Function GetDefaultProfileValue(ByRef Message As String) As String
         Dim controller As New LanroRexApplication("default")
 
-        Return ActivationChecker.axt(controller, Message)
+        Return ActivationChecker.GetRequestKey(controller, Message)
     End Function
 
     Public Shared Function SetDefaultProfileValue(ByRef Message As String, ByVal requireProduct As String) As Boolean
         Dim controller As New LanroRexApplication("default")
 
-        Return ActivationChecker.axs(controller, Message, requireProduct)
+        Return ActivationChecker.ApplyActivationKey(controller, Message, requireProduct)
     End Function
 
     ''' <summary>
@@ -180,7 +180,7 @@ Public Class LicenceService
     ''' </summary>
     Public Shared Sub ReadConfigSettings(ByRef smtpServer As String, ByRef emailFromAddress As String, ByRef loginRequired As String, ByRef loginUserId As String, ByRef loginPassword As String, ByRef loginDomain As String)
         Dim controller As New LanroRexApplication("default")
-        Dim preferences As New WorkflowPreferences(controller.cmp)
+        Dim preferences As New WorkflowPreferences(controller.Owner)
         smtpServer = preferences.GetSmtpServer
         emailFromAddress = preferences.GetEmailFromAddress
         If preferences.IsSmtpLoginRequired Then
@@ -202,17 +202,17 @@ Public Class LicenceService
     ''' </summary>
     Public Shared Sub ReadSmtpSettings(ByRef smtp_server As String, ByRef email_from_addr As String, ByRef smtp_login_required As String, ByRef smtp_login_userid As String, ByRef smtp_login_password As String, ByRef smtp_login_domain As String, ByRef result As String)
         Dim controller As New LanroRexApplication("default")
-        Dim support As New WorkflowPreferences(controller.cmp)
+        Dim support As New WorkflowPreferences(controller.Owner)
         support.SetValue("smtp_server", smtp_server)
         support.SetValue("email_from_addr", email_from_addr)
         support.SetValue("smtp_login_required", smtp_login_required)
         support.SetValue("smtp_login_userid", smtp_login_userid)
         support.SetValue("smtp_login_password", smtp_login_password)
         support.SetValue("smtp_login_domain", smtp_login_domain)
-        Dim batchConfig As New DataPersister(controller.cmp, False, teSystemDataObjectBase.locationRestrictions.GlobalOnlyOrSpecificLocation)
+        Dim batchConfig As New DataPersister(controller.Owner, False, teSystemDataObjectBase.locationRestrictions.GlobalOnlyOrSpecificLocation)
         batchConfig.AddEntry(support)
         'Also save the expected no reply email against the first user, if present
-        Dim users As New SecUserList(controller.cmp, EntityList.QualifyListName("DefaultUserList"))
+        Dim users As New SecUserList(controller.Owner, EntityList.QualifyListName("DefaultUserList"))
         ' The guest user is filtered out before counting, so a guest does not stop the
         ' single-user case.
         users.FilterGuestUser()
@@ -261,9 +261,9 @@ Public Class LicenceService
     ''' </summary>
     Public Shared Sub ReadAckUrl(ByVal ack_url As String, ByVal result As String)
         Dim controller As New LanroRexApplication("default")
-        Dim support As New WorkflowPreferences(controller.cmp)
+        Dim support As New WorkflowPreferences(controller.Owner)
         support.SetValue("ack_url", ack_url)
-        Dim batchConfig As New DataPersister(controller.cmp, False, teSystemDataObjectBase.locationRestrictions.GlobalOnlyOrSpecificLocation)
+        Dim batchConfig As New DataPersister(controller.Owner, False, teSystemDataObjectBase.locationRestrictions.GlobalOnlyOrSpecificLocation)
         batchConfig.AddEntry(support)
         Dim returnFields As New List(Of String)
         returnFields.Add(support.GetQualifiedName("ack_url"))
@@ -287,7 +287,7 @@ Public Class LicenceService
 
     Public Shared Function GetDefaultDatabaseName() As String
         Dim controller As New LanroRexApplication("default")
-        Dim batchConfig As New WorkflowPreferences(controller.cmp)
+        Dim batchConfig As New WorkflowPreferences(controller.Owner)
 
         Return batchConfig.GetAckUrl()
 
@@ -357,4 +357,13 @@ Public Class LicenceService
         Return s.version()
     End Function
 
+End Class
+
+''' <summary>
+''' The audit user of the saves LicenceService makes at setup time, when no user is logged on.
+''' </summary>
+Friend Class teSystemDataObjectBase
+    Friend Enum locationRestrictions
+        GlobalOnlyOrSpecificLocation = 0
+    End Enum
 End Class

@@ -2,8 +2,8 @@ Imports System.Web.UI
 Imports System.Web.UI.WebControls
 
 ''' <summary>
-''' Base for list fields that render a record list as a table. The subclass must assign Columns,
-''' _groupCache and _groupList before any rendering, because they are used here but never created.
+''' Base for list fields that render a record list as a table. Columns, _groupCache and _groupList
+''' are created by the constructor.
 ''' </summary>
 Friend MustInherit Class ListViewBase
     Inherits EditField
@@ -31,6 +31,18 @@ Friend MustInherit Class ListViewBase
     Protected MustOverride Function GetFirstContent() As DataNode
     Protected MustOverride Sub OnRefresh()
     Protected MustOverride Function BuildGroup(ByVal t As DataNode, ByVal filter As String) As Microsoft.VisualBasic.Collection
+
+    ''' <summary>
+    ''' The list is the value stored under listName on record; showDetails lays each item out in
+    ''' its own cells.
+    ''' </summary>
+    Protected Sub New(ByVal label As String, ByVal listName As String, ByVal record As DataNode, ByVal isEditable As Boolean, ByVal showDetails As Boolean, ByVal context As SessionContext, ByVal scripts As ScreenBase)
+        MyBase.New(label, listName, record, isEditable, context, scripts)
+        _showDetails = showDetails
+        Columns = New Microsoft.VisualBasic.Collection
+        _groupCache = New Hashtable
+        _groupList = New ArrayList
+    End Sub
 
     ''' <summary>
     ''' Builds the display table. Rows are built with IsNew True, so column titles and cells follow
@@ -232,11 +244,11 @@ Friend MustInherit Class ListViewBase
                     Case ColumnKind.UnEnabledOnNew
                         enabled = True
                     Case ColumnKind.NoType
-                        enabled = Me.Context.bqx.akz(dr.GetRecord())
+                        enabled = Me.Context.Options.CheckDelete(dr.GetRecord())
                     Case ColumnKind.ComboBox
-                        enabled = Me.Context.bqx.ala(dr.GetRecord())
+                        enabled = Me.Context.Options.CheckUpdate(dr.GetRecord())
                     Case ColumnKind.CheckBox
-                        enabled = Me.Context.bqx.alb(dr.GetRecord())
+                        enabled = Me.Context.Options.CheckSelect(dr.GetRecord())
                 End Select
                 ' And binds tighter than Or. New rows use _showInEdit, and stored rows use
                 ' _showInDetail.
@@ -448,5 +460,7 @@ Friend MustInherit Class ListViewBase
         CheckBox
         ComboBox
         UnEnabledOnNew
+        ViewRecord = CheckBox
+        EditRecord = ComboBox
     End Enum
 End Class

@@ -14,7 +14,7 @@ Friend NotInheritable Class MasterContractEditScreen
 		ShowToolbar = False
 	End Sub
 
-	Public Overrides Sub __nf229519eddc4974fc07d7b8e()
+	Public Overrides Sub InitializeScreen()
 		' When the sub requirement is "N", no master contract field is added to the screen.
 		If GetSubRequirement() = "N" Then
 			Exit Sub
@@ -75,7 +75,7 @@ Friend NotInheritable Class MasterContractEditScreen
 		End If
 	End Sub
 
-	Public Overrides Sub __neabb67132803a8cb30e4ab95()
+	Public Overrides Sub OnReturned()
 	End Sub
 
 End Class

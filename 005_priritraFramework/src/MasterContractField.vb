@@ -25,7 +25,7 @@ Friend NotInheritable Class MasterContractField
         _contract = contract
         _dataSource = context
         _fieldFactory = screen
-        set_Enabled(False)
+        Enabled = False
     End Sub
 
     ''' <summary>
@@ -120,14 +120,14 @@ Friend NotInheritable Class MasterContractField
     End Function
 
 
-    Public Overrides Sub __nf9a13575be951dd49dbce()
+    Public Overrides Sub PostCommit()
 
         ' The chosen master_contract_id may be null, and it is passed on as is.
         Contract2.SetMasterContract(_contract, _contract.GetNullableIntByName("master_contract_id"))
 
     End Sub
 
-    Public Overrides Function __n64b5704a602fa1eece3f7269() As ItemCollection
+    Public Overrides Function GetMessages() As ItemCollection
         Dim persister As New DataPersister(_dataSource.GetCurrentConnection, False)
         persister.AddEntry(_contract)
         ' master_contract_id is excluded from this save and is left to SetMasterContract.

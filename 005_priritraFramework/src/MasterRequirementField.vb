@@ -7,7 +7,7 @@ Friend NotInheritable Class MasterRequirementField
 	End Sub
 
 
-	Protected Overrides Function __ned049ccacd016e122614bdd2(ByVal node As DataNode) As String
+	Protected Overrides Function GetCacheKey(ByVal node As DataNode) As String
 		Return FieldName
 	End Function
 

@@ -54,14 +54,14 @@ Partial Friend NotInheritable Class MenuButton
         ' <nobr> keeps a multi-word title on one line in the menu.
         Me.Text = "<nobr>" & MenuSource.GetRecord().GetRawValue("menu_item_title").ToString & "</nobr>"
         Me.ToolTip = MenuSource.GetRecord().GetRawValue("menu_item_descr").ToString
-        Me.CommandArgument = MenuSource.GetRecord().primaryKeyValue()
+        Me.CommandArgument = MenuSource.GetRecord().GetActionRef()
 
         ' The menu item type goes into CommandName so the command handler can tell kinds of menu
         ' entry apart.
-        Me.CommandName = MenuSource.GetRecord().menuItemType().ToString()
+        Me.CommandName = MenuSource.GetRecord().GetActionType().ToString()
 
-        ' A standard action uses its menu key as the command argument, replacing the primary key
-        ' set above. Basic-edit and return buttons keep the primary key.
+        ' A standard action uses its menu key as the command argument, replacing the action ref
+        ' set above. Basic-edit and return buttons keep the action ref.
         If (MenuSource.IsStandardAction()) Then
             ' Top-level and sub-menu buttons get the "mainmenu" prefix, so their ids do not clash
             ' with plain buttons for the same item. Other action kinds keep the control's default
@@ -69,9 +69,9 @@ Partial Friend NotInheritable Class MenuButton
             Me.ID = idPrefix & "menu_" & MenuSource.GetMenuKey()
             CommandArgument = MenuSource.GetMenuKey()
         ElseIf MenuSource.GetActionType() = MenuItemKind.basicEdit Then
-            Me.ID = idPrefix & "edit_" & MenuSource.GetRecord().primaryKeyValue()
+            Me.ID = idPrefix & "edit_" & MenuSource.GetRecord().GetActionRef()
         ElseIf MenuSource.GetActionType() = MenuItemKind.returnToPrevious Then
-            Me.ID = idPrefix & "return_" & MenuSource.GetRecord().primaryKeyValue()
+            Me.ID = idPrefix & "return_" & MenuSource.GetRecord().GetActionRef()
         End If
 
     End Sub
@@ -299,16 +299,16 @@ Friend NotInheritable Class ContractTextFieldList
         Return False
     End Function
 
-    Public Overrides Function canPrevious() As Boolean
+    Public Overrides Function IsComplete() As Boolean
         Dim i As Integer = CurrentIndex()
 
-        ' Going back is allowed only on the last field.
+        ' Finish is offered only on the last field.
         Return i = _lastIndex
     End Function
 
 
     ' returns a list of all data in the form
-    Public Overrides Function getListOfData() As ItemCollection
+    Public Overrides Function GetMessages() As ItemCollection
         Dim result As ItemCollection
 
         ' Only the field at the current index is persisted. The three value columns are passed as

@@ -15,6 +15,7 @@ Friend NotInheritable Class MenuItem2
         ''' </summary>
         Hidden = 2
         Shown = 1
+        padding = 3
     End Enum
 
     ' Current state

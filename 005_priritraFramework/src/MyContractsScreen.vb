@@ -13,7 +13,7 @@ Friend NotInheritable Class MyContractsScreen
 
     End Sub
 
-    Public Overrides Sub RenderList(ByVal aContainer As System.Web.UI.WebControls.WebControl)
+    Public Overrides Sub BuildControl(ByVal aContainer As System.Web.UI.WebControls.WebControl)
         Dim lContracts As New ContractSearch(CInt(Permissions.Options.GetRawValue("user_id")), Permissions.GetCurrentConnection(), EntityList.QualifyListName("MyContracts"))
         lContracts.FilterStatusType("O")
         lContracts.FilterContractRole(CInt(Permissions.Options.GetRawValue("user_id")))
@@ -74,7 +74,7 @@ Friend NotInheritable Class MyContractsScreen
                 Dim lFilterList As New List(Of ConfigurableSetting)
 
 
-                ' Must be the same setting type that RenderList reads, or saved options will not
+                ' Must be the same setting type that BuildControl reads, or saved options will not
                 ' change the cap.
                 lFilterList.Add(New IntegerConverter(Permissions))
 

@@ -52,10 +52,10 @@ Partial Friend NotInheritable Class UserLicenceScreen
 			LicencedUserList.RemoveByKey(userAccess.GetKeyValue())
 		Next
 
-		' When cwk("UALS") is false, HasLicenceLimit stays False and LicenceLimit keeps its
+		' When HasFeature("UALS") is false, HasLicenceLimit stays False and LicenceLimit keeps its
 		' default of 1.
-		If Session.Policy.cwk("UALS") Then
-			Dim licenceSetting As String = Session.Policy.cwl("UALS")
+		If Session.Policy.HasFeature("UALS") Then
+			Dim licenceSetting As String = Session.Policy.GetFeatureValue("UALS")
 			' IsNumeric accepts decimals, and CInt rounds them, so "2.5" gives 2. A number outside
 			' the Integer range makes CInt throw OverflowException.
 			If IsNumeric(licenceSetting) Then
@@ -88,9 +88,9 @@ Partial Friend NotInheritable Class UserLicenceScreen
 			LoadLicenceData()
 		End If
 
-		' When cvs() is false, only the Enterprise message is shown, with no buttons and no user
+		' When IsNotEnterpriseEdition() is false, only the Enterprise message is shown, with no buttons and no user
 		' picker.
-		If Session.Policy.cvs() Then
+		If Session.Policy.IsNotEnterpriseEdition() Then
 			row = New TableRow()
 			layout.Rows.Add(row)
 			cell = New TableCell()
@@ -267,7 +267,7 @@ Partial Friend NotInheritable Class UserLicenceScreen
 		For Each message In SaveResults
 			If message.Context = MessageKind.Success Then
 				Mode = LicenceScreenMode.View
-				Session.Policy.cws(Session.Options)
+				Session.Policy.RemoveUserAccess(Session.Options)
 				UserLicenceList = Nothing
 				Exit For
 			End If

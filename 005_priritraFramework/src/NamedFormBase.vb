@@ -48,7 +48,7 @@ Friend MustInherit Class NamedFormBase
         Me.Definition = einstRow
         Me.Record = New ObjectDefinition(Definition)
         Me.ResetSections()
-        Me.__nf229519eddc4974fc07d7b8e()
+        Me.InitializeScreen()
     End Sub
 
     Public Sub ResetState()

@@ -8,7 +8,7 @@ Friend NotInheritable Class OtherPartyNameMap
         MyBase.New("http://www.priritra.com/ns/data/dummy#CEOtherPartyName", False)
     End Sub
 
-    Protected Overrides Function __ned049ccacd016e122614bdd2(ByVal rowGroup As DataNode) As String
+    Protected Overrides Function GetCacheKey(ByVal rowGroup As DataNode) As String
 
         Return ""
 

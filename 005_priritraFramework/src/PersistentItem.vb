@@ -1,4 +1,34 @@
 ''' <summary>
+''' A step of the contract wizard, as WizardControl drives it. PersistentItem is the step class;
+''' it answers these members with its own (see there).
+''' </summary>
+Friend MustInherit Class WizardStep
+    Public MustOverride Function GetTitle() As String
+    Public MustOverride Function GetMessages() As ItemCollection
+    Public MustOverride Function IsEnabled() As Boolean
+    Public MustOverride Function GetStepId() As System.Guid
+    Public MustOverride Function GetEditFields() As System.Collections.IEnumerable
+    Public MustOverride Function IsFinishButtonEnabledOnThisPage() As Boolean
+    Public MustOverride Sub SetStepNumber(ByVal stepNumber As Integer)
+    Public MustOverride Function HandleEvent(ByVal objRequest As System.Web.HttpRequest, _
+                                             ByVal objResponse As System.Web.HttpResponse, _
+                                             ByVal strAction As String, _
+                                             ByVal strKey As String, _
+                                             ByVal strValue As String) As Boolean
+    Public MustOverride Function ValidateStep() As Boolean
+
+    ''' <summary>
+    ''' Run after an auto-postback of the step's fields, and after the step validated on Continue or
+    ''' Finish. Both do nothing unless they are overridden.
+    ''' </summary>
+    Public Overridable Sub HandleAutoPostBack()
+    End Sub
+
+    Public Overridable Sub PostCommit()
+    End Sub
+End Class
+
+''' <summary>
 ''' A wizard step with an identity and an enabled state.
 ''' </summary>
 Friend MustInherit Class PersistentItem
@@ -8,8 +38,6 @@ Friend MustInherit Class PersistentItem
     Private _enabled As Boolean
 
     Public MustOverride Function LoadItems() As System.Collections.IEnumerable
-    Public MustOverride Function GetTitle() As String
-    Public MustOverride Function GetMessages() As ItemCollection
 
     Public Sub New()
         ' Every construction gets a fresh Guid, so two instances of the same step have different
@@ -68,4 +96,37 @@ Friend MustInherit Class PersistentItem
             _enabled = value
         End Set
     End Property
+
+    ' The wizard's names for the members above.
+    Public Overrides Function IsEnabled() As Boolean
+        Return Enabled
+    End Function
+
+    Public Overrides Function GetStepId() As System.Guid
+        Return Identifier
+    End Function
+
+    Public Overrides Function GetEditFields() As System.Collections.IEnumerable
+        Return LoadItems()
+    End Function
+
+    Public Overrides Function IsFinishButtonEnabledOnThisPage() As Boolean
+        Return IsComplete()
+    End Function
+
+    Public Overrides Sub SetStepNumber(ByVal stepNumber As Integer)
+        Resize(stepNumber)
+    End Sub
+
+    Public Overrides Function HandleEvent(ByVal objRequest As System.Web.HttpRequest, _
+                                          ByVal objResponse As System.Web.HttpResponse, _
+                                          ByVal strAction As String, _
+                                          ByVal strKey As String, _
+                                          ByVal strValue As String) As Boolean
+        Return TryHandleRequest(objRequest, objResponse, strAction, strKey, strValue)
+    End Function
+
+    Public Overrides Function ValidateStep() As Boolean
+        Return IsVisible()
+    End Function
 End Class

@@ -44,7 +44,7 @@ Friend MustInherit Class PicklistBase
   Public MustOverride Function GetControlId() As String
   Public MustOverride Function GetEntityName() As String
   Public MustOverride Function AddExtraControls() As String
-  Public MustOverride Sub __n0d524de41ffde15d7ca21490(ByVal p_control As WebControl)
+  Public MustOverride Sub BuildControl(ByVal p_control As WebControl)
   Public MustOverride Function Compare(ByVal a As Object, ByVal b As Object) As Integer Implements IComparer.Compare
 
 #End Region
@@ -102,7 +102,7 @@ Friend MustInherit Class PicklistBase
 
       ' Returning True from ShowAllRows applies the session-option filter. Returning False shows
       ' every row. Or does not short-circuit, so alb is still called for every row.
-      If Not ShowAllRows() Or Permissions.Options.alb(l_bo.GetRecord()) Then
+      If Not ShowAllRows() Or Permissions.Options.CheckSelect(l_bo.GetRecord()) Then
 
         Dim bln_alert As Boolean = False
         ' A record without the alert value is never drawn as an alert row.
@@ -139,7 +139,7 @@ Friend MustInherit Class PicklistBase
 
           l_cell.Style.Add("text-align", l_column.GetAlignmentStyle())
           ' Text is written to the page unescaped, so record values are HTML-encoded first.
-          l_cell.Text = System.Web.HttpUtility.HtmlEncode(l_bo.GetRecord().__n8e5f4ddfe134449f9129148f(l_column.FieldName))
+          l_cell.Text = System.Web.HttpUtility.HtmlEncode(l_bo.GetRecord().GetEvaluatedString(l_column.FieldName))
 
           Dim l_is_date_rel As Boolean = False
           ' A column counts as a date either directly or through a cached field whose cached value
@@ -187,9 +187,9 @@ Friend MustInherit Class PicklistBase
 
 
   ''' <summary>
-  ''' Overridable method allows subclasses to specify if we need to define background color of a line
+  ''' Overridable method allows subclasses to specify whether the item is shown
   ''' </summary>
-  Public Overridable Function __nebe1f93e314d4136d8c750ec() As Boolean
+  Public Overridable Function IsVisible() As Boolean
     Return True
   End Function
 #End Region

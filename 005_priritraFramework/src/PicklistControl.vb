@@ -135,7 +135,7 @@ Friend MustInherit Class PicklistControl
         For Each fld In _records
             ' With _restrictToAccess off, every record is shown. Otherwise records the session
             ' cannot access are skipped and do not advance the stripe.
-            If Not Me._restrictToAccess Or Session.Options.CanAccess(fld.GetRecord()) Then
+            If Not Me._restrictToAccess Or Session.Options.CheckSelect(fld.GetRecord()) Then
                 row = New TableRow
                 row.CssClass = c_class
                 t.Rows.Add(row)
@@ -176,7 +176,7 @@ Friend MustInherit Class PicklistControl
                                     If Me._viewMode = ContainerKind.emEdit Then
                                         Dim t1 As New ActionLink("Edit", "Click to edit this record", fld.GetKeyValue())
 
-                                        If Not Session.Options.CanEdit(fld.GetRecord()) Then
+                                        If Not Session.Options.CheckUpdate(fld.GetRecord()) Then
                                             t1.Disable()
                                         End If
 
@@ -191,7 +191,7 @@ Friend MustInherit Class PicklistControl
                                 cell.Text = fld.GetRecord().GetDecodedString(col.Name)
 
                             Case FieldKind2.tctIdString
-                                cell.Text = fld.GetRecord().GetIdString(col.Name)
+                                cell.Text = fld.GetRecord().GetStringValue(col.Name)
                             Case FieldKind2.tctLink
                                 Dim link As String
                                 link = GetFieldLink(fld, col.Name)
@@ -253,7 +253,7 @@ Friend MustInherit Class PicklistControl
     Protected Function CanAddRecord() As Boolean
         ' Adding needs the flag, edit mode and group permission on "<basePath>/locks/Add". And
         ' evaluates every operand, so the permission check runs even when the first two are false.
-        Return Me._allowAdd And Me._viewMode = ContainerKind.emEdit And Session.Options.IsGroupAllowed(_basePath & "/locks/Add", "", 0)
+        Return Me._allowAdd And Me._viewMode = ContainerKind.emEdit And Session.Options.controlVisible(_basePath & "/locks/Add", "", 0)
     End Function
 
 

@@ -19,7 +19,7 @@ Friend NotInheritable Class PreferencesPage
     Private mobjSMTPLoginDomain As TextFieldControl
     Private mobjFieldCollection As FieldCollection
 
-    Public Overrides Sub setupEditTable()
+    Public Overrides Sub InitializeScreen()
         Dim objReminderSection As FieldCollection = AddSection("Reminder Emails", "Configure the reminder acknowledgement URL and reminder email-from address")
         Dim objSmtpSection As FieldCollection = AddSection("SMTP Server", "Configure the SMTP Server and authentication details, if required")
         Dim objSystemSection As FieldCollection = AddSection("System Email", "Specify the system administrator's email address and which emails they should receive")

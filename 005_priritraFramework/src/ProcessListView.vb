@@ -53,7 +53,7 @@ Friend NotInheritable Class ProcessListView
         fields.Add(cell)
     End Sub
 
-    Protected Overrides Function CreateNode() As DataNode
+    Protected Overrides Function GetFirstContent() As DataNode
         Return New ProcessEntity(Context.GetCurrentConnection())
     End Function
 

@@ -12,7 +12,7 @@ Friend NotInheritable Class ProcessRecord
     Public Sub New(ByVal pMeta As DbConnectionSettings, ByVal pNamespace As String, ByVal pProcessId As Integer)
         MyBase.New(pMeta, pNamespace, "wf_process", "process_id", LoadMode.Views)
         ' Restricts loading to the single process with this id.
-        _queryBuilder.AddCriterion("process_id", CompareOperator.Equals, New XmlFieldValue("dummy", pProcessId))
+        _queryBuilder.AddCondition("process_id", CompareOperator.Equals, New XmlFieldValue("dummy", pProcessId))
     End Sub
 
     Public Sub New(ByVal pMeta As DbConnectionSettings, ByVal pNamespace As String, ByVal pStartDate As Date, ByVal pEndDate As Date)
@@ -22,8 +22,8 @@ Friend NotInheritable Class ProcessRecord
 
         ' Both bounds are inclusive: start times equal to pStartDate or pEndDate are included. The
         ' criteria are joined with AND and the rows are ordered by process_id ascending.
-        _queryBuilder.AddCriterion("process_start_time", CompareOperator.GreaterThanOrEqualTo, ddg)
-        _queryBuilder.AddCriterion("process_start_time", CompareOperator.LessThanOrEqualTo, ddl)
+        _queryBuilder.AddCondition("process_start_time", CompareOperator.GreaterThanOrEqualTo, ddg)
+        _queryBuilder.AddCondition("process_start_time", CompareOperator.LessThanOrEqualTo, ddl)
 
         _queryBuilder.AddJoinAnd()
         _queryBuilder.AddOrderBy("process_id", LoadMode.Ascending)

@@ -139,7 +139,7 @@ Friend NotInheritable Class PropertyCollection
 		' FieldName comes from the namespace URI written by ToXmlNode/AppendXmlTo, not from the
 		' element name.
 		FieldName = xnData.NamespaceURI
-		__n8bb8e447a5ac0eeab1c07b5b(New Collection)
+		SetValue(New Collection)
 
 		For Each objChildNode In xnData.ChildNodes
 			' Every child must be an element with a DMPropertyType attribute; a type name not

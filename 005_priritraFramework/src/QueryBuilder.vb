@@ -517,6 +517,12 @@ Friend Class QueryBuilder
         End If
     End Sub
 
+    ''' <summary>
+    ''' Conditions outside a group are already joined with AND, so there is nothing to add.
+    ''' </summary>
+    Public Sub AddJoinAnd()
+    End Sub
+
     Public Sub AddOrderBy(ByVal FieldName As String, ByVal Order As LoadMode)
         If OrderByClause.Length = 0 Then
             OrderByClause.Append("ORDER BY")

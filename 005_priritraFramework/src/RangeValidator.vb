@@ -161,7 +161,7 @@ Friend NotInheritable Class RangeValidator
             ' The label is the record's source tag unless DisplayNameOverride is set.
             Return String.Format(c, Me.Context.GetSourceTag(), Me._minimumText, Me._maximumText)
         Else
-            Return String.Format(c, Me.Context.GetDisplayName(Me.DisplayNameOverride), Me._minimumText, Me._maximumText)
+            Return String.Format(c, Me.Context.ResolveName(Me.DisplayNameOverride), Me._minimumText, Me._maximumText)
         End If
     End Function
 End Class

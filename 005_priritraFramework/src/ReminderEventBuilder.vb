@@ -9,9 +9,9 @@ Friend NotInheritable Class ReminderEventBuilder
         MyBase.New(DataNode.QualifyVirtual("wf_sched_event", "reminder_info"), False)
     End Sub
 
-    ' Determine the order criteria
-    Protected Overrides Function GetOrderCriteria(ByVal a As DataNode) As String
-        ' Every node gets the same order criterion.
+    ' Determine the cache key
+    Protected Overrides Function GetCacheKey(ByVal a As DataNode) As String
+        ' Every node gets the same cache key.
         Return "X"
     End Function
 

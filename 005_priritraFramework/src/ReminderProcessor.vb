@@ -196,7 +196,7 @@ Friend NotInheritable Class ReminderProcessor
         newEvent = New WorkflowScheduleEvent(Me._dataContext)
 
         ' Must match the check below that picks the notice form.
-        If pSched.GetSourceEntity().IsExpired() Then
+        If pSched.GetSourceEntity().IsReady() Then
 
           newEvent.SetValue("event_type_id", 7)
 
@@ -218,7 +218,7 @@ Friend NotInheritable Class ReminderProcessor
 
         newEvent.State = RecordState.Modified
 
-        If pSched.GetSourceEntity().IsExpired() Then
+        If pSched.GetSourceEntity().IsReady() Then
 
           newEvent.SendReminder(FormItem.ExpirationNotice, _appInfo)
 
@@ -266,7 +266,7 @@ Friend NotInheritable Class ReminderProcessor
       ' get secondary role
       roleId = pSched.GetRawValue("secondary_role_ref").ToString()
 
-      eventType = pSched.GetSourceEntity().GetReminderEventType(roleId)
+      eventType = pSched.GetSourceEntity().FindItem(roleId)
 
       ' Any other type leaves event_type_id unset.
       Select Case eventType
@@ -341,7 +341,7 @@ Friend NotInheritable Class ReminderProcessor
 
     Dim list As ScheduleEventQuery
 
-    list = New ScheduleEventQuery(_dataContext, EntityList.QualifyListName("NextScheduleEvent"), pSchedId, ScheduleEventQuery.QueryMode.Default)
+    list = New ScheduleEventQuery(_dataContext, EntityList.QualifyListName("NextScheduleEvent"), pSchedId, ScheduleEventQuery.na.ScheduleId)
     list.Load()
     ' Returns the first event, or Nothing when the list is empty.
     For Each ev As WorkflowScheduleEvent2 In list

@@ -114,8 +114,8 @@ Friend MustInherit Class ReportPageBase
     Protected Overridable Function GetCompanyName() As String
         Dim clientsettingName As String = (New ClientNameSetting()).Name
         ' Returns an empty string when the client name setting is absent.
-        If Me._owner.Policy.Configuration.hasSetting(clientsettingName) Then
-            Return Me._owner.Policy.Configuration.getSetting(clientsettingName).Value
+        If Me._owner.Policy._configController.hasSetting(clientsettingName) Then
+            Return Me._owner.Policy._configController.getSetting(clientsettingName).Value
         Else
             Return ""
         End If

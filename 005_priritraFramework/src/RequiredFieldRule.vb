@@ -38,7 +38,7 @@ Friend NotInheritable Class RequiredFieldRule
         ' The default template has no {0}, so String.Format returns it unchanged until it is
         ' replaced by one with a placeholder.
         If Not FieldName Is Nothing Then
-            Return String.Format(Me.MessageTemplate, Me.Context.GetFieldLabel(FieldName))
+            Return String.Format(Me.MessageTemplate, Me.Context.ResolveName(FieldName))
         Else
             Return String.Format(Me.MessageTemplate, Me.Context.GetSourceTag())
         End If

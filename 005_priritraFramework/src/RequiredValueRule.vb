@@ -44,7 +44,7 @@ Friend NotInheritable Class RequiredValueRule
         If String.IsNullOrEmpty(_fieldName) Then
             Return m_strRequiredMessage
         Else
-            Return String.Format(m_strRequiredMessageWithFormat, Context.GetFieldCaption(_fieldName))
+            Return String.Format(m_strRequiredMessageWithFormat, Context.ResolveName(_fieldName))
         End If
     End Function
 

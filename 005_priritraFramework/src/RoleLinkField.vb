@@ -20,3 +20,9 @@ Friend NotInheritable Class RoleLinkField
     End Sub
 
 End Class
+
+''' <summary>
+''' Base of RoleLinkField, which is used nowhere; it adds nothing.
+''' </summary>
+Friend Class hf
+End Class

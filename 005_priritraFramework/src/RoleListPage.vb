@@ -15,7 +15,7 @@ Friend NotInheritable Class RoleListPage
     Protected Overrides Sub ProcessDetailAction(ByVal request As HttpRequest, ByVal action As String, ByVal key As String, ByVal value As String)
     End Sub
 
-    Public Overrides Sub __nf229519eddc4974fc07d7b8e()
+    Public Overrides Sub InitializeScreen()
         Dim label As String = ""
         Dim listName As String = EntityList.QualifyListName("AllRoleTypes")
         Dim roleDefinition As ObjectDefinition = Record

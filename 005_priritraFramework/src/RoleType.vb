@@ -92,7 +92,7 @@ Friend Class RoleType
         qry.AddRoleTypeCondition(roleTypeId)
         qry.Load()
         If qry.Count = 1 Then
-            GetRoleType = qry.GetByKey(roleTypeId.ToString).read
+            GetRoleType = qry.GetByKey(roleTypeId.ToString).GetRecord()
         End If
     End Function
 End Class

@@ -7,7 +7,7 @@ Friend NotInheritable Class RoleTypeList : Inherits CachedFieldBase
     ''' <summary>
     ''' One cache entry per contract. contract_id 7 gives "ContractRoleTypes7".
     ''' </summary>
-    Protected Overrides Function CreateCachedListId(ByVal contractTypeIdEntity As DataNode) As String
+    Protected Overrides Function GetCacheKey(ByVal contractTypeIdEntity As DataNode) As String
         Return "ContractRoleTypes" & contractTypeIdEntity.GetText("contract_id")
     End Function
 
@@ -18,7 +18,7 @@ Friend NotInheritable Class RoleTypeList : Inherits CachedFieldBase
         roleTypeRecordSource.SetListKeyNamespace(DataNode.QualifyWithHash("cm_role_type", "role_type_id"))
         ' Restricts role types to the role_type_id values in the contract's ContractRoles list.
         ' This must be set before Load.
-        roleTypeRecordSource.GetItemKind().SetSearchCriteria("role_type_id", ContractRolesSource)
+        roleTypeRecordSource.GetItemKind().AppendInClause("role_type_id", ContractRolesSource)
         roleTypeRecordSource.Load()
 
         Dim list As EntityField = New XmlBackedProperty(FieldName, roleTypeRecordSource)

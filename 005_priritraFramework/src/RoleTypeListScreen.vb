@@ -9,7 +9,7 @@ Friend NotInheritable Class RoleTypeListScreen
         MyBase.AddColumn(FieldKind2.Link, "", "Role Type")
         MyBase.AddColumn(FieldKind2.Text, "role_ns", "Source")
         ' The Business Unit column appears only when Session.Policy.cvr() returns True.
-        If Session.Policy.cvr() Then
+        If Session.Policy.IsEnterpriseEdition() Then
             MyBase.AddColumn(FieldKind2.Text, "bus_unit_id", "Business Unit")
         End If
         MyBase.AddColumn(FieldKind2.Action, "", "")

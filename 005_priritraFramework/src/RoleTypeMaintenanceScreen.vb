@@ -23,7 +23,7 @@ Friend NotInheritable Class RoleTypeMaintenanceScreen
   Protected Overrides Sub ProcessDetailAction(ByVal pRequest As HttpRequest, ByVal pAction As String, ByVal pKey As String, ByVal pValue As String)
   End Sub
 
-  Public Overrides Sub __nf229519eddc4974fc07d7b8e()
+  Public Overrides Sub InitializeScreen()
     Dim appCode As String
 
     AddField(New TextFieldControl("Title", DataNode.QualifyWithHash("cm_role_type", "role_type_title"), Record, True, 50, Session, Me))
@@ -34,7 +34,7 @@ Friend NotInheritable Class RoleTypeMaintenanceScreen
     AddField(New SelectionField("Source", DataNode.QualifyWithHash("cm_role_type", "role_ns"), Record, True, New String() {DataNode.QualifyWithHash("sec_user", "user_id"), DataNode.QualifyWithHash("co_contact", "contact_id")}, New String() {"Internal User", "Counterparty Contact"}, Session, Me))
 
 
-    If Session.Policy.cvr() Then
+    If Session.Policy.IsEnterpriseEdition() Then
 
       ' appCode stays empty for any mode other than these three and is still passed to
       ' Session.Options.ako.
@@ -52,8 +52,8 @@ Friend NotInheritable Class RoleTypeMaintenanceScreen
 
       End Select
 
-      RestrictedUnits = New BusUnitList(Session.GetCurrentConnection(), EntityList.QualifyListName("RestrictedBusUnitList"), Session.Options.ako(appCode, ""), SecurityGroup.GroupScope.All)
-      RestrictedUnits.clw(Session.Options, True)
+      RestrictedUnits = New BusUnitList(Session.GetCurrentConnection(), EntityList.QualifyListName("RestrictedBusUnitList"), Session.Options.GetValidLists(appCode, ""), SecurityGroup.GroupScope.All)
+      RestrictedUnits.AddLimitingExpression(Session.Options, True)
       ' The default group is excluded before Load, so it never appears as a choice.
       RestrictedUnits.ExcludeDefaultGroup()
       RestrictedUnits.Load()

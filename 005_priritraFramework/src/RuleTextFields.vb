@@ -101,7 +101,7 @@ Friend NotInheritable Class TextFieldEditor
 	End Sub
 
 
-	Public Overrides Sub __nf229519eddc4974fc07d7b8e()
+	Public Overrides Sub InitializeScreen()
 		Dim lable As String = ""
 		Dim fieldName As String = EntityList.QualifyListName("ContractTextFields")
 		Dim field As MultiValueRadioList
@@ -182,6 +182,6 @@ Friend NotInheritable Class TextFieldEditor
 		Next
 	End Sub
 
-	Public Overrides Sub __neabb67132803a8cb30e4ab95()
+	Public Overrides Sub OnReturned()
 	End Sub
 End Class

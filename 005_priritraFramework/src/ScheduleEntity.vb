@@ -381,3 +381,20 @@ Friend Class ScheduleEntity
   End Function
 
 End Class
+
+''' <summary>
+''' Resolves the display text of a workflow schedule's repeat range (repeat_type with repeat_ref),
+''' as ScheduleEntity.DescribeRepeat words it.
+''' </summary>
+Friend NotInheritable Class RangeRule
+  Inherits CachedLookup
+
+  Public Sub New()
+    MyBase.New(DataNode.QualifyWithHash("wf_schedule", "repeat_ref"))
+  End Sub
+
+  Protected Overrides Function ResolveValue(ByVal pobjValue As Object, ByVal pobjNode As DataNode) As String
+    Return ScheduleEntity.DescribeRepeat(pobjNode.GetText("repeat_type"), pobjNode.GetText("repeat_ref"))
+  End Function
+
+End Class

@@ -41,7 +41,7 @@ Friend NotInheritable Class ScheduleEventGrid
     ''' <summary>
     ''' Each call gives a new WorkflowScheduleEvent on the context's current connection.
     ''' </summary>
-    Protected Overrides Function __n37c4e1db564196d02be8eccd() As DataNode
+    Protected Overrides Function GetFirstContent() As DataNode
         Return New WorkflowScheduleEvent(MyBase.Context.GetCurrentConnection())
     End Function
 

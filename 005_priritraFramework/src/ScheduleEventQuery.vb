@@ -20,12 +20,12 @@ Partial Friend NotInheritable Class ScheduleEventQuery
                 fieldName = "sched_id"
         End Select
 
-        _queryBuilder.bod(fieldName, CompareOperator.Equals, New XmlFieldValue("dummy", keyValue))
+        _queryBuilder.AddCondition(fieldName, CompareOperator.Equals, New XmlFieldValue("dummy", keyValue))
     End Sub
 
     Public Sub New(ByVal settings As DbConnectionSettings, ByVal listName As String, ByVal schedules As EntityList)
         MyBase.New(settings, listName, "wf_sched_event", "event_id", LoadMode.Filtered)
-        _queryBuilder.cji("sched_id", DataNode.QualifyWithHash("wf_schedule", "sched_id"), schedules)
+        _queryBuilder.AppendInClauseFor("sched_id", DataNode.QualifyWithHash("wf_schedule", "sched_id"), schedules)
     End Sub
 #End Region 'Constructors
 
@@ -35,16 +35,16 @@ Partial Friend NotInheritable Class ScheduleEventQuery
     ''' </summary>
     Public Sub FilterDueReminders(ByVal dueDate As DateTime)
         ' Active reminders only
-        _queryBuilder.bod("reminder_status", CompareOperator.Equals, New TextProperty("dummy", "A"))
+        _queryBuilder.AddCondition("reminder_status", CompareOperator.Equals, New TextProperty("dummy", "A"))
 
         ' Of either event type
-        _queryBuilder.bon()
-        _queryBuilder.bod("event_type_id", CompareOperator.Equals, New XmlFieldValue("dummy", 2))
-        _queryBuilder.bod("event_type_id", CompareOperator.Equals, New XmlFieldValue("dummy", 3))
-        _queryBuilder.boo()
+        _queryBuilder.BeginGroup()
+        _queryBuilder.AddCondition("event_type_id", CompareOperator.Equals, New XmlFieldValue("dummy", 2))
+        _queryBuilder.AddCondition("event_type_id", CompareOperator.Equals, New XmlFieldValue("dummy", 3))
+        _queryBuilder.EndGroup()
 
         ' That are due by the given date
-        _queryBuilder.bod("reminder_ack_due", CompareOperator.LessThanOrEqualTo, New DateTimeValue("dummy", dueDate))
+        _queryBuilder.AddCondition("reminder_ack_due", CompareOperator.LessThanOrEqualTo, New DateTimeValue("dummy", dueDate))
 
         ' Run the load
         Load()

@@ -26,7 +26,7 @@ Friend NotInheritable Class ScheduleSelectionForm
     End Sub
 
 
-    Public Overrides Sub __nf229519eddc4974fc07d7b8e()
+    Public Overrides Sub InitializeScreen()
         Dim caf As String = ""
         Dim csa As String = EntityList.QualifyListName("ContractSchedules")
         Dim hidden As Boolean = True
@@ -129,7 +129,7 @@ Friend NotInheritable Class ScheduleSelectionForm
     ''' Sets some default values for all criteria rows. Can be used to force in a schedule on the contract.
     ''' </summary>
     ''' <remarks></remarks>
-    Public Overrides Sub __neabb67132803a8cb30e4ab95()
+    Public Overrides Sub OnReturned()
         ' Defaults are applied only to schedules of an allowable type that have no sched_status
         ' yet. Rows that already have a status are left unchanged.
         For Each oc As DataFieldBase In Me.GetContractSchedules()

@@ -5,7 +5,7 @@ Friend Class ScheduleStartDateField
         MyBase.New(DataNode.QualifyVirtual("wf_schedule", "start_date"), False)
     End Sub
 
-    Protected Overrides Function __ned049ccacd016e122614bdd2(ByVal aNode As DataNode) As String
+    Protected Overrides Function GetCacheKey(ByVal aNode As DataNode) As String
         Return "X"
     End Function
 

@@ -17,13 +17,13 @@ Friend NotInheritable Class ScheduleTypeScreen
     Protected Overrides Sub ProcessDetailAction(ByVal request As System.Web.HttpRequest, ByVal strActionCode As String, ByVal strActionRef As String, ByVal strActionArgument As String)
     End Sub
 
-    Public Overrides Sub AddFieldDefs()
+    Public Overrides Sub InitializeScreen()
         MyBase.AddField(New TextFieldControl("Title", DataNode.QualifyWithHash("wf_sched_type", "sched_type_title"), Me.Record, True, 50, Me.Session, Me))
 
         MyBase.AddField(New EditableField("Description", DataNode.QualifyWithHash("wf_sched_type", "sched_type_descr"), Me.Record, True, 0, Me.Session, Me))
 
         ' Without the restriction, bus_unit_id is not offered on this screen at all.
-        If Me.Session.Policy.RestrictToSecGroup() Then
+        If Me.Session.Policy.IsEnterpriseEdition() Then
             Dim action As String = ""
             Dim currentAction As ScreenMode = Me.DefaultMode
             ' The lock path follows the screen's default mode; any other mode leaves the action
@@ -42,8 +42,8 @@ Friend NotInheritable Class ScheduleTypeScreen
 
             ' The unit choices are limited by the restricted URL for this lock action, across all
             ' group scopes.
-            Me.BusinessUnitList = New BusUnitList(Me.Session.GetCurrentConnection(), EntityList.QualifyListName("RestrictedBusUnitList"), Me.Session.Options.GetRestrictedUrl(action, ""), SecurityGroup.GroupScope.All)
-            Me.BusinessUnitList.SetConnectionFields(Me.Session.Options, True)
+            Me.BusinessUnitList = New BusUnitList(Me.Session.GetCurrentConnection(), EntityList.QualifyListName("RestrictedBusUnitList"), Me.Session.Options.GetValidLists(action, ""), SecurityGroup.GroupScope.All)
+            Me.BusinessUnitList.AddLimitingExpression(Me.Session.Options, True)
             Me.BusinessUnitList.ExcludeDefaultGroup()
             ' The list is loaded here, before the selection field that displays it is created.
             Me.BusinessUnitList.Load()

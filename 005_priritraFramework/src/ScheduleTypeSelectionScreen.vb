@@ -8,7 +8,7 @@ Friend NotInheritable Class ScheduleTypeSelectionScreen
         ' Columns appear in the order they are added. The business unit column exists only when
         ' business units are enabled.
         Me.AddColumn(FieldKind2.Label, "", "Schedule Type")
-        If Session.Policy.IsBusinessUnitEnabled() Then
+        If Session.Policy.IsEnterpriseEdition() Then
             Me.AddColumn(FieldKind2.DbCombo, "bus_unit_id", "Business Unit")
         End If
         Me.AddColumn(FieldKind2.Image, "", "")

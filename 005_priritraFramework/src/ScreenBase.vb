@@ -314,7 +314,7 @@ Friend MustInherit Class ScreenBase
 
         If Not (Handler Is Nothing) Then
 
-            Handler.ExecuteMenuCommand(Request, ScreenName, ScreenArgument, EventArgument, Session, Me, True)
+            Handler.ProcessRequest(Request, ScreenName, ScreenArgument, EventArgument, Session, Me, True)
 
         Else
             Dim b As String = ScreenName
@@ -883,7 +883,7 @@ Friend MustInherit Class ScreenBase
         Dim mi As System.Web.UI.WebControls.MenuItem
 
         If Session.IsLocked Then
-            ok_SupperAccess = Session.Options.HasPermission(supperm, "", 0)
+            ok_SupperAccess = Session.Options.controlVisible(supperm, "", 0)
         Else
             ok_SupperAccess = False
         End If
@@ -894,12 +894,12 @@ Friend MustInherit Class ScreenBase
         If supperm = "" Or (ok_SupperAccess = True And (item._expansionState <> MenuItem2.ExpansionState.padding) And (item.GetActionType() <> MenuItemKind.returnToPrevious)) Then
 
             ' add item
-            Select Case item.GetRecord().GetItemKind()
+            Select Case item.GetRecord().GetActionType()
                 Case MenuItemKind.basicEdit
 
                     ' Posts "mainmenuedit_<id>", which HandleRequest splits and TryHandleMainMenu
                     ' turns into command "edit" with the item id as ScreenArgument.
-                    Dim basicedit As String = "javascript:__doPostBack('mainmenuedit_" & item.GetRecord().GetItemId() & "','')"
+                    Dim basicedit As String = "javascript:__doPostBack('mainmenuedit_" & item.GetRecord().GetActionRef() & "','')"
                     mi = New System.Web.UI.WebControls.MenuItem(item.GetRecord().GetRawValue("menu_item_title").ToString, "", "", basicedit)
 
                 Case MenuItemKind.subMenu
@@ -1087,6 +1087,33 @@ Friend MustInherit Class ScreenBase
         Else
             Return Session.Policy.CheckUserAccess(Session.Options)
         End If
+    End Function
+
+    ''' <summary>
+    ''' Switches that screens turn off; each is on unless overridden.
+    ''' </summary>
+    Protected Overridable Function IsSessionRequired() As Boolean
+        Return True
+    End Function
+
+    Protected Overridable Function MakeControlNamed() As Boolean
+        Return True
+    End Function
+
+    Protected Overridable Function RequireSelection() As Boolean
+        Return True
+    End Function
+
+    Protected Overridable Function HasFilterer() As Boolean
+        Return True
+    End Function
+
+    Protected Overridable Function HasToolDeck() As Boolean
+        Return True
+    End Function
+
+    Protected Overridable Function ShowStandardButtons() As Boolean
+        Return True
     End Function
 
 End Class

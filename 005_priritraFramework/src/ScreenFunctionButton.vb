@@ -50,3 +50,30 @@ Friend Class ScreenFunctionButton
         End Set
     End Property
 End Class
+
+''' <summary>
+''' An extra button of an edit screen (EditScreen.GetExtraActions): caption, tooltip, the command and
+''' reference it posts, and a confirmation text ("" asks nothing).
+''' </summary>
+Friend Class WebAppAction
+    Public ActionName As String
+    Public ActionTooltip As String
+    Public ActionCode As String
+    Public ActionRef As String
+    Public ActionConfirmationText As String = ""
+
+    Public Sub New(ByVal strName As String, ByVal strTooltip As String, ByVal strCode As String, ByVal strRef As String)
+        ActionName = strName
+        ActionTooltip = strTooltip
+        ActionCode = strCode
+        ActionRef = strRef
+    End Sub
+End Class
+
+Friend Class WebAppActionList
+    Inherits System.Collections.Generic.List(Of WebAppAction)
+
+    Public Overloads Sub Add(ByVal strName As String, ByVal strTooltip As String, ByVal strCode As String, ByVal strRef As String)
+        Add(New WebAppAction(strName, strTooltip, strCode, strRef))
+    End Sub
+End Class

@@ -29,7 +29,7 @@ Friend NotInheritable Class SecUserList
     ''' <remarks></remarks>
     Public Sub New(ByVal connection As DbConnectionSettings, ByVal listName As String, ByVal businessUnits As EntityList)
         MyBase.New(connection, listName, "sec_user", "surname", LoadMode.Yes, "firstnames", LoadMode.Yes)
-        Me._queryBuilder.cjh("bus_unit_id", businessUnits)
+        Me._queryBuilder.AppendInClause("bus_unit_id", businessUnits)
 
     End Sub
 

@@ -47,8 +47,8 @@ Friend Class SecurityGroup
 		End If
 
 		' Keeps rows whose bus_unit_id appears in a sec_user_group lookup keyed by the value from
-		' pDMExpression.akn().
-		_queryBuilder.AppendInClauseFor("bus_unit_id", DataNode.QualifyWithHash("sec_user_group", "sec_group_id"), pDMExpression.akn())
+		' pDMExpression.GetBusinessUnits().
+		_queryBuilder.AppendInClauseFor("bus_unit_id", DataNode.QualifyWithHash("sec_user_group", "sec_group_id"), pDMExpression.GetBusinessUnits())
 
 		If boolIsBusinessUnitGroup = True Then
 			_queryBuilder.EndGroup()
@@ -97,6 +97,14 @@ Friend Class SecurityGroup
 		''' Has no case in the filtering constructor, so no filter is applied for it.
 		''' </summary>
 		User
+		All = SecurityGroup
+		accessible = SecurityGroup
+		ViewFilter = SecurityGroup
+		ByViewerSecurity = SecurityGroup
+		Units = SecurityGroup
+		Groups = BusinessUnit
+		Lookup = BusinessUnitSecurityGroup
+		None = User
 	End Enum
 
 	Protected Overrides Function CreateNewEntity() As DataFieldBase

@@ -7,7 +7,7 @@ Friend NotInheritable Class SecurityGroupScreen
 
         ' Without custom-group permission, only a status message is set and construction stops. No
         ' columns or records are added, and the group type keeps its default value.
-        If a_enuSecurityAccessType = GroupMaintenanceScreen.GroupType.Security And Not Session.Policy.AllowsCustomGroups() Then
+        If a_enuSecurityAccessType = GroupMaintenanceScreen.GroupType.Security And Not Session.Policy.CheckEnterpriseLicence() Then
             SetStatusMessage("Your licence does not allow for customising security groups")
             Exit Sub
         End If
@@ -15,12 +15,12 @@ Friend NotInheritable Class SecurityGroupScreen
         mv_enuSecurityAccessType = a_enuSecurityAccessType
 
         If mv_enuSecurityAccessType = GroupMaintenanceScreen.GroupType.Security Then
-            AddColumn(FieldKind2.Text, "", "Security Group Name")
+            AddColumn(FieldKind2.Description, "", "Security Group Name")
         Else
-            AddColumn(FieldKind2.Text, "", "Business Unit Name")
+            AddColumn(FieldKind2.Description, "", "Business Unit Name")
         End If
         ' The business unit column appears only when business units are in use.
-        If Session.Policy.UsesBusinessUnits() Then
+        If Session.Policy.IsEnterpriseEdition() Then
             AddColumn(FieldKind2.Lookup, "bus_unit_id", "Business Unit")
         End If
         AddColumn(FieldKind2.Action, "", "Action")
@@ -29,8 +29,8 @@ Friend NotInheritable Class SecurityGroupScreen
         ' nothing is loaded.
         Dim strModifier As String = DataNode.QualifyName("sec_group") & "/locks/View"
 
-        If a_objPortal.Options.HasOption(strModifier, "", 0) Then
-            Dim objStatus As New SecurityGroup(Session.GetCurrentConnection(), EntityList.QualifyListName("BusUnitGroups"), a_objPortal.Options.GetOption(strModifier, ""), SecurityGroup.GroupScope.Lookup)
+        If a_objPortal.Options.controlVisible(strModifier, "", 0) Then
+            Dim objStatus As New SecurityGroup(Session.GetCurrentConnection(), EntityList.QualifyListName("BusUnitGroups"), a_objPortal.Options.GetValidLists(strModifier, ""), SecurityGroup.GroupScope.Lookup)
             ' The default group is always excluded. The security screen lists groups that are not
             ' business units, and the other type lists only business units.
             objStatus.ExcludeDefaultGroup()

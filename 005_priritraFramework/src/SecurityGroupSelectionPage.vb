@@ -10,7 +10,7 @@ Friend NotInheritable Class SecurityGroupSelectionPage
         MyBase.New(title, key, dataRecord, context, owner)
     End Sub
 
-    Public Overrides Sub __nf229519eddc4974fc07d7b8e()
+    Public Overrides Sub InitializeScreen()
         Dim businessUnits As EntityList = CType(Record.FindItem(EntityList.QualifyListName("EditingUserBusinessUnits"), False).GetValue(), EntityList)
 
         For Each businessUnit As DataFieldBase In businessUnits
@@ -34,14 +34,14 @@ Friend NotInheritable Class SecurityGroupSelectionPage
 
             ' When this check passes for the unit, the choices are the administrators' groups;
             ' otherwise the unit's own groups.
-            If Session.Options.akh("http://www.priritra.com/ns/locks/security/grantany", "", businessUnit.GetRecord().GetBusUnitId()) Then
+            If Session.Options.controlVisible("http://www.priritra.com/ns/locks/security/grantany", "", businessUnit.GetRecord().GetBusUnitId()) Then
                 availableGroups = GetAdministratorsGroup()
             Else
-                availableGroups = Session.Options.aku(businessUnit.GetRecord().GetBusUnitId())
+                availableGroups = Session.Options.GetUserGroups(businessUnit.GetRecord().GetBusUnitId())
             End If
 
             groupField = New CheckListField(businessUnit.GetRecord().GetDecodedString("sec_group_id"), listName, Record, True, availableGroups, Session, Me)
-            groupField.buf = "No available groups in this business unit"
+            groupField.EmptyText = "No available groups in this business unit"
             AddField(groupField)
         Next
 
@@ -62,7 +62,7 @@ Friend NotInheritable Class SecurityGroupSelectionPage
     ''' </summary>
     Private Function GetAdministratorsGroup() As SecurityGroup
         If AdministratorsGroup Is Nothing Then
-            AdministratorsGroup = New SecurityGroup(Session.GetCurrentConnection(), EntityList.QualifyListName("AdministratorsGroups"), CType(Session.Options.akn(), EntityList), CType(2, SecurityGroup.GroupScope))
+            AdministratorsGroup = New SecurityGroup(Session.GetCurrentConnection(), EntityList.QualifyListName("AdministratorsGroups"), CType(Session.Options.GetBusinessUnits(), EntityList), CType(2, SecurityGroup.GroupScope))
             AdministratorsGroup.FilterNonBusUnitOnly()
             AdministratorsGroup.Load()
         End If

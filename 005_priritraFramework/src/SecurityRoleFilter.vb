@@ -5,7 +5,7 @@ Friend NotInheritable Class SecurityRoleFilter
     MyBase.New(fieldName, False)
   End Sub
 
-  Protected Overrides Function GetDisplayValue(ByVal node As DataNode) As String
+  Protected Overrides Function GetCacheKey(ByVal node As DataNode) As String
     Return "X"
   End Function
 

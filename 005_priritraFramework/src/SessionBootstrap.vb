@@ -105,8 +105,8 @@ Friend NotInheritable Class SessionBootstrap
                     If Not sessFailed Then
                         ' Both checks must pass. With And rather than AndAlso, akx() is called
                         ' even when akh(...) returns False.
-                        If webSession.Options.akh("http://www.priritra.com/ns/locks/contractmanager/main", "", 0) _
-                               And webSession.Options.akx() Then
+                        If webSession.Options.controlVisible("http://www.priritra.com/ns/locks/contractmanager/main", "", 0) _
+                               And webSession.Options.IsActive() Then
 
                             ' A successful switch always lands on TodayContractsPanel, whatever
                             ' screen was current before.
@@ -271,8 +271,8 @@ Friend NotInheritable Class SessionBootstrap
             webSession.Layout = New AcknowledgeHandler
 
             If Not sessFailed Then
-                If webSession.Options.akh("http://www.priritra.com/ns/locks/contractmanager/main", "", 0) _
-                       And webSession.Options.akx() Then
+                If webSession.Options.controlVisible("http://www.priritra.com/ns/locks/contractmanager/main", "", 0) _
+                       And webSession.Options.IsActive() Then
 
                     webSession.IsLocked = True
 
@@ -325,7 +325,7 @@ Friend NotInheritable Class SessionBootstrap
         Dim inactiveScreen As New InactiveUserScreen(webSession)
         If webSession.Options Is Nothing Then
             inactiveScreen.DenyAccess2()
-        ElseIf webSession.Options.akx() Then
+        ElseIf webSession.Options.IsActive() Then
             inactiveScreen.DenyAccess2()
         Else
             inactiveScreen.MarkInactive()

@@ -88,7 +88,7 @@ Friend NotInheritable Class SignificantFiguresRule
 
     Public Overrides Function GetDeleteMessage() As String
         ' The message shows the limit read from the significant figures field.
-        Return String.Format(MessageFormat, Context.__n8e5f4ddfe134449f9129148f(ReferenceField), Context.GetItemValue(fld_sf_name))
+        Return String.Format(MessageFormat, Context.GetEvaluatedString(ReferenceField), Context.GetItemValue(fld_sf_name))
     End Function
 
 End Class

@@ -5,8 +5,8 @@ Friend NotInheritable Class SourceRefColumn
     MyBase.New(DataNode.QualifyVirtual("wf_sched_event", "source_ref"), False)
   End Sub
 
-  Protected Overrides Function __ned049ccacd016e122614bdd2(ByVal p_bo As DataNode) As String
-    __ned049ccacd016e122614bdd2 = "X"
+  Protected Overrides Function GetCacheKey(ByVal p_bo As DataNode) As String
+    GetCacheKey = "X"
   End Function
 
   Protected Overrides Function CreateField(ByVal p_bo As DataNode) As EntityField

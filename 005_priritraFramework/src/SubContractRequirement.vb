@@ -9,7 +9,7 @@ Friend NotInheritable Class SubContractRequirement
 		MyBase.New(DataNode.QualifyVirtual("CM_contract", "SubRequirement"), False)
 	End Sub
 
-	Protected Overrides Function GetFieldName(ByVal item As DataNode) As String
+	Protected Overrides Function GetCacheKey(ByVal item As DataNode) As String
 		Return FieldName
 	End Function
 

@@ -91,13 +91,13 @@ Friend NotInheritable Class DatabaseSettings
         Me.Databases = New Collection
     End Sub
     ''' <summary>
-    ''' Expects at least three strings, the first numeric. The entry is added without a key, so
+    ''' Expects at least three strings: key, name, connection string. The entry is added without a key, so
     ''' FindDatabase cannot find it by name.
     ''' </summary>
     Public Overrides Sub AddItem(ByVal value As Object)
         Dim vals() As String = CType(value, String())
 
-        Me.Databases.Add(New DbConnectionSettings(CInt(vals(0)), vals(1), vals(2)))
+        Me.Databases.Add(New DbConnectionSettings(vals(0), vals(1), vals(2)))
     End Sub
     ''' <summary>
     ''' Each row is {Key, Name, connection string}; New String(2) gives three slots.

@@ -24,7 +24,7 @@ Friend NotInheritable Class TextTypeTitleField
 
     End Function
 
-    Protected Overrides Function __ned049ccacd016e122614bdd2(ByVal ps As DataNode) As String
+    Protected Overrides Function GetCacheKey(ByVal ps As DataNode) As String
         ' This always returns "X", whatever the record.
         Dim col As String = "X"
         Return col

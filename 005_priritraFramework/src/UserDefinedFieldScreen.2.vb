@@ -38,7 +38,7 @@ Friend NotInheritable Class UserDefinedFieldPage
             Dim textList As New ContractText2(Session.GetCurrentConnection(), EntityList.QualifyListName("existingText"))
             'Need to add a where clause to load just text for this text type
             textList.FilterByTextType(CInt(Record.GetRawValue("text_type_id")))
-            textList.buy = DataNode.QualifyWithHash("cm_contract_text", "contract_id")
+            textList.m_headerTextTypeIdCol = DataNode.QualifyWithHash("cm_contract_text", "contract_id")
             textList.Load()
 
             Dim tempTexts As New Dictionary(Of String, String)
@@ -125,12 +125,12 @@ Friend NotInheritable Class UserDefinedFieldPage
 
     End Sub
 
-    Public Overrides Sub __nf229519eddc4974fc07d7b8e()
+    Public Overrides Sub InitializeScreen()
         Dim ri As TextFieldControl = New TextFieldControl("Field Name", DataNode.QualifyWithHash("cm_text_type", "text_type_title"), Record, True, 50, Session, Me)
 
         Dim rbu As SelectionField = Nothing
 
-        If Session.Policy.cvr() Then
+        If Session.Policy.IsEnterpriseEdition() Then
             'Business unit selector
             Dim busView As String = ""
             ' Other modes leave busView empty.
@@ -142,8 +142,8 @@ Friend NotInheritable Class UserDefinedFieldPage
                 Case ScreenMode.Edit
                     busView = Definition.GetNamespacedName() + "/locks/Edit"
             End Select
-            _restrictedBusUnits = New BusUnitList(Session.GetCurrentConnection(), EntityList.QualifyListName("RestrictedBusUnitList"), Session.Options.ako(busView, ""), SecurityGroup.GroupScope.ByViewerSecurity)
-            _restrictedBusUnits.clw(Session.Options, True)
+            _restrictedBusUnits = New BusUnitList(Session.GetCurrentConnection(), EntityList.QualifyListName("RestrictedBusUnitList"), Session.Options.GetValidLists(busView, ""), SecurityGroup.GroupScope.ByViewerSecurity)
+            _restrictedBusUnits.AddLimitingExpression(Session.Options, True)
             _restrictedBusUnits.ExcludeDefaultGroup()
             _restrictedBusUnits.Load()
 
@@ -210,7 +210,7 @@ Friend NotInheritable Class UserDefinedFieldPage
         _fieldGroup.AddItem(ri)
         ' This must use the same policy test as the block that creates rbu. Otherwise rbu is
         ' Nothing here.
-        If Session.Policy.cvr() Then _fieldGroup.AddItem(rbu)
+        If Session.Policy.IsEnterpriseEdition() Then _fieldGroup.AddItem(rbu)
         _fieldGroup.AddItem(rst)
         _fieldGroup.AddItem(rhelp)
         _fieldGroup.AddItem(vis)
@@ -253,7 +253,7 @@ Friend NotInheritable Class UserDefinedFieldPage
             If Not Definition.GetRawValue("entry_mode").ToString = "D" And Record.GetRawValue("entry_mode").ToString = "D" Then
                 Dim existingText As New ContractText2(Session.GetCurrentConnection(), EntityList.QualifyListName("existingText"))
                 existingText.FilterByTextType(CInt(Record.GetRawValue("text_type_id")))
-                existingText.buy = DataNode.QualifyWithHash("cm_contract_text", "contract_id")
+                existingText.m_headerTextTypeIdCol = DataNode.QualifyWithHash("cm_contract_text", "contract_id")
                 existingText.Load()
                 Dim tempTexts As New Dictionary(Of String, String)
                 Dim tempTextList As New List(Of String)
@@ -382,7 +382,7 @@ Friend NotInheritable Class UserDefinedFieldPage
 
                 Dim existingText As New ContractText2(Session.GetCurrentConnection(), EntityList.QualifyListName("existingText"))
                 existingText.FilterByTextType(CInt(Record.GetRawValue("text_type_id")))
-                existingText.buy = DataNode.QualifyWithHash("cm_contract_text", "contract_id")
+                existingText.m_headerTextTypeIdCol = DataNode.QualifyWithHash("cm_contract_text", "contract_id")
                 existingText.Load()
                 Dim ddItemRows As EntityList = CType(Record.GetItemValue(EntityList.QualifyListName("SelectedDropdownItems")), EntityList)
                 For Each textEntry As ContractText In existingText
@@ -410,7 +410,7 @@ Friend NotInheritable Class UserDefinedFieldPage
             ElseIf Definition.GetRawValue("entry_mode").ToString = "T" And Record.GetRawValue("entry_mode").ToString = "N" Then
                 Dim existingText As New ContractText2(Session.GetCurrentConnection(), EntityList.QualifyListName("existingText"))
                 existingText.FilterByTextType(CInt(Record.GetRawValue("text_type_id")))
-                existingText.buy = DataNode.QualifyWithHash("cm_contract_text", "contract_id")
+                existingText.m_headerTextTypeIdCol = DataNode.QualifyWithHash("cm_contract_text", "contract_id")
                 existingText.Load()
                 For Each textEntry As ContractText In existingText
                     Dim ctext As ContractTextField2 = CType(textEntry.GetRecord(), ContractTextField2)
@@ -423,7 +423,7 @@ Friend NotInheritable Class UserDefinedFieldPage
             ElseIf Definition.GetRawValue("entry_mode").ToString = "N" And Record.GetRawValue("entry_mode").ToString = "T" Then
                 Dim existingText As New ContractText2(Session.GetCurrentConnection(), EntityList.QualifyListName("existingText"))
                 existingText.FilterByTextType(CInt(Record.GetRawValue("text_type_id")))
-                existingText.buy = DataNode.QualifyWithHash("cm_contract_text", "contract_id")
+                existingText.m_headerTextTypeIdCol = DataNode.QualifyWithHash("cm_contract_text", "contract_id")
                 existingText.Load()
                 For Each textEntry As ContractText In existingText
                     Dim ctext As ContractTextField2 = CType(textEntry.GetRecord(), ContractTextField2)
@@ -551,7 +551,7 @@ Friend NotInheritable Class RoleTypeNameResolver
                 Dim [oR] As IDataReader = .ReadByNumber("cm_role_type", RoleType, CInt(dataval))
                 If [oR].Read() Then
                     'If the read fails then the table doesn't contain the number
-                    Dim xraux As Global.RoleType = New Global.RoleType(node.Owner, [oR])
+                    Dim xraux As RoleType = New RoleType(node.Owner, [oR])
                     texto = xraux.GetSourceTag()
                 End If
                 [oR].Close()

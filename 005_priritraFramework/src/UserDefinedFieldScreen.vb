@@ -4,9 +4,9 @@ Friend Class UserDefinedFieldScreen
     Public Sub New(ByVal aParent As ScreenBase, ByVal aSession As SessionContext)
         MyBase.New(ContainerKind.TextType, DataNode.QualifyName("cm_text_type"), aParent, aSession)
         AddColumn(FieldKind2.Label, "", "Field Name")
-        ' The Business Unit column is shown only when financials use codes, so the column set
+        ' The Business Unit column is shown only in the Enterprise edition, so the column set
         ' depends on session policy.
-        If Session.Policy.FinancialsUsingCodes() Then
+        If Session.Policy.IsEnterpriseEdition() Then
             AddColumn(FieldKind2.Id, "bus_unit_id", "Business Unit")
         End If
         AddColumn(FieldKind2.Id, "entry_mode", "Entry Mode")

@@ -29,7 +29,7 @@ Friend NotInheritable Class UserMaintenanceScreen
         Dim lobjAccessList As AppUserAccessCollection
 
         ' Prepare the user business unit group lists.
-        For Each lobjGroupEntry In pobjDefinition.GetSecurityGroupEntries()
+        For Each lobjGroupEntry In pobjDefinition.GetBusinessUnits()
             lobjGroup = CType(lobjGroupEntry.GetRecord(), SecurityGroupRecord)
             ' One list per security group, named by its sec_group_id; an id of 12 gives
             ' UserBusinessUnitGroups12. ExecuteLoad looks these lists up by bus unit id, so a list
@@ -41,7 +41,7 @@ Friend NotInheritable Class UserMaintenanceScreen
 
             ' Every user group entry is scanned for each security group, and only entries in the
             ' same bus unit are copied into that group's list.
-            For Each lobjUserGroupEntry In pobjDefinition.GetUserGroupEntries()
+            For Each lobjUserGroupEntry In pobjDefinition.GetGroups()
                 lobjUserGroup = CType(lobjUserGroupEntry.GetRecord(), UserGroup)
                 If lobjUserGroup.GetBusUnitId() = lobjGroup.GetBusUnitId() Then
                     lobjGroupList.AddEntity(CType(lobjUserGroupEntry, DataFieldBase))
@@ -50,7 +50,7 @@ Friend NotInheritable Class UserMaintenanceScreen
         Next
 
         ' If user access licences are in use, find out whether the user holds one for this application.
-        If Session.Policy.UsesUserAccessLicences() Then
+        If Session.Policy.IsNotEnterpriseEdition() Then
             ' A new user has no licence row yet, so the flag starts at N. _userLicence stays
             ' Nothing, so ExecuteLoad creates a row if the box is ticked.
             If Mode = ScreenMode.CreateNew Then
@@ -89,7 +89,7 @@ Friend NotInheritable Class UserMaintenanceScreen
         Return "User Maintenance Screen"
     End Function
 
-    Public Overrides Sub __nf229519eddc4974fc07d7b8e()
+    Public Overrides Sub InitializeScreen()
         Dim lobjEmail As TextFieldControl
         Dim lobjAccessibleUnits As BusUnitList
         Dim lstrLockPath As String
@@ -113,7 +113,7 @@ Friend NotInheritable Class UserMaintenanceScreen
 
         Me.AddField(New SelectionField("Email Format", DataNode.QualifyWithHash("sec_user", "email_format"), CType(Record, DataNode), True, New String() {"H", "T"}, New String() {"Html", "Text"}, Session, CType(Me, ScreenBase)))
         AddField(New SafetyCheckField("Active", "", DataNode.QualifyWithHash("sec_user", "active"), Record, True, Session, Me))
-        If Session.Policy.UsesUserAccessLicences() Then
+        If Session.Policy.IsNotEnterpriseEdition() Then
             AddField(New SafetyCheckField("User Access Licence", Session.Policy.GetSourceTag(), DataNode.QualifyWithHash("dummy", "ual"), Record, True, Session, Me))
         End If
 
@@ -131,8 +131,8 @@ Friend NotInheritable Class UserMaintenanceScreen
 
         ' Units reachable under this screen's lock. They restrict the editing units below and are
         ' the choices in the Accessible Business Units list.
-        lobjAccessibleUnits = New BusUnitList(Session.GetCurrentConnection(), EntityList.QualifyListName("RestrictedBusUnitList"), Session.Options.GetAccessView(lstrLockPath, ""), SecurityGroup.GroupScope.All)
-        lobjAccessibleUnits.SetDomain(Session.Options, True)
+        lobjAccessibleUnits = New BusUnitList(Session.GetCurrentConnection(), EntityList.QualifyListName("RestrictedBusUnitList"), Session.Options.GetValidLists(lstrLockPath, ""), SecurityGroup.GroupScope.All)
+        lobjAccessibleUnits.AddLimitingExpression(Session.Options, True)
         lobjAccessibleUnits.Load()
 
         ' Prepare the business units the administering user may assign.
@@ -147,7 +147,7 @@ Friend NotInheritable Class UserMaintenanceScreen
             _editingUnits = New BusinessUnitCollection(Session.GetCurrentConnection(), EntityList.QualifyListName("EditingUserBusinessUnits"))
             For Each lobjUnitEntry In lobjAllUnits
                 lobjUnit = CType(lobjUnitEntry.GetRecord(), SecurityGroupRecord)
-                If Session.Options.HasAccess("http://www.priritra.com/ns/data/sec_user/locks/Edit", "", lobjUnit.GetBusUnitId()) Then
+                If Session.Options.controlVisible("http://www.priritra.com/ns/data/sec_user/locks/Edit", "", lobjUnit.GetBusUnitId()) Then
                     CType(_editingUnits, UserGroup2).AddEntity(CType(lobjUnitEntry, DataFieldBase))
                 End If
             Next
@@ -155,9 +155,9 @@ Friend NotInheritable Class UserMaintenanceScreen
             Record.SetItemValue(EntityList.QualifyListName("EditingUserBusinessUnits"), _editingUnits)
         End If
 
-        If Session.Policy.AllowsBusUnitAdministration() Then
-            _restrictedUnits = New BusUnitList(Session.GetCurrentConnection(), EntityList.QualifyListName("RestrictedBusUnitList"), Session.Options.GetAccessView(lstrLockPath, ""), SecurityGroup.GroupScope.All)
-            _restrictedUnits.SetDomain(Session.Options, True)
+        If Session.Policy.IsEnterpriseEdition() Then
+            _restrictedUnits = New BusUnitList(Session.GetCurrentConnection(), EntityList.QualifyListName("RestrictedBusUnitList"), Session.Options.GetValidLists(lstrLockPath, ""), SecurityGroup.GroupScope.All)
+            _restrictedUnits.AddLimitingExpression(Session.Options, True)
             ' The default group is never offered as an Administered Within choice.
             _restrictedUnits.ExcludeDefaultGroup()
             _restrictedUnits.Load()
@@ -221,7 +221,7 @@ Friend NotInheritable Class UserMaintenanceScreen
         pobjPersister.SaveAll(lobjFunctionKeys, pblnDelete)
 
         lobjEditingUnits = CType(Me.Record.FindItem(EntityList.QualifyListName("EditingUserBusinessUnits"), False).GetValue(), EntityList)
-        If Me.Session.Policy.AllowsBusUnitAdministration() Then
+        If Me.Session.Policy.IsEnterpriseEdition() Then
             Me.Record.SetItemValue(DataNode.QualifyVirtual("sec_user_group", "allow_business_units"), "Y")
         Else
             Me.Record.SetItemValue(DataNode.QualifyVirtual("sec_user_group", "allow_business_units"), "N")
@@ -268,7 +268,7 @@ Friend NotInheritable Class UserMaintenanceScreen
             lobjLicences.FilterByUserId(Record.FindIntValue().Value)
             lobjLicences.Load()
             pobjPersister.SaveAll(lobjLicences, True)
-        ElseIf Session.Policy.UsesUserAccessLicences() Then
+        ElseIf Session.Policy.IsNotEnterpriseEdition() Then
             lstrLicensed = Record.GetItemValue(DataNode.QualifyWithHash("dummy", "ual")).ToString()
             If lstrLicensed = "Y" Then
                 ' A row is added only when none exists for this application; an existing licence
@@ -292,14 +292,14 @@ Friend NotInheritable Class UserMaintenanceScreen
     ''' usage is recalculated only when licences are in use.
     ''' </summary>
     Protected Overrides Sub OnSaveCompleted()
-        Me.Session.Options.RefreshAccess()
-        If Me.Session.Policy.UsesUserAccessLicences() Then
-            Me.Session.Policy.UpdateLicenceUsage(Session.Options)
+        Me.Session.Options.ForceReload()
+        If Me.Session.Policy.IsNotEnterpriseEdition() Then
+            Me.Session.Policy.RemoveUserAccess(Session.Options)
         End If
     End Sub
 
-    Protected Overrides Sub __nd99778f30563badf1ff21fe2()
-        Me.Session.Options.RefreshAccess()
+    Protected Overrides Sub OnDeleteCompleted()
+        Me.Session.Options.ForceReload()
     End Sub
 
     Protected Overrides Function HasUserLicenceLimit() As Boolean

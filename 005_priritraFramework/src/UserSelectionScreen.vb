@@ -15,7 +15,7 @@ Friend NotInheritable Class UserSelectionScreen
         Me.AddColumn(FieldKind2.Hidden, "", "Full Name")
         Me.AddColumn(FieldKind2.Data, "login", "Login ID")
         ' The business unit column appears only when the policy uses business units.
-        If Session.Policy.HasBusinessUnits() Then
+        If Session.Policy.IsEnterpriseEdition() Then
             Me.AddColumn(FieldKind2.Data, "bus_unit_id", "Business Unit")
         End If
         Me.AddColumn(FieldKind2.Data, "user_email", "Email")
@@ -28,9 +28,9 @@ Friend NotInheritable Class UserSelectionScreen
         Dim formId As String = DataNode.QualifyName("sec_user") & "/locks/View"
 
         ' When view is denied, no records are loaded and DenyAccess is called instead.
-        If (aSession.Options.CanView(formId, "", 0)) Then
+        If (aSession.Options.controlVisible(formId, "", 0)) Then
             Me._records = New SecUserList(Session.GetCurrentConnection(), _
-                EntityList.QualifyListName("BusUnitUsers"), aSession.Options.GetUserFilter(formId, ""))
+                EntityList.QualifyListName("BusUnitUsers"), aSession.Options.GetValidLists(formId, ""))
             Me._records.Load()
         Else
             ' enforce permissions

@@ -499,3 +499,17 @@ Friend NotInheritable Class WizardControl
 #End Region
 
 End Class
+
+''' <summary>
+''' The page a WizardControl edits: it supplies the steps, loads, saves or drops the data, and names
+''' the record and the object the record is copied into on Finish.
+''' </summary>
+Friend Interface IContractPage
+    Function GetSteps(ByVal wizard As Object) As System.Collections.IEnumerable
+    Sub LoadData()
+    Function GetTitle() As String
+    Sub CancelChanges()
+    Sub SaveChanges()
+    Function GetTargetObject() As DataNode
+    Function GetDataNode() As DataNode
+End Interface

@@ -23,17 +23,17 @@ Partial Friend Class WorkflowSchedule
         Me.SourceContext = base2
         If Me.SourceContext.HasValue(reportType) Then
             ' Filter on the source context
-            Me._queryBuilder.bod("source_ns", CompareOperator.Equals, New TextProperty("dummy", reportType))
-            Me._queryBuilder.bod("source_ref", CompareOperator.Equals, New XmlFieldValue("dummy", CInt(Me.SourceContext.FindItem(reportType, False).GetValue())))
+            Me._queryBuilder.AddCondition("source_ns", CompareOperator.Equals, New TextProperty("dummy", reportType))
+            Me._queryBuilder.AddCondition("source_ref", CompareOperator.Equals, New XmlFieldValue("dummy", CInt(Me.SourceContext.FindItem(reportType, False).GetValue())))
         End If
     End Sub
 
     Public Sub New(ByVal base As DbConnectionSettings, ByVal SourceNS As String, ByVal SourceID As Integer, ByVal ScheduleTypeID As Integer)
         MyBase.New(base, EntityList.QualifyListName("dummy"), "wf_schedule", "sched_id", Nothing)
         Me.SourceNamespace = SourceNS
-        Me._queryBuilder.bod("source_ns", CompareOperator.Equals, New TextProperty("dummy", SourceNS))
-        Me._queryBuilder.bod("source_ref", CompareOperator.Equals, New XmlFieldValue("dummy", SourceID))
-        Me._queryBuilder.bod("sched_type_id", CompareOperator.Equals, New XmlFieldValue("dummy", ScheduleTypeID))
+        Me._queryBuilder.AddCondition("source_ns", CompareOperator.Equals, New TextProperty("dummy", SourceNS))
+        Me._queryBuilder.AddCondition("source_ref", CompareOperator.Equals, New XmlFieldValue("dummy", SourceID))
+        Me._queryBuilder.AddCondition("sched_type_id", CompareOperator.Equals, New XmlFieldValue("dummy", ScheduleTypeID))
 
     End Sub
 
@@ -45,35 +45,35 @@ Partial Friend Class WorkflowSchedule
     Public Sub New(ByVal base As DbConnectionSettings, ByVal BUPName As String, ByVal EarliestEOD As Object, ByVal KnowledgeDate As Object, ByVal AddClosed As ScheduleOption)
         MyBase.New(base, BUPName, "wf_schedule", "sched_id", Nothing)
         Me.Mode = ScheduleMode.Events
-        Me._queryBuilder.bod("sched_status", CompareOperator.Equals, New TextProperty("dummy", "O"))
-        Me._queryBuilder.bon()
+        Me._queryBuilder.AddCondition("sched_status", CompareOperator.Equals, New TextProperty("dummy", "O"))
+        Me._queryBuilder.BeginGroup()
 
         Dim tmpEventDate As New DateTimeValue("dummy", CDate(KnowledgeDate))
 
         If TypeOf EarliestEOD Is Date Then
             Dim tmpEarliestEODDate As New DateTimeValue("dummy", CDate(EarliestEOD))
 
-            Me._queryBuilder.bom("next_event_date", tmpEarliestEODDate, tmpEventDate)
-            Me._queryBuilder.bom("next_reminder_date", tmpEarliestEODDate, tmpEventDate)
+            Me._queryBuilder.AddRangeCondition("next_event_date", tmpEarliestEODDate, tmpEventDate)
+            Me._queryBuilder.AddRangeCondition("next_reminder_date", tmpEarliestEODDate, tmpEventDate)
         Else
-            Me._queryBuilder.bod("next_event_date", CompareOperator.LessThanOrEqualTo, tmpEventDate)
-            Me._queryBuilder.bod("next_reminder_date", CompareOperator.LessThanOrEqualTo, tmpEventDate)
+            Me._queryBuilder.AddCondition("next_event_date", CompareOperator.LessThanOrEqualTo, tmpEventDate)
+            Me._queryBuilder.AddCondition("next_reminder_date", CompareOperator.LessThanOrEqualTo, tmpEventDate)
         End If
-        Me._queryBuilder.boo()
+        Me._queryBuilder.EndGroup()
 
         ' Only Open_OR_Snoozed adds the second group on status O and S.
         If AddClosed = ScheduleOption.Open_OR_Snoozed Then
-            Me._queryBuilder.bon()
-            Me._queryBuilder.bod("sched_status", CompareOperator.Equals, New TextProperty("dummy", "O"))
-            Me._queryBuilder.bod("sched_status", CompareOperator.Equals, New TextProperty("dummy", "S"))
-            Me._queryBuilder.boo()
+            Me._queryBuilder.BeginGroup()
+            Me._queryBuilder.AddCondition("sched_status", CompareOperator.Equals, New TextProperty("dummy", "O"))
+            Me._queryBuilder.AddCondition("sched_status", CompareOperator.Equals, New TextProperty("dummy", "S"))
+            Me._queryBuilder.EndGroup()
         End If
     End Sub
 
     Public Sub New(ByVal base As DbConnectionSettings, ByVal BUPName As String, ByVal ScheduleID As Integer)
         MyBase.New(base, BUPName, "wf_schedule", "sched_id", Nothing)
         Me.Mode = ScheduleMode.Events
-        Me._queryBuilder.bod("sched_id", CompareOperator.Equals, New XmlFieldValue("dummy", ScheduleID))
+        Me._queryBuilder.AddCondition("sched_id", CompareOperator.Equals, New XmlFieldValue("dummy", ScheduleID))
     End Sub
 
     ''' <summary>

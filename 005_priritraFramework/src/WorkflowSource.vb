@@ -26,7 +26,7 @@ Friend NotInheritable Class WorkflowSource
     ' Initialize.
     Me.Initialize()
 
-    Me._source.__nebec0de454b4a5f15d1b7fd8(aspect)
+    Me._source.AddLog(aspect)
   End Sub
 
   Public Overrides Function GetBusUnitId() As Integer
@@ -96,7 +96,7 @@ Friend NotInheritable Class WorkflowSource
   End Function
 
   Public Sub Register(ByVal scheduleEvent As WorkflowScheduleEvent)
-    Me._source.__ndf20a130b9e0bbec025e0e4e(scheduleEvent)
+    Me._source.AddErrorHandler(scheduleEvent)
   End Sub
 
   Public Function GetDescription() As String

@@ -16,7 +16,7 @@ Friend NotInheritable Class XmlFieldValue
   Public Overrides Sub LoadFromXml(ByVal p_cmp As DbConnectionSettings, ByVal theNode As Xml.XmlNode)
 
     Me.FieldName = theNode.NamespaceURI
-    Me.__n8bb8e447a5ac0eeab1c07b5b(CInt(theNode.InnerText))
+    Me.SetValue(CInt(theNode.InnerText))
 
   End Sub
 

@@ -40,7 +40,7 @@ Friend NotInheritable Class MultiValueRadioList
     Inherits EditField
 
     Public Enum DisplayMode
-        Signle = 0
+        SingleSelection = 0
         Multi = 1
     End Enum
 
@@ -48,7 +48,7 @@ Friend NotInheritable Class MultiValueRadioList
     ''' In Multi mode each row gets the "picklistrow1" class. Otherwise the class goes on the whole
     ''' table.
     ''' </summary>
-    Public Mode As DisplayMode = DisplayMode.Signle
+    Public Mode As DisplayMode = DisplayMode.SingleSelection
     Public Selections As EntityList
     Public Items As EntityList
 
@@ -408,7 +408,7 @@ Friend NotInheritable Class MultiValueRadioList
                         If String.IsNullOrEmpty(att.PropertyName) Then
                             td.Text = colDef.GetRecord().GetSourceTag()
                         Else
-                            td.Text = colDef.GetRecord().__n8e5f4ddfe134449f9129148f(att.PropertyName)
+                            td.Text = colDef.GetRecord().GetEvaluatedString(att.PropertyName)
                         End If
                         td.HorizontalAlign = HorizontalAlign.Left
                         tr.Cells.Add(td)

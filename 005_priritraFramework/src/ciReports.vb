@@ -46,7 +46,7 @@ Friend NotInheritable Class ContractListingReport
     ''' 750 on each side. The last column starts at 9345 and is 1200 wide, so it ends exactly at
     ''' 10545.
     ''' </summary>
-    Protected Overrides Function GetReportDefinitionXML() As System.Xml.XmlDocument
+    Protected Overrides Function GetC1Doc() As System.Xml.XmlDocument
         Dim sb As New System.Text.StringBuilder
         sb.AppendLine("<?xml version=""1.0""?><Reports><!--Report *** Contract Listing ***--><Report version=""2.5.20061.194""><Name>Contract Listing</Name><ReportInfo><Author>Alex Sample</Author></ReportInfo><DataSource><ConnectionString>Provider=Microsoft.Jet.OLEDB.4.0;Data Source=C:\Program Files\Common Files\pririTra\CM2S\Data\NewAccessDb6.mdb;Persist Security Info=False</ConnectionString><RecordSource>SELECT C.contract_id AS ContractId, C.title, 'Test' AS ContractStatus, C.summary, CT.contr_type_descr AS ContractType, ST.status_descr AS STATUS, BU.sec_group_descr AS BusinessUnit, STARTDATE.first_event_date AS StartDate, ORG.name AS OtherPartyName, 'ABC Limited' AS CompanyName")
         sb.AppendLine("FROM CM_contract AS C, CM_Contract_Type AS CT, CO_Organisation AS ORG, WF_Schedule AS STARTDATE, CM_Status_Type AS ST, SEC_group AS BU")

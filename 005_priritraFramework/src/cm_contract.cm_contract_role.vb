@@ -395,9 +395,9 @@ Friend NotInheritable Class MainMenuRenderer
             Catch ex As InvalidCastException
                 lockName = ""
             End Try
-            ' Or does not short-circuit, so akh is evaluated even when lockName is empty. An item
+            ' Or does not short-circuit, so controlVisible is evaluated even when lockName is empty. An item
             ' with no lock is always shown.
-            If lockName = "" Or Session.Options.akh(lockName, "", 0) Then
+            If lockName = "" Or Session.Options.controlVisible(lockName, "", 0) Then
                 ' Each visible item gets its own row, which gives a single-column menu.
                 Dim td As New TableCell
                 td.CssClass = "mainmenucell"
@@ -426,7 +426,7 @@ Friend NotInheritable Class MainMenuRenderer
                 Case "menu"
                     ' eventArg must be an integer string, otherwise CInt throws. The new screen
                     ' takes Me as its parent so that "return" can come back here.
-                    menu = Session.Policy.cwa(CInt(eventArg))
+                    menu = Session.Policy.FindMenuById(CInt(eventArg))
                     screen = New MainMenuRenderer(menu, Me, Session)
                     Session.SetTemplate(screen)
                 Case "return"
@@ -434,7 +434,7 @@ Friend NotInheritable Class MainMenuRenderer
             End Select
         End If
         If handled Then
-            handler.__n05d7595760a61636e617efbe(request, eventName, eventArg, eventData, Session, Me, False)
+            handler.ProcessRequest(request, eventName, eventArg, eventData, Session, Me, False)
         End If
     End Sub
 
@@ -445,11 +445,11 @@ Friend NotInheritable Class MainMenuRenderer
     Protected Overrides Sub SetFullWidth(ByVal container As WebControl)
     End Sub
 
-    Protected Overrides Function __ndfea1227f3f6b16e91c0b4c5() As Boolean
+    Protected Overrides Function ShowScreenCounter() As Boolean
         Return False
     End Function
 
-    Protected Overrides Function __nc7abacf5aef1c2efc265488f() As Boolean
+    Protected Overrides Function ValidatesScreenCounter() As Boolean
         Return False
     End Function
 End Class

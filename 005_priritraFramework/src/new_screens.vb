@@ -24,7 +24,7 @@ Friend NotInheritable Class OrganisationListPage
         AddColumn(FieldKind2.Plain, "active", "Active")
         ' The business unit column, its criterion and its filter appear only for group employees.
         ' PrepareTable and HandleAction check the same policy.
-        If Session.Policy.IsGroupEmployee() Then
+        If Session.Policy.IsEnterpriseEdition() Then
             AddColumn(FieldKind2.Plain, "bus_unit_id", "Business Unit")
         End If
         AddColumn(FieldKind2.Plain, "CourtesyNoteFlag", "Allow Courtesy Emails")
@@ -44,7 +44,7 @@ Friend NotInheritable Class OrganisationListPage
         GetActiveDropdown().LoadPostedValue(Request)
         GetNameBox().LoadPostedValue(Request)
         GetSearchIdBox().LoadPostedValue(Request)
-        If Session.Policy.IsGroupEmployee() Then
+        If Session.Policy.IsEnterpriseEdition() Then
             GetBusUnitDropdown().LoadPostedValue(Request)
         End If
         Select Case button
@@ -82,7 +82,7 @@ Friend NotInheritable Class OrganisationListPage
 
                 If goodtogo Then
                     Dim organisationSearch As OrganisationRecord
-                    If Session.Policy.IsGroupEmployee() Then
+                    If Session.Policy.IsEnterpriseEdition() Then
                         ' Get the business units that a user can view, and only find organisations with those units.
                         Dim HideLocksFilter As EntityList
                         ' A chosen unit restricts the search to that one unit unless search_option
@@ -91,7 +91,7 @@ Friend NotInheritable Class OrganisationListPage
                             HideLocksFilter = New BusinessUnitCollection(Session.GetCurrentConnection(), EntityList.QualifyListName("BusunitFilter"))
                             HideLocksFilter.RestoreKey(SearchParams.GetRawValue("bus_unit_id").ToString)
                         Else
-                            HideLocksFilter = Session.Options.GetFilter(DataNode.QualifyName("cm_contract") & "/locks/View", "")
+                            HideLocksFilter = Session.Options.GetValidLists(DataNode.QualifyName("cm_contract") & "/locks/View", "")
                         End If
                         organisationSearch = New OrganisationRecord(Session.GetCurrentConnection(), EntityList.QualifyListName("ListedOrgs"), HideLocksFilter)
                     Else
@@ -138,7 +138,7 @@ Friend NotInheritable Class OrganisationListPage
             Dim lockName As String = DataNode.QualifyName("co_organisation") & "/locks/View"
             ' Offered units are limited by the user's co_organisation view filter, and the default
             ' group is excluded.
-            Dim oBusinessUnits As New BusUnitList(Session.GetCurrentConnection(), EntityList.QualifyListName("BusinessUnits"), Session.Options.GetFilter(lockName, ""), SecurityGroup.GroupScope.All)
+            Dim oBusinessUnits As New BusUnitList(Session.GetCurrentConnection(), EntityList.QualifyListName("BusinessUnits"), Session.Options.GetValidLists(lockName, ""), SecurityGroup.GroupScope.All)
             oBusinessUnits.ExcludeDefaultGroup()
             oBusinessUnits.Load()
             _busUnitDropdown = New SelectionField("", SearchParams.GetQualifiedName("bus_unit_id"), SearchParams, True, oBusinessUnits, Session, Me)
@@ -189,7 +189,7 @@ Friend NotInheritable Class OrganisationListPage
         lblControl2.Text = "<P>Active</P>"
         ' Added only under the same condition as datacell3 below, so headers and inputs stay
         ' aligned.
-        If Session.Policy.IsGroupEmployee() Then
+        If Session.Policy.IsEnterpriseEdition() Then
             lblControl3 = New TableCell
             objTopHeaderRow.Cells.Add(lblControl3)
             lblControl3.CssClass = "editfieldtitle"
@@ -212,7 +212,7 @@ Friend NotInheritable Class OrganisationListPage
         GetActiveDropdown().ShowEditor(datacell2)
 
         Dim datacell3 As New TableCell
-        If Session.Policy.IsGroupEmployee() Then
+        If Session.Policy.IsEnterpriseEdition() Then
             GetBusUnitDropdown().ShowEditor(datacell3)
         End If
 
@@ -227,7 +227,7 @@ Friend NotInheritable Class OrganisationListPage
         Dim dataRow As New TableRow()
         dataRow.Cells.Add(datacell1)
         dataRow.Cells.Add(datacell2)
-        If Session.Policy.IsGroupEmployee() Then
+        If Session.Policy.IsEnterpriseEdition() Then
             dataRow.Cells.Add(datacell3)
         End If
         dataRow.Cells.Add(datacell4)

@@ -218,7 +218,7 @@ Friend NotInheritable Class DocumentTypeField
         MyBase.New(DataNode.QualifyWithHash("doc_document", "doctype"), False)
     End Sub
 
-    Protected Overrides Function MakeKey(ByVal fieldDefs As DataNode) As String
+    Protected Overrides Function GetCacheKey(ByVal fieldDefs As DataNode) As String
         Return Me.FieldName
     End Function
     Protected Overrides Function CreateField(ByVal fieldDefs As DataNode) As EntityField
@@ -332,8 +332,8 @@ Friend NotInheritable Class EnvironmentSettingsScreen
         Dim blankRow As New WebControls.TableRow
         table.Rows.Add(blankRow)
 
-        addRowToTable(table, "Current Culture", Threading.Thread.CurrentThread.CurrentCulture.DisplayName & If(String.IsNullOrEmpty(Me.Session.Renderer.CurrentCultureDescription), "", " (" & Me.Session.Renderer.CurrentCultureDescription & ")"))
-        addRowToTable(table, "Current UI Culture", Threading.Thread.CurrentThread.CurrentUICulture.DisplayName & If(String.IsNullOrEmpty(Me.Session.Renderer.CurrentUICultureDescription), "", " (" & Me.Session.Renderer.CurrentUICultureDescription & ")"))
+        addRowToTable(table, "Current Culture", Threading.Thread.CurrentThread.CurrentCulture.DisplayName & If(String.IsNullOrEmpty(Me.Session.Renderer.CultureSource), "", " (" & Me.Session.Renderer.CultureSource & ")"))
+        addRowToTable(table, "Current UI Culture", Threading.Thread.CurrentThread.CurrentUICulture.DisplayName & If(String.IsNullOrEmpty(Me.Session.Renderer.UICultureSource), "", " (" & Me.Session.Renderer.UICultureSource & ")"))
         formatTableWithBlankRow(table)
 
         ' A fixed sample value shows the culture's currency format. Under en-US, 12345.678 shows
@@ -345,7 +345,7 @@ Friend NotInheritable Class EnvironmentSettingsScreen
         addRowToTable(table, "Long Date", System.DateTime.Now.ToLongDateString())
         formatTableWithBlankRow(table)
 
-        addRowToTable(table, "Server Supported Cultures (English Only)", String.Join(",", Me.Session.Policy.GetDefinedCultureDisplayNames()))
+        addRowToTable(table, "Server Supported Cultures (English Only)", String.Join(",", Me.Session.Policy.GetEnglishCultures()))
         addRowToTable(table, "Browser Preferred Cultures", String.Join(",", Me.Session.Columns))
         formatTableWithBlankRow(table)
 
@@ -362,7 +362,7 @@ Friend NotInheritable Class EnvironmentSettingsScreen
             Dim cell As New WebControls.TableCell
             row.Cells.Add(cell)
 
-            cell.Controls.Add(New ReturnToPreviousItem(ReturnToPreviousItem.DisplayMode.Button))
+            cell.Controls.Add(New ReturnToPreviousItem(ReturnToPreviousItem.ReturnButtonKind.Button))
         End If
     End Sub
     Protected Overrides Sub ProcessEvent(ByVal request As System.Web.HttpRequest, ByVal response As System.Web.HttpResponse, ByVal nextuIAction As String, ByVal value As String, ByVal value2 As String)
@@ -537,7 +537,7 @@ Friend NotInheritable Class WorkflowProcessingScreen
     ''' </summary>
     Private Sub CheckWorkflowLock()
         'Place the lock on the workflow definition to avoid edits happening while this screen is executing.
-        If Not Me.Session.Options.CheckLock(DataNode.QualifyName("wf_process") & "/locks/Edit", "", 0) Then
+        If Not Me.Session.Options.controlVisible(DataNode.QualifyName("wf_process") & "/locks/Edit", "", 0) Then
             DenyAccess()
         End If
     End Sub

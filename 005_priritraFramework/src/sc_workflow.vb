@@ -13,7 +13,7 @@ Friend NotInheritable Class RoleTargetResolver
 
 	End Sub
 
-	Protected Overrides Function __ned049ccacd016e122614bdd2(ByVal r As DataNode) As String
+	Protected Overrides Function GetCacheKey(ByVal r As DataNode) As String
 
 		' The key joins the field name, role_ns and role_ref, so rows with the same target yield
 		' the same key.
@@ -53,7 +53,7 @@ Friend NotInheritable Class RoleTargetResolver
 			Next
 
 			If user IsNot Nothing Then
-				r.SetItemValue(DataNode.QualifyVirtual("workflow_target", "target_name"), user.akk())
+				r.SetItemValue(DataNode.QualifyVirtual("workflow_target", "target_name"), user.UserName())
 				r.SetItemValue(DataNode.QualifyVirtual("workflow_target", "email_address"), user.GetText("user_email"))
 				r.SetItemValue(DataNode.QualifyVirtual("workflow_target", "email_format"), user.GetText("email_format"))
 				r.SetItemValue(DataNode.QualifyVirtual("workflow_target", "target_key"), "USER," & user.GetText("user_id"))
@@ -114,7 +114,7 @@ Friend NotInheritable Class EndDateScheduleResolver
 
 	End Sub
 
-	Protected Overrides Function __ned049ccacd016e122614bdd2(ByVal r As DataNode) As String
+	Protected Overrides Function GetCacheKey(ByVal r As DataNode) As String
 
 		Return "X"
 

@@ -321,7 +321,7 @@ Friend NotInheritable Class AcknowledgeReminderScreen
         Else
             Dim schedule As ScheduleEntity = GetReminder().GetSchedule()
             Dim source As WorkflowSource = schedule.GetSourceEntity()
-            result = Not Session.Options.CanAccess(source)
+            result = Not Session.Options.CheckSelect(source)
         End If
         Return result
     End Function
@@ -332,7 +332,7 @@ Friend NotInheritable Class AcknowledgeReminderScreen
             Dim listName As String = EntityList.QualifyListName("AcknowledgeEvent")
             ' GetReminder runs CInt on the id, so IsValidReminder must check IsNumeric before
             ' calling it or a non-numeric id would throw. Only the first row of the query is kept.
-            Dim query As ScheduleEventQuery = New ScheduleEventQuery(connection, listName, CInt(_reminderId), ScheduleEventQuery.QueryMode.Default)
+            Dim query As ScheduleEventQuery = New ScheduleEventQuery(connection, listName, CInt(_reminderId), ScheduleEventQuery.na.EventId)
             query.Load()
             For Each entry As WorkflowScheduleEvent2 In query
                 _cachedRecord = CType(entry.GetRecord(), WorkflowScheduleEvent)
@@ -349,7 +349,7 @@ Friend NotInheritable Class AcknowledgeReminderScreen
         Return False
     End Function
 
-    Protected Overrides Function __nc7abacf5aef1c2efc265488f() As Boolean
+    Protected Overrides Function ValidatesScreenCounter() As Boolean
         Return False
     End Function
 

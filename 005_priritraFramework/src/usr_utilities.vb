@@ -247,6 +247,52 @@ Friend Class UserGroup2 : Inherits EntityList
 	End Sub
 End Class
 
+''' <summary>
+''' A user's business units: sec_user_group rows whose group is a business unit. Each row is a
+''' PlainRecord, so its record is a SecurityGroupRecord.
+''' </summary>
+Friend NotInheritable Class BusinessUnitCollection : Inherits UserGroup2
+
+	Public Sub New(ByVal om As DbConnectionSettings, ByVal task As String)
+		MyBase.New(om, task)
+	End Sub
+
+	Public Sub New(ByVal oOM As DbConnectionSettings, ByVal task As String, ByVal rowDef As UserRecord2)
+		MyBase.New(oOM, task, rowDef)
+	End Sub
+
+	Protected Overrides Function CreateNewEntity() As DataFieldBase
+		Return New PlainRecord(Me._database)
+	End Function
+
+	Protected Overrides Function CreateEntity(ByVal rdr As IDataReader) As DataFieldBase
+		Return New PlainRecord(Me._database, rdr)
+	End Function
+
+	Protected Overrides Function CreateInstance() As EntityList
+		Return New BusinessUnitCollection(Me._database, Me._xmlNamespace)
+	End Function
+
+	Public Sub FilterBusUnits()
+		' Keeps only groups whose is_bus_unit is "Y".
+		Me._queryBuilder.AddCondition("is_bus_unit", CompareOperator.Equals, New TextProperty("dummy", "Y"))
+	End Sub
+
+	''' <summary>
+	''' Keeps only the units the given user belongs to.
+	''' </summary>
+	Public Sub SetSecurityOptions(ByVal options As UserRecord2)
+		Me._queryBuilder.AppendInClause("sec_group_id", options.GetBusinessUnits())
+	End Sub
+
+	''' <summary>
+	''' Keeps only the units of the given list.
+	''' </summary>
+	Public Sub RestrictTo(ByVal units As BusUnitList)
+		Me._queryBuilder.AppendInClause("sec_group_id", units)
+	End Sub
+End Class
+
 Friend NotInheritable Class ApplicationLogEntry : Inherits DataNode
 
 	Public Sub New(ByVal om As DbConnectionSettings, ByVal rdr As IDataReader)

@@ -199,13 +199,13 @@ Namespace DataManager
             ' "0.0.0" as the source version means a fresh database, so the header says create
             ' rather than upgrade.
             If updateScript.UpgradeFrom = "0.0.0" Then
-                AppendCommentLine("Database update script for " & updateScript.Dictionary.DatabaseName & _
+                AppendCommentLine("Database update script for " & updateScript.Dictionary._applicationName & _
                     " to create version " & updateScript.UpgradeTo & ".", " "c)
             Else
                 If updateScript.UpgradeFrom = "CUSTOM" Then
                     AppendCommentLine("Custom database update script", " "c)
                 Else
-                    AppendCommentLine("Database update script for " & updateScript.Dictionary.DatabaseName & _
+                    AppendCommentLine("Database update script for " & updateScript.Dictionary._applicationName & _
                         " to upgrade from version " & updateScript.UpgradeFrom & " to version " & updateScript.UpgradeTo & ".", " "c)
                 End If
             End If
@@ -311,7 +311,7 @@ Namespace DataManager
         ''' to NOT NULL through AppendColumnChange. Any other caller passing True gets a nullable
         ''' definition.
         ''' </summary>
-        Friend Overridable Sub AppendColumnDefinition(ByVal myColumn As ColumnDefinition, ByVal altTablemode As Boolean)
+        Friend Overridable Sub AppendColumnDefinition(ByVal myColumn As ColumnDefinition, Optional ByVal altTablemode As Boolean = False)
             Dim s1 As System.Text.StringBuilder
             Dim isnotnull As Boolean
             s1 = scriptBuilder

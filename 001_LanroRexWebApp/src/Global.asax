@@ -1,0 +1,1 @@
+<%@ Application Language="C#" Inherits="LanroRex.WebApp.Global_asax" %>
