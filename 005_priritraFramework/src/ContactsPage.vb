@@ -123,7 +123,7 @@ Friend NotInheritable Class ContactsPage
 
             ' Decide which organisations to list
             Dim availableOrgs As OrganisationRecord
-            ' Enterprise edition lists only organisations in business units passing the ako View
+            ' Enterprise edition lists only organisations in business units passing the GetValidLists View
             ' check, excluding the default group.
             If Session.Policy.IsEnterpriseEdition() Then
                 Dim viewStruct As String = DataNode.QualifyName("co_organisation") & "/locks/View"

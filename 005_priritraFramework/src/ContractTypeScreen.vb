@@ -31,7 +31,7 @@ Friend NotInheritable Class ContractTypeScreen
     Dim pnlStatuses As FieldCollection = AddSection("Statuses", "Define Statuses Available for this contract type")
 
     Dim pnlBu As FieldCollection = Nothing
-    ' pnlBu stays Nothing unless cvr is set. The business-unit block below uses the same test, so
+    ' pnlBu stays Nothing unless IsEnterpriseEdition is set. The business-unit block below uses the same test, so
     ' it never adds to a Nothing panel.
     If Session.Policy.IsEnterpriseEdition() Then
       pnlBu = AddSection("Business Units", "Define which business units may use this contract type")
@@ -44,7 +44,7 @@ Friend NotInheritable Class ContractTypeScreen
       .AddItem(New TextFieldControl("Description", DataNode.QualifyWithHash("cm_contract_type", "contr_type_descr"), Record, True, 50, Session, Me))
       oBuEditForm = Nothing
 
-      ' oBuEditForm is only loaded under cvr. The later loop over it uses the same guard.
+      ' oBuEditForm is only loaded under IsEnterpriseEdition. The later loop over it uses the same guard.
       If Session.Policy.IsEnterpriseEdition() Then
         Dim oParentNode As SecurityGroup = Nothing
         Dim session_id As String = ""
@@ -301,7 +301,7 @@ Friend NotInheritable Class ContractTypeScreen
     If Me._dateScheduleList Is Nothing Then
       Me._dateScheduleList = New ScheduleType2(Me.Session.GetCurrentConnection, EntityList.QualifyListName("PossibleDates"))
       Dim oColumns As String = DataNode.QualifyName("wf_sched_type") + "/locks/View"
-      ' Schedule dates are always filtered by business unit, regardless of cvr, unlike the other
+      ' Schedule dates are always filtered by business unit, regardless of IsEnterpriseEdition, unlike the other
       ' lookups.
       Me._dateScheduleList.AddBusUnitFilter(Me.Session.Options.GetValidLists((oColumns), ""))
       Me._dateScheduleList.Load()
@@ -373,7 +373,7 @@ Friend NotInheritable Class ContractTypeScreen
 
     pLockAction.SaveAll(CType(Me.Record.GetItemValue(EntityList.QualifyListName("selectedStatusTypes")), EntityList), registerSchedTypes)
 
-    ' The business-unit list is saved even when cvr is off and no business-unit section was built.
+    ' The business-unit list is saved even when IsEnterpriseEdition is off and no business-unit section was built.
     pLockAction.SaveAll(CType(Me.Record.GetItemValue(EntityList.QualifyListName("selectedBusinessUnits")), EntityList), registerSchedTypes)
   End Sub
 

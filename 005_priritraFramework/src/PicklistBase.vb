@@ -101,7 +101,7 @@ Friend MustInherit Class PicklistBase
     For Each l_bo As DataFieldBase In p_bor.GetSortedWith(Me)
 
       ' Returning True from ShowAllRows applies the session-option filter. Returning False shows
-      ' every row. Or does not short-circuit, so alb is still called for every row.
+      ' every row. Or does not short-circuit, so CheckSelect is still called for every row.
       If Not ShowAllRows() Or Permissions.Options.CheckSelect(l_bo.GetRecord()) Then
 
         Dim bln_alert As Boolean = False

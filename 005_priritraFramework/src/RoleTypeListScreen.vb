@@ -8,7 +8,7 @@ Friend NotInheritable Class RoleTypeListScreen
 
         MyBase.AddColumn(FieldKind2.Link, "", "Role Type")
         MyBase.AddColumn(FieldKind2.Text, "role_ns", "Source")
-        ' The Business Unit column appears only when Session.Policy.cvr() returns True.
+        ' The Business Unit column appears only when Session.Policy.IsEnterpriseEdition() returns True.
         If Session.Policy.IsEnterpriseEdition() Then
             MyBase.AddColumn(FieldKind2.Text, "bus_unit_id", "Business Unit")
         End If

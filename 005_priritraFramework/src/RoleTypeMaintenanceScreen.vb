@@ -37,7 +37,7 @@ Friend NotInheritable Class RoleTypeMaintenanceScreen
     If Session.Policy.IsEnterpriseEdition() Then
 
       ' appCode stays empty for any mode other than these three and is still passed to
-      ' Session.Options.ako.
+      ' Session.Options.GetValidLists.
       appCode = ""
       Select Case DefaultMode
 

@@ -103,8 +103,8 @@ Friend NotInheritable Class SessionBootstrap
                     End Try
 
                     If Not sessFailed Then
-                        ' Both checks must pass. With And rather than AndAlso, akx() is called
-                        ' even when akh(...) returns False.
+                        ' Both checks must pass. With And rather than AndAlso, IsActive() is called
+                        ' even when controlVisible(...) returns False.
                         If webSession.Options.controlVisible("http://www.priritra.com/ns/locks/contractmanager/main", "", 0) _
                                And webSession.Options.IsActive() Then
 

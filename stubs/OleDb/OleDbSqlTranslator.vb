@@ -17,7 +17,8 @@
 '        ALTER TABLE t DROP CONSTRAINT pk -> DROP INDEX pk, DROP INDEX t.i / DROP INDEX i ON t -> DROP INDEX i,
 '        ALTER TABLE t ALTER COLUMN ... / MODIFY ... -> nothing (SQLite columns take any type; NOT NULL is not added later),
 '        sp_rename 't.old', 'new' (and the adapter's sp_rename 't.old TO new ...) -> ALTER TABLE t RENAME COLUMN old TO new,
-'        exec sp_addextendedproperty ... -> nothing (SQLite keeps no descriptions).
+'        exec sp_addextendedproperty ... -> nothing (SQLite keeps no descriptions),
+'        CREATE PROCEDURE ... -> nothing (OleDbCommand does the one procedure's work itself).
 ' Text in quotes and comments is left as it is.
 Namespace Global.System.Data.OleDb
 
@@ -48,6 +49,7 @@ Namespace Global.System.Data.OleDb
 
             ' statements SQLite has no counterpart for
             code = Replace(code, "\b(?:exec(?:ute)?\s+)?sp_addextendedproperty\b[^;]*", "")
+            code = Replace(code, "^\s*CREATE\s+PROC(?:EDURE)?\b[\s\S]*", "")
             code = Replace(code, "\bALTER\s+TABLE\s+[\w\[\]\.]+\s+(?:ALTER\s+COLUMN|MODIFY)\b[^;]*", "")
             ' renames
             code = Text.RegularExpressions.Regex.Replace(code, "\b(?:exec(?:ute)?\s+)?sp_rename\s+" & Lit & "\s*,\s*" & Lit & "(?:\s*,\s*" & Lit & ")?", AddressOf RenameWellFormed, Opt)
