@@ -39,9 +39,9 @@ Friend Module IISTools
 
     Public Function GetAppPhysicalPath() As String
         ' CodeBase is a file URI. Path.GetDirectoryName turns its slashes into backslashes and
-        ' leaves a "file:\" prefix, which the next line strips.
+        ' leaves a "file:\" prefix (under Mono "file:" before the rooted path), which the next line strips.
         Dim appPath As String = Path.GetDirectoryName([Assembly].GetExecutingAssembly.GetName().CodeBase) & "\web"
-        appPath = appPath.Replace("file:\", "")
+        appPath = appPath.Replace("file:\", "").Replace("file:", "")
 
         ' No trailing backslash is kept. CreateWebApplication stores this path in IIS, and the
         ' Application* lookups append IDENTIFYING_FILE, which starts with "\", directly to it.
@@ -53,7 +53,7 @@ Friend Module IISTools
         ' returned without checking that it exists.
         If Not Directory.Exists(appPath) Then
             appPath = Path.GetDirectoryName([Assembly].GetExecutingAssembly.GetName().CodeBase) & "\..\web"
-            appPath = appPath.Replace("file:\", "")
+            appPath = appPath.Replace("file:\", "").Replace("file:", "")
             If appPath.EndsWith("\") Then
                 appPath = appPath.Substring(0, appPath.Length - 1)
             End If
@@ -62,8 +62,9 @@ Friend Module IISTools
 
         ' Collapses ".." segments as text: each ".." is dropped together with the segment before
         ' it, repeating until none remain. Example: "C:\Setup\bin\..\web" becomes "C:\Setup\web".
-        ' A ".." in the first position has no segment before it and is dropped alone.
-        Dim folders() As String = appPath.Split("\".ToCharArray())
+        ' A ".." in the first position has no segment before it and is dropped alone. Mono's "/"
+        ' separators split too, and the path is joined again with "\".
+        Dim folders() As String = appPath.Split("\/".ToCharArray())
         While Array.IndexOf(folders, "..") >= 0
             Dim parentDirIndex As Integer = Array.IndexOf(folders, "..")
             Dim newfolders As New List(Of String)
@@ -268,12 +269,18 @@ Friend Module IISTools
     Private Sub SetWebAppNtfsPermissions(ByVal dirpath As String)
         ' A missing folder is skipped and no permissions are set.
         If Directory.Exists(dirpath) Then
-            Dim dirinfo As New DirectoryInfo(dirpath)
-            Dim dirsecurity As DirectorySecurity = dirinfo.GetAccessControl
-            For Each accesRule As FileSystemAccessRule In GetAccessRules()
-                dirsecurity.AddAccessRule(accesRule)
-            Next
-            Directory.SetAccessControl(dirinfo.FullName, dirsecurity)
+            ' A file system without NTFS permissions (Mono has none) is reported, and the
+            ' application is created all the same.
+            Try
+                Dim dirinfo As New DirectoryInfo(dirpath)
+                Dim dirsecurity As DirectorySecurity = dirinfo.GetAccessControl
+                For Each accesRule As FileSystemAccessRule In GetAccessRules()
+                    dirsecurity.AddAccessRule(accesRule)
+                Next
+                Directory.SetAccessControl(dirinfo.FullName, dirsecurity)
+            Catch ex As Exception
+                WarningPrompt("The permissions of " & dirpath & " could not be set: Everyone must be able to read and execute its files." & vbCrLf & vbCrLf & ex.Message)
+            End Try
         End If
 
     End Sub
@@ -383,8 +390,13 @@ Friend Module IISTools
             .Arguments = "-s """ & path.Replace("""", "") & """"
             .CreateNoWindow = True
         End With
-        ' Returns as soon as the process starts. The exit code is not checked.
-        Process.Start(regiisNet20Process)
+        ' Returns as soon as the process starts. The exit code is not checked. A program that
+        ' can't be started is reported.
+        Try
+            Process.Start(regiisNet20Process)
+        Catch ex As Exception
+            WarningPrompt("ASP.NET script maps could not be registered: " & regiisNet20Process.FileName & " " & regiisNet20Process.Arguments & vbCrLf & vbCrLf & ex.Message)
+        End Try
 
     End Sub
 
@@ -414,7 +426,11 @@ Friend Module IISTools
 
             .CreateNoWindow = Not showWindows
         End With
-        Process.Start(regiisNet20Process)
+        Try
+            Process.Start(regiisNet20Process)
+        Catch ex As Exception
+            WarningPrompt("ASP.NET could not be registered with IIS: " & regiisNet20Process.FileName & " " & regiisNet20Process.Arguments & vbCrLf & vbCrLf & ex.Message)
+        End Try
     End Sub
 
     Public Function GetAspDotNetVersion() As String

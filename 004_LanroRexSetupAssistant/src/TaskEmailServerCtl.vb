@@ -49,8 +49,9 @@ Friend Class TaskEmailServerCtl
                 client.Credentials = New NetworkCredential(SmtpLoginId, SmtpPassword, SmtpDomain)
             End If
         Else
-            ' Without login, the client sends the current Windows user's default credentials.
-            client.UseDefaultCredentials = True
+            ' Without login, the client sends the current Windows user's default credentials (set as
+            ' Credentials: Mono's SmtpClient refuses UseDefaultCredentials = True).
+            client.Credentials = CredentialCache.DefaultNetworkCredentials
         End If
         '
         Try

@@ -20,9 +20,9 @@ Class TaskRegisterDotNet : Inherits SetupTask
 
     Private Sub VerifyAspDotNet()
         Dim checkClient As New InstallCheckSoapClient
-        ' Points the client at the installed site's URL instead of its default endpoint, so the
-        ' test hits that site.
-        checkClient.Endpoint.Address = New EndpointAddress(IISTools.ApplicationUrl)
+        ' Points the client at the service of the installed site instead of its default endpoint,
+        ' so the test hits that site.
+        checkClient.Endpoint.Address = New EndpointAddress(IISTools.ApplicationUrl & "/InstallCheck.asmx")
         Try
             ' Getting 6 back from 2 × 3 shows the site ran the service; any other answer counts as
             ' Invalid.

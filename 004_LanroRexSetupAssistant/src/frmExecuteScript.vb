@@ -65,8 +65,8 @@ Friend Class frmExecuteScript
             Case ScriptTypeEnum.LanroRexInstallerScript
                 Dim ExecutionPath As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase)
                 ' CodeBase is a file URI, so GetDirectoryName returns a path starting with
-                ' "file:\", which is stripped here.
-                ExecutionPath = ExecutionPath.Replace("file:\", "")
+                ' "file:\" (under Mono "file:" before the rooted path), which is stripped here.
+                ExecutionPath = ExecutionPath.Replace("file:\", "").Replace("file:", "")
                 p.StartInfo.FileName = ExecutionPath & "\" & scriptConf.script
 
             Case ScriptTypeEnum.PackageManagerArguments

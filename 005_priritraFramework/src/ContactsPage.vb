@@ -61,7 +61,7 @@ Friend NotInheritable Class ContactsPage
         ' When the active checkbox caused the postback, the counterparty is cleared because it may
         ' not be in the new list. Otherwise the posted selection is read. This relies on an
         ' earlier PrepareTable having created _counterpartyList.
-        If controlName = "autopostback" And eventName = "edit_http://www.priritra.com/ns/data/dummy#search_active" Then
+        If controlName = "autopostback" And eventName = "edit_" & _filterRecord.GetQualifiedName("search_active") Then
             _filterRecord.SetValue("organisation_id", Nothing)
         Else
             Me._counterpartyList.LoadPostedValue(request)

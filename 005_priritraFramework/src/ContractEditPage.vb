@@ -418,25 +418,25 @@ Friend NotInheritable Class ContractEditPage
 
   ''' <summary>
   ''' Queues every dependent record onto the persister. Roles and text fields are saved first, then
-  ''' related contracts, the counterparty, its contacts and documents. isNew decides whether
-  ''' schedules and events are inserted or reordered.
+  ''' related contracts, the counterparty, its contacts and documents. isDelete (True when
+  ''' EditScreen deletes the contract) decides whether schedules and events are deleted or reordered.
   ''' </summary>
-  Protected Overrides Sub ExecuteLoad(ByVal persister As DataPersister, ByVal isNew As Boolean)
+  Protected Overrides Sub ExecuteLoad(ByVal persister As DataPersister, ByVal isDelete As Boolean)
 
     ' Save the contract roles.
     Dim rolstr As XmlBackedProperty = CType(Me.Record.FindItem(EntityList.QualifyListName("ContractRoles"), False), XmlBackedProperty)
-    persister.SaveAll(CType(rolstr.GetValue(), EntityList), isNew)
+    persister.SaveAll(CType(rolstr.GetValue(), EntityList), isDelete)
 
     ' Get the contract text fields
     Dim txts As EntityList = CType(Me.Record.GetItemValue(EntityList.QualifyListName("ContractTextFields")), EntityList)
-    persister.SaveAll(txts, isNew)
+    persister.SaveAll(txts, isDelete)
 
     ' Handle any child or master related contract changes.
     Dim relcont As EntityList = CType(Me.Record.GetItemValue(EntityList.QualifyListName("ChildContracts")), EntityList)
     relcont.MarkAll("master_contract_id")
 
-    If isNew Then
-      ' The contract is new.
+    If isDelete Then
+      ' The contract is being deleted: its events and schedules are deleted with it.
       persister.SaveAll(CType(Me.Record.GetItemValue(EntityList.QualifyListName("ContractEvents")), EntityList), True)
       persister.SaveAll(CType(Me.Record.GetItemValue(EntityList.QualifyListName("ContractSchedules")), EntityList), True)
       ' We must pass over all children contracts and ensure that each does not have a master link.
@@ -494,7 +494,7 @@ Friend NotInheritable Class ContractEditPage
     End If
 
     ' Find any counterparty contacts that were entered.
-    If Not isNew And Me.Record.HasValue(DataNode.QualifyVirtual("cm_contract", "new_counterparty_contacts")) Then
+    If Not isDelete And Me.Record.HasValue(DataNode.QualifyVirtual("cm_contract", "new_counterparty_contacts")) Then
       Dim newContacts As EntityList = CType(Me.Record.GetItemValue(DataNode.QualifyVirtual("cm_contract", "new_counterparty_contacts")), EntityList)
       Dim contactPersons As EntityList = CType(Me.Record.GetItemValue(EntityList.QualifyListName("ContractRoles")), EntityList)
 

@@ -478,7 +478,7 @@ Friend NotInheritable Class ContractSearch
 	Public Sub RequireContractTypeRole()
 		' Matches contracts whose type has a role with selectionOption other than 'N', where that
 		' role has a user assigned on the contract.
-		Me._queryBuilder.AddExists("select * FROM CM_contract_type_role WHERE CM_contract_type_role.contract_type_id = CM_contract.contract_type_id AND CM_Contract_type_role.selectionOption <> 'N' AND EXISTS (select * FROM CM_contract_role WHERE CM_contract_role.contract_id = CM_contract.contract_id AND CM_contract_role.role_type_id = CM_contract_type_role.role_type_id AND CM_contract_role.role_ns = 'http://www.priritra.com/ns/data/sec_user#user_id' AND role_ref IS NOT NULL)")
+		Me._queryBuilder.AddExists("select * FROM CM_contract_type_role WHERE CM_contract_type_role.contract_type_id = CM_contract.contract_type_id AND CM_Contract_type_role.selectionOption <> 'N' AND EXISTS (select * FROM CM_contract_role WHERE CM_contract_role.contract_id = CM_contract.contract_id AND CM_contract_role.role_type_id = CM_contract_type_role.role_type_id AND CM_contract_role.role_ns = '" & DataNode.QualifyWithHash("sec_user", "user_id") & "' AND role_ref IS NOT NULL)")
 	End Sub
 
 	Public Sub FilterRoleTypeAssigned(ByVal roleTypeId As Integer)
@@ -498,7 +498,7 @@ Friend NotInheritable Class ContractSearch
 	Public Sub FilterUnassignedContractTypeRoles()
 		' The opposite test: the contract type has such a role, but no user is assigned to it on
 		' the contract.
-		Me._queryBuilder.AddExists("select * FROM CM_contract_type_role WHERE CM_contract_type_role.contract_type_id = CM_contract.contract_type_id AND CM_Contract_type_role.selectionOption <> 'N' AND NOT EXISTS (select * FROM CM_contract_role WHERE CM_contract_role.contract_id = CM_contract.contract_id AND CM_contract_role.role_type_id = CM_contract_type_role.role_type_id AND CM_contract_role.role_ns = 'http://www.priritra.com/ns/data/sec_user#user_id' AND role_ref IS NOT NULL)")
+		Me._queryBuilder.AddExists("select * FROM CM_contract_type_role WHERE CM_contract_type_role.contract_type_id = CM_contract.contract_type_id AND CM_Contract_type_role.selectionOption <> 'N' AND NOT EXISTS (select * FROM CM_contract_role WHERE CM_contract_role.contract_id = CM_contract.contract_id AND CM_contract_role.role_type_id = CM_contract_type_role.role_type_id AND CM_contract_role.role_ns = '" & DataNode.QualifyWithHash("sec_user", "user_id") & "' AND role_ref IS NOT NULL)")
 	End Sub
 
 	Public Sub SearchRoleTypeAssignments(ByVal roleTypeId As Integer)

@@ -139,7 +139,7 @@ Friend Enum FieldKind
     [Equals] = EqualTo
     Equal = EqualTo
     Column = EqualTo
-    Foreign_Key = Present
+    Foreign_Key = Missing
 End Enum
 
 Friend Enum ScreenMode
@@ -158,7 +158,7 @@ Friend Enum MessageKind
     NewLine = 2
     RecordSaved = 3
     Enm = List
-    [Error] = List
+    [Error] = Message
     DatabaseError = List
     Enw = Message
     Validation = Message

@@ -152,7 +152,7 @@ Friend NotInheritable Class ReminderProcessor
       pEvent.SetValue("escalated_to", newEvent.GetRawValue("reminder_sent_to"))
       pEvent.SetValue("reminder_status", "E")
 
-    ElseIf newEvent.GetRawValue("reminder_status").ToString() = "X" Then
+    ElseIf CStr(newEvent.GetRawValue("reminder_status")) = "X" Then
 
       pEvent.SetValue("reminder_status", "C")
 

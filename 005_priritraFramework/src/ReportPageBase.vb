@@ -52,7 +52,7 @@ Friend MustInherit Class ReportPageBase
             Dim bytes As Byte()
             bytes = xstream.ToArray()
 
-            .AppendHeader("Content-Length", bytes.Length.ToString() + ";")
+            .AppendHeader("Content-Length", bytes.Length.ToString())
             .BinaryWrite(bytes)
             .Flush()
             .Close()

@@ -35,7 +35,7 @@ Friend NotInheritable Class ScheduleType
 
     Public Overrides Function GetPathParts() As String()
         Dim parts(0) As String
-        parts(0) = DataNode.QualifyWithHash("wf_sched_type", "sched_type_id")
+        parts(0) = "sched_type_id"
         Return parts
     End Function
     Public Overrides Function GetPathSegments() As String()

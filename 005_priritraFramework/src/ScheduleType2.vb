@@ -65,7 +65,7 @@ Friend NotInheritable Class ScheduleType2
 
         ' Correlated to the outer WF_sched_type row. A type passes only if some contract in the
         ' allowed units has a schedule of that type.
-        Dim sql As String = "SELECT 1 FROM CM_contract, WF_schedule WHERE " & strCriteria & " AND CM_contract.contract_id = WF_schedule.source_ref AND WF_schedule.source_ns = 'http://www.priritra.com/ns/data/cm_contract#contract_id' AND WF_Schedule.sched_type_id = WF_sched_type.sched_type_id"
+        Dim sql As String = "SELECT 1 FROM CM_contract, WF_schedule WHERE " & strCriteria & " AND CM_contract.contract_id = WF_schedule.source_ref AND WF_schedule.source_ns = '" & DataNode.QualifyWithHash("cm_contract", "contract_id") & "' AND WF_Schedule.sched_type_id = WF_sched_type.sched_type_id"
         Me._queryBuilder.AddExists(sql)
 
     End Sub

@@ -183,7 +183,7 @@ Friend MustInherit Class ScreenBase
         '       (ie. if we have re-entered a screen take a safer tack and think extra
         '        carefully before potentially allowing an update to occur)
 
-        For Each key As String In httpRequest.Params
+        For Each key As String In httpRequest.Params.AllKeys
 
             ' These server variables are left out of the snapshot, so they never count as a
             ' parameter change.

@@ -147,7 +147,7 @@ Friend NotInheritable Class UserMaintenanceScreen
             _editingUnits = New BusinessUnitCollection(Session.GetCurrentConnection(), EntityList.QualifyListName("EditingUserBusinessUnits"))
             For Each lobjUnitEntry In lobjAllUnits
                 lobjUnit = CType(lobjUnitEntry.GetRecord(), SecurityGroupRecord)
-                If Session.Options.controlVisible("http://www.priritra.com/ns/data/sec_user/locks/Edit", "", lobjUnit.GetBusUnitId()) Then
+                If Session.Options.controlVisible(DataNode.QualifyName("sec_user") & "/locks/Edit", "", lobjUnit.GetBusUnitId()) Then
                     CType(_editingUnits, UserGroup2).AddEntity(CType(lobjUnitEntry, DataFieldBase))
                 End If
             Next

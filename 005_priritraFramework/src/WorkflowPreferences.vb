@@ -212,12 +212,13 @@ Friend NotInheritable Class WorkflowPreferences
     End Sub
 
     ''' <summary>
-    ''' Without login the client uses default credentials. With login, the domain is passed only
+    ''' Without login the client sends no credentials (Mono has no Windows default credentials and
+    ''' its SmtpClient refuses UseDefaultCredentials = True). With login, the domain is passed only
     ''' when it is non-empty.
     ''' </summary>
     Public Sub ApplySmtpCredentials(ByVal client As System.Net.Mail.SmtpClient)
         If Me.IsSmtpLoginRequired = False Then
-            client.UseDefaultCredentials = True
+            client.Credentials = Nothing
         Else
             client.UseDefaultCredentials = False
             Dim domain As String = GetSmtpLoginDomain()
@@ -249,7 +250,7 @@ Friend NotInheritable Class WorkflowPreferences
             End If
             Exit Sub
         End If
-        client.UseDefaultCredentials = True
+        client.Credentials = Nothing
 
 
     End Sub

@@ -82,7 +82,7 @@ Friend MustInherit Class FileDownload
         response.ContentType = Me.GetMimeType(fileName)
         Dim info As New System.IO.FileInfo(GetFilePath())
         Dim length As Long = info.Length
-        response.AppendHeader("Content-Length", length.ToString() & ";")
+        response.AppendHeader("Content-Length", length.ToString())
         response.WriteFile(GetFilePath())
         response.Flush()
         response.Close()

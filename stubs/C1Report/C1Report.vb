@@ -47,6 +47,9 @@ Namespace C1.C1Report
         Public Text As String
         Public LinkTarget As String
         Friend Section As Integer
+        Friend Left As Integer
+        Friend Top As Integer
+        Friend Height As Integer
         Friend Calculated As Boolean
         Friend Format As String
         Friend SubreportName As String
@@ -158,6 +161,9 @@ Namespace C1.C1Report
                 f.Name = ChildText(fn, "Name")
                 f.Text = ChildText(fn, "Text")
                 f.Section = CInt(Val(ChildText(fn, "Section")))
+                f.Left = CInt(Val(ChildText(fn, "Left")))
+                f.Top = CInt(Val(ChildText(fn, "Top")))
+                f.Height = CInt(Val(ChildText(fn, "Height")))
                 f.Calculated = ChildText(fn, "Calculated") = "-1"
                 f.Format = ChildText(fn, "Format")
                 f.SubreportName = ChildText(fn, "Subreport")
@@ -261,15 +267,14 @@ Namespace C1.C1Report
             Return rows
         End Function
 
-        ''' <summary>One line (plain text) or one paragraph (HTML) per section and record.</summary>
+        ''' <summary>One line (plain text) or one paragraph (HTML) per section and record, fields in reading order (InReadingOrder).</summary>
         Private Sub WriteSection(ByVal writer As TextWriter, ByVal html As Boolean, ByVal sectionType As Integer, ByVal row As Dictionary(Of String, Object), ByVal scope As List(Of Dictionary(Of String, Object)))
             If _hiddenSections.Contains(sectionType) Then
                 Return
             End If
             Dim parts As New List(Of String)
             Dim subreports As New List(Of Field)
-            For Each f As Field In _fields
-                If f.Section <> sectionType Then Continue For
+            For Each f As Field In InReadingOrder(sectionType)
                 If f.Subreport IsNot Nothing Then
                     subreports.Add(f)
                     Continue For
@@ -307,6 +312,24 @@ Namespace C1.C1Report
                 If html Then writer.WriteLine("</div>")
             Next
         End Sub
+
+        ''' <summary>
+        ''' The section's fields as lines are read: a field whose top lies within the height of the first
+        ''' field of the current line joins that line; each line from left to right.
+        ''' </summary>
+        Private Function InReadingOrder(ByVal sectionType As Integer) As List(Of Field)
+            Dim ordered As New List(Of Field)
+            Dim line As New List(Of Field)
+            For Each f As Field In _fields.Cast(Of Field)().Where(Function(x) x.Section = sectionType).OrderBy(Function(x) x.Top)
+                If line.Count > 0 AndAlso f.Top >= line(0).Top + Math.Max(line(0).Height, 1) Then
+                    ordered.AddRange(line.OrderBy(Function(x) x.Left))
+                    line.Clear()
+                End If
+                line.Add(f)
+            Next
+            ordered.AddRange(line.OrderBy(Function(x) x.Left))
+            Return ordered
+        End Function
 
         ''' <summary>
         ''' Evaluates a field expression: operands joined by &amp; or +, each a "literal", a column

@@ -2,7 +2,8 @@
 ' OleDbType, which Mono does not implement. The command text is translated by OleDbSqlTranslator
 ' and run by SQLite through Mono.Data.Sqlite; "?" parameters are bound in order, names ignored,
 ' as OLE DB does. A StoredProcedure command named prc_<table>_create inserts its parameters
-' (names without "@" are the columns) into <table>, which is that procedure's work.
+' (names without "@" are the columns) into <table>, which is that procedure's work. CREATE DATABASE [x]
+' makes the file x.db in the data folder (see OleDbConnection.vb).
 ' Only the members the code calls are given, besides what the System.Data.Common base classes require.
 Namespace Global.System.Data.OleDb
 
@@ -163,6 +164,8 @@ Namespace Global.System.Data.OleDb
             Dim sql As String
             If _commandType = CommandType.StoredProcedure Then
                 sql = ProcedureText()
+            ElseIf CreatesDatabase() Then
+                Return Nothing
             Else
                 sql = OleDbSqlTranslator.Translate(_commandText)
             End If
@@ -198,6 +201,22 @@ Namespace Global.System.Data.OleDb
             If TypeOf value Is Decimal Then Return CDec(value).ToString(Globalization.CultureInfo.InvariantCulture)
             If TypeOf value Is Boolean Then Return If(CBool(value), 1, 0)
             Return value
+        End Function
+
+        ''' <summary>
+        ''' CREATE DATABASE [x], sent to a SQL Server: makes the empty file x.db in the data folder, as
+        ''' the server makes the database. One that exists already is refused, as SQL Server does.
+        ''' </summary>
+        Private Function CreatesDatabase() As Boolean
+            Dim m As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Match(_commandText, "^\s*CREATE\s+DATABASE\s+(?:\[((?:[^\]]|\]\])+)\]|(\w+))\s*;?\s*$", Text.RegularExpressions.RegexOptions.IgnoreCase)
+            If Not m.Success Then Return False
+            Dim name As String = If(m.Groups(1).Success, m.Groups(1).Value.Replace("]]", "]"), m.Groups(2).Value)
+            Dim file As String = IO.Path.Combine(OleDbConnection.GetDataFolder(), name & ".db")
+            If IO.File.Exists(file) Then Throw New InvalidOperationException("Database '" & name & "' already exists. Choose a different database name.")
+            Using created As New Global.Mono.Data.Sqlite.SqliteConnection("Data Source=" & file)
+                created.Open()
+            End Using
+            Return True
         End Function
 
         Private Function ProcedureText() As String

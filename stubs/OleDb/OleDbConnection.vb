@@ -144,7 +144,7 @@ Namespace Global.System.Data.OleDb
             _filePath = IO.Path.GetFullPath(_filePath)
         End Sub
 
-        Private Shared Function GetDataFolder() As String
+        Friend Shared Function GetDataFolder() As String
             Dim folder As String = Environment.GetEnvironmentVariable(DataFolderSetting)
             If String.IsNullOrEmpty(folder) Then folder = Global.System.Configuration.ConfigurationManager.AppSettings(DataFolderSetting)
             If String.IsNullOrEmpty(folder) Then

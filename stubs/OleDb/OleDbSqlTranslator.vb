@@ -18,6 +18,8 @@
 '        ALTER TABLE t ALTER COLUMN ... / MODIFY ... -> nothing (SQLite columns take any type; NOT NULL is not added later),
 '        sp_rename 't.old', 'new' (and the adapter's sp_rename 't.old TO new ...) -> ALTER TABLE t RENAME COLUMN old TO new,
 '        exec sp_addextendedproperty ... -> nothing (SQLite keeps no descriptions),
+'        exec sp_addlogin / sp_grantdbaccess / sp_addrolemember ... -> nothing (SQLite has no logins),
+'   master.dbo.sysdatabases                  -> (SELECT 'x' AS name ...), one row per <x>.db file in the data folder
 '        CREATE PROCEDURE ... -> nothing (OleDbCommand does the one procedure's work itself).
 ' Text in quotes and comments is left as it is.
 Namespace Global.System.Data.OleDb
@@ -49,6 +51,8 @@ Namespace Global.System.Data.OleDb
 
             ' statements SQLite has no counterpart for
             code = Replace(code, "\b(?:exec(?:ute)?\s+)?sp_addextendedproperty\b[^;]*", "")
+            code = Replace(code, "\b(?:exec(?:ute)?\s+)?sp_(?:addlogin|grantdbaccess|addrolemember)\b[^;]*", "")
+            code = Text.RegularExpressions.Regex.Replace(code, "\b(?:master\s*\.\s*(?:dbo\s*)?\.\s*)?sysdatabases\b", AddressOf Databases, Opt)
             code = Replace(code, "^\s*CREATE\s+PROC(?:EDURE)?\b[\s\S]*", "")
             code = Replace(code, "\bALTER\s+TABLE\s+[\w\[\]\.]+\s+(?:ALTER\s+COLUMN|MODIFY)\b[^;]*", "")
             ' renames
@@ -177,6 +181,16 @@ Namespace Global.System.Data.OleDb
                 Case "edition" : Return Show("'SQLite'")
                 Case Else : Return "NULL"
             End Select
+        End Function
+
+        ''' <summary>The databases of the server: the .db files of the data folder, as a table of one column, name.</summary>
+        Private Function Databases(ByVal m As Text.RegularExpressions.Match) As String
+            Dim rows As New Collections.Generic.List(Of String)
+            For Each file As String In IO.Directory.GetFiles(OleDbConnection.GetDataFolder(), "*.db")
+                rows.Add("SELECT " & Show(Quote(IO.Path.GetFileNameWithoutExtension(file))) & " AS name")
+            Next
+            If rows.Count = 0 Then Return "(SELECT NULL AS name WHERE 0)"
+            Return "(" & String.Join(" UNION ALL ", rows) & ")"
         End Function
 
         Private Function RenameWellFormed(ByVal m As Text.RegularExpressions.Match) As String

@@ -49,6 +49,7 @@ Public Class QueryAndPersisterTests
             cmd.Parameters.AddWithValue("contr_type_descr", "Lease")
             cmd.Parameters.AddWithValue("bus_unit_id", 7)
             cmd.ExecuteNonQuery()
+            Call New OleDbCommand("INSERT INTO co_organisation (organisation_id, name, active, bus_unit_id) VALUES (1, 'Acme', 'Y', 7)", cxn).ExecuteNonQuery()
         End Using
         Dim db As New DbConnectionSettings("default", "LanroRex", connection)
 
@@ -57,6 +58,7 @@ Public Class QueryAndPersisterTests
         contract.SetValue("title", "Office lease")
         contract.SetValue("contract_type_id", 1)
         contract.SetValue("bus_unit_id", 7)
+        contract.SetValue("other_party_id", 1)
         Dim persister As New DataPersister(db, True, 1)
         persister.QueueEntry(contract, False)
         persister.SaveChanges()

@@ -15,7 +15,7 @@ Public Class UserLimitTests
     Private Shared Function ErrorTexts(ByVal messages As ItemCollection) As List(Of String)
         Dim texts As New List(Of String)
         For Each message As QueryParameters In messages
-            If message.Context = MessageKind.Error Then texts.Add(message.Key)
+            If message.Context = MessageKind.Error AndAlso message.Key <> "" Then texts.Add(message.Key)
         Next
         Return texts
     End Function
