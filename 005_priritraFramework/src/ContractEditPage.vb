@@ -541,7 +541,7 @@ Friend NotInheritable Class ContractEditPage
 
   End Sub
 
-  Public Function GetParentRecord() As DataNode Implements IContractPage.GetTargetObject
+  Public Function GetParentRecord() As DataNode Implements IContractPage.GetDataNode
     Return Me.Definition
   End Function
 
@@ -549,7 +549,7 @@ Friend NotInheritable Class ContractEditPage
 
 #Region " IContractPage implementation "
 
-  Public Function GetContractRecord() As DataNode Implements IContractPage.GetDataNode
+  Public Function GetContractRecord() As DataNode Implements IContractPage.GetTargetObject
     Return Me.Record
   End Function
 

@@ -290,7 +290,7 @@ Friend MustInherit Class DataNode
     ''' semantic Type Namespace Uri of the current node
     ''' </summary>
     Public Function GetNamespacedName() As String
-        Dim uriString As String = "http://www.dataschema.example/ns/data/" & GetItemName()
+        Dim uriString As String = "http://www.priritra.com/ns/data/" & GetItemName()
         Return uriString
     End Function
 
@@ -300,7 +300,7 @@ Friend MustInherit Class DataNode
     ''' <param name="entityType">entity type</param>
     ''' <returns>namespace uri</returns>
     Public Shared Function QualifyName(ByVal entityType As String) As String
-        Dim uriString As String = "http://www.dataschema.example/ns/data/" & entityType
+        Dim uriString As String = "http://www.priritra.com/ns/data/" & entityType
         Return uriString
     End Function
 

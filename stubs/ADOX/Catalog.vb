@@ -1,7 +1,7 @@
 ' Stand-in for ADOX.Catalog (Microsoft ADO Ext. for DDL and Security, a COM library), which the
 ' Setup Assistant uses to create a new, empty Access database. Access cannot be had here: the
 ' OLE DB stand-in (stubs/OleDb) keeps an Access database as an SQLite file, so Create makes that
-' file by opening it through the stand-in. Only the member called is given. Compiled as source
+' empty file and opens it through the stand-in. Only the member called is given. Compiled as source
 ' into the Setup Assistant beside the OLE DB stand-in.
 Namespace Global.ADOX
 
@@ -22,6 +22,10 @@ Namespace Global.ADOX
             If System.IO.File.Exists(file) Then
                 Throw New System.Runtime.InteropServices.COMException("Database already exists.", &H80040E14)
             End If
+            ' The empty SQLite file first: Jet (and the stand-in) open only a file that exists.
+            Using created As New Global.Mono.Data.Sqlite.SqliteConnection("Data Source=" & file)
+                created.Open()
+            End Using
             Dim connection As New System.Data.OleDb.OleDbConnection(connectString)
             connection.Open()
             Return connection

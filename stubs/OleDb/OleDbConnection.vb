@@ -4,7 +4,7 @@
 '   Provider=SQLOLEDB.1;...;Initial Catalog=X   opens X.db in the data folder, which is the
 '       LanroRexDataFolder environment variable, else the LanroRexDataFolder appSettings key,
 '       else <Program Files>\Common Files\LanroRex\CEG3\Data (under Mono: /Common Files/LanroRex/CEG3/Data).
-'   Provider=Microsoft.Jet.OLEDB.4.0;Data Source=F  opens the file F.
+'   Provider=Microsoft.Jet.OLEDB.4.0;Data Source=F  opens the file F, which must exist.
 ' Compiled as source into each project that uses OLE DB, so these types are used instead of the
 ' ones in System.Data.dll. Only the members the code calls are given, besides what the
 ' System.Data.Common base classes require.
@@ -135,6 +135,8 @@ Namespace Global.System.Data.OleDb
             ElseIf provider.StartsWith("MICROSOFT.JET.OLEDB") Then
                 If source.Length = 0 Then Throw New ArgumentException("The connection string names no Data Source.")
                 _filePath = LocalPath(source)
+                ' Jet opens only a database file that exists (ADOX makes new ones).
+                If Not IO.File.Exists(_filePath) Then Throw New IO.FileNotFoundException("Could not find file '" & source & "'.", source)
                 _database = IO.Path.GetFileNameWithoutExtension(_filePath)
             ElseIf provider.Length = 0 Then
                 Throw New ArgumentException("An OLE DB Provider was not specified in the ConnectionString.")

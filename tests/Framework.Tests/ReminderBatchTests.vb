@@ -9,9 +9,9 @@
 <Collection("SMTP sink")>
 Public Class ReminderBatchTests
 
-    Private Const UserNs As String = "http://www.dataschema.example/ns/data/sec_user#user_id"
-    Private Const ContactNs As String = "http://www.dataschema.example/ns/data/co_contact#contact_id"
-    Private Const ContractNs As String = "http://www.dataschema.example/ns/data/cm_contract#contract_id"
+    Private Shared ReadOnly UserNs As String = DataNode.QualifyWithHash("sec_user", "user_id")
+    Private Shared ReadOnly ContactNs As String = DataNode.QualifyWithHash("co_contact", "contact_id")
+    Private Shared ReadOnly ContractNs As String = DataNode.QualifyWithHash("cm_contract", "contract_id")
     Private Const AppNs As String = "http://www.vendor.example/ns/vendorapp"
 
     Private ReadOnly _connection As String

@@ -8,7 +8,7 @@
 Friend Module ReportHarness
 
     Public Const UserLogin As String = "admin"
-    Public Const ContractNamespace As String = "http://www.dataschema.example/ns/data/cm_contract#contract_id"
+    Public Const ContractNamespace As String = "http://www.priritra.com/ns/data/cm_contract#contract_id"
 
     ''' <summary>Captures what the response sends: status headers and the body.</summary>
     Public NotInheritable Class CapturedRequest

@@ -297,7 +297,7 @@ Public Class SetupTasksTests
         Execute("INSERT INTO cm_contract_type (contract_type_id, contr_type_descr, bus_unit_id, master_contract, sub_contract) VALUES (?, ?, 7, 'N', 'N')", 1, "Lease")
         Execute("INSERT INTO cm_contract (contract_id, title, summary, contract_type_id, status_type_id, bus_unit_id, other_party_id) VALUES (?, ?, ?, 1, 1, 7, 1)", 1, "Office lease", "Ten years")
         Execute("INSERT INTO cm_contract (contract_id, title, summary, contract_type_id, status_type_id, bus_unit_id, other_party_id) VALUES (?, ?, ?, 1, 1, 7, 1)", 2, "Cleaning", "Weekly")
-        Execute("INSERT INTO doc_document (document_id, source_ns, source_ref, filename, description, document, dtloaded, loadedby, versionno) VALUES (?, ?, ?, ?, ?, ?, ?, 1, '1')", 1, "http://www.dataschema.example/ns/data/cm_contract#contract_id", 1, "lease.txt", "Signed lease", Text.Encoding.ASCII.GetBytes("signed"), Now)
+        Execute("INSERT INTO doc_document (document_id, source_ns, source_ref, filename, description, document, dtloaded, loadedby, versionno) VALUES (?, ?, ?, ?, ?, ?, ?, 1, '1')", 1, "http://www.priritra.com/ns/data/cm_contract#contract_id", 1, "lease.txt", "Signed lease", Text.Encoding.ASCII.GetBytes("signed"), Now)
         Dim folder As String = IO.Path.Combine(TestDatabase.DataFolder, "export")
 
         ' As frmDataExport's Export button calls it.
