@@ -49,9 +49,9 @@ Friend Class TaskEmailServerCtl
                 client.Credentials = New NetworkCredential(SmtpLoginId, SmtpPassword, SmtpDomain)
             End If
         Else
-            ' Without login, the client sends the current Windows user's default credentials (set as
-            ' Credentials: Mono's SmtpClient refuses UseDefaultCredentials = True).
-            client.Credentials = CredentialCache.DefaultNetworkCredentials
+            ' Without login the client sends no credentials (Mono has no Windows default credentials
+            ' and its SmtpClient refuses UseDefaultCredentials = True).
+            client.Credentials = Nothing
         End If
         '
         Try

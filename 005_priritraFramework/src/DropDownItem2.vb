@@ -121,7 +121,7 @@ Friend NotInheritable Class DropDownItem2
 
 	''' -----------------------------------------------------------------------------
 	''' <summary>
-	''' Starts editing unless the new state is not read-only and the item is marked deleted.
+	''' Marks the item for deletion (BeginEdit) when the new state is not read-only and the item is marked deleted.
 	''' </summary>
 	''' <param name="objSetting"></param>
 	''' <remarks>
@@ -129,13 +129,11 @@ Friend NotInheritable Class DropDownItem2
 	''' -----------------------------------------------------------------------------
 	Public Overrides Sub OnStateChanged(ByVal objSetting As RecordState)
 		Dim isActive As Boolean
-		' ReadonlyDefinition always begins editing; any other state begins editing unless active
-		' is "D".
+		' Any state other than ReadonlyDefinition: an item whose active is "D" is deleted.
 		isActive = (objSetting <> RecordState.ReadonlyDefinition)
 
 		' And does not short-circuit, so GetText("active") is read for every state.
 		If (isActive And GetText("active") = "D") Then
-		Else
 			BeginEdit()
 		End If
 

@@ -112,6 +112,182 @@ Public Class MaintenanceJobTests
     End Sub
 
     <Fact>
+    Public Sub J26_RoleTypes()
+        Dim h As ScreenHarness = NewHarness()
+        h.Menu(Ns & "contractmanager/cm_role_type")
+        Assert.IsType(Of RoleTypeListScreen)(h.Screen)
+        h.Post("select_NEW", "")
+        Assert.IsType(Of RoleTypeMaintenanceScreen)(h.Screen)
+        Dim userRole As String = DataNode.QualifyWithHash("sec_user", "user_id")
+        Dim html As String = h.Post("update_0", "", F("cm_role_type", "role_type_title"), "", F("cm_role_type", "role_ns"), userRole)
+        Assert.Contains("A value is required for this field", html)
+        html = h.Post("update_0", "", F("cm_role_type", "role_type_title"), "Owner", F("cm_role_type", "role_type_descr"), "Contract owner", F("cm_role_type", "role_ns"), userRole)
+        Assert.Contains("Record Saved", html)
+        Assert.Equal(userRole, CStr(h.Scalar("SELECT role_ns FROM cm_role_type WHERE role_type_title = 'Owner'")))
+        ' After a create, OK leads on to the reminder order of the role types (J27).
+        html = h.Post("ok_0", "")
+        Assert.IsType(Of RoleListPage)(h.Screen)
+        Assert.Contains("Owner", html)
+        ' Duplicate title: refused.
+        h.Menu(Ns & "contractmanager/cm_role_type")
+        h.Post("select_NEW", "")
+        html = h.Post("update_0", "", F("cm_role_type", "role_type_title"), "Owner", F("cm_role_type", "role_ns"), DataNode.QualifyWithHash("co_contact", "contact_id"))
+        Assert.Contains("This value is already in use with another record", html)
+        Assert.Equal(1L, CLng(h.Scalar("SELECT COUNT(*) FROM cm_role_type WHERE role_type_title = 'Owner'")))
+        ' Delete of a role type that a contract holds: refused (DependentRecordRule).
+        Dim id As Integer = CInt(h.Scalar("SELECT role_type_id FROM cm_role_type WHERE role_type_title = 'Owner'"))
+        h.Execute("INSERT INTO cm_contract_role (contract_id, role_type_id, role_ns, role_ref) VALUES (1, ?, ?, 1)", id, userRole)
+        h.Menu(Ns & "contractmanager/cm_role_type")
+        h.Post("select_" & id, "")
+        html = h.Post("delete_0", "")
+        Assert.Contains("This role type may not be deleted as there are contracts which require it", html)
+        Assert.Equal(1L, CLng(h.Scalar("SELECT COUNT(*) FROM cm_role_type WHERE role_type_id = ?", id)))
+    End Sub
+
+    <Fact>
+    Public Sub J27_RoleOrder()
+        Dim h As ScreenHarness = NewHarness()
+        h.Execute("INSERT INTO cm_role_type (role_type_id, role_type_title, role_type_descr, role_ns, escalation_order, bus_unit_id) VALUES (11, 'Owner', '', ?, 1, 7)", DataNode.QualifyWithHash("sec_user", "user_id"))
+        h.Execute("INSERT INTO cm_role_type (role_type_id, role_type_title, role_type_descr, role_ns, escalation_order, bus_unit_id) VALUES (12, 'Supplier', '', ?, 2, 7)", DataNode.QualifyWithHash("co_contact", "contact_id"))
+        Dim html As String = h.Menu(Ns & "contractmanager/cm_role_type#order")
+        Assert.IsType(Of RoleListPage)(h.Screen)
+        Assert.True(html.IndexOf("Owner") < html.IndexOf("Supplier"))
+        ' The posted order (priorityItemNo<list><position> = role type id): Supplier first.
+        html = h.Post("update_0", "", "priorityItemNoRoles1", "12", "priorityItemNoRoles2", "11")
+        Assert.Contains("Record Saved", html)
+        Assert.Equal(1, CInt(h.Scalar("SELECT escalation_order FROM cm_role_type WHERE role_type_id = 12")))
+        Assert.Equal(2, CInt(h.Scalar("SELECT escalation_order FROM cm_role_type WHERE role_type_id = 11")))
+    End Sub
+
+    <Fact>
+    Public Sub J28_UserDefinedFields()
+        Dim h As ScreenHarness = NewHarness()
+        h.Menu(Ns & "contractmanager/cm_text_type")
+        Assert.IsType(Of UserDefinedFieldScreen)(h.Screen)
+        h.Post("select_NEW", "")
+        Assert.IsType(Of UserDefinedFieldPage)(h.Screen)
+        Dim title As String = F("cm_text_type", "text_type_title"), mode As String = F("cm_text_type", "entry_mode"), vis As String = F("cm_text_type", "external_visibility") & "_safety"
+        Dim html As String = h.Post("update_0", "", title, "", mode, "T", vis, "Y")
+        Assert.Contains("A value is required for this field", html)
+        ' A drop-down list: the entry mode posts back and shows the items editor; two items added in bulk.
+        h.Post("autopostback_" & mode, "", title, "Colour", mode, "D", vis, "Y")
+        html = h.Post("selecttab_DropDownItems", "")
+        Dim addButton As String = Text.RegularExpressions.Regex.Match(html, "priorityaddnew__\d+").Value
+        h.Post("", "", addButton, "Add Items", addButton.Replace("priorityaddnew", "priorityAddValues"), "Red" & vbCrLf & "Blue")
+        ' The items tab posts its rows as the browser does: order, description and availability.
+        Dim items As String = "radiogroup_" & EntityList.QualifyListName("SelectedDropdownItems")
+        html = h.Post("update_0", "", "priorityItemNo1", "-1", "priorityDescription-1", "Red", items & "_-1", "x_Y", "priorityItemNo2", "-2", "priorityDescription-2", "Blue", items & "_-2", "x_Y")
+        Assert.Contains("Record Saved", html)
+        Dim colourId As Integer = CInt(h.Scalar("SELECT text_type_id FROM cm_text_type WHERE text_type_title = 'Colour'"))
+        Assert.Equal(2L, CLng(h.Scalar("SELECT COUNT(*) FROM cm_drop_down_item WHERE text_type_id = ?", colourId)))
+        ' Duplicate name: refused.
+        h.Menu(Ns & "contractmanager/cm_text_type")
+        h.Post("select_NEW", "")
+        html = h.Post("update_0", "", title, "Colour", mode, "T", vis, "Y")
+        Assert.Contains("This value is already in use with another record", html)
+        ' A text field holding a non-numeric contract value may not become numeric (FieldTypeChangeValidator).
+        html = h.Post("update_0", "", title, "Reference", mode, "T", vis, "Y")
+        Assert.Contains("Record Saved", html)
+        Dim refId As Integer = CInt(h.Scalar("SELECT text_type_id FROM cm_text_type WHERE text_type_title = 'Reference'"))
+        h.Execute("INSERT INTO cm_contract_text (contract_id, text_type_id, text_value) VALUES (5, ?, 'abc')", refId)
+        h.Menu(Ns & "contractmanager/cm_text_type")
+        h.Post("select_" & refId, "")
+        html = h.Post("update_0", "", title, "Reference", mode, "N", vis, "Y")
+        Assert.Contains("This field can not be converted to a numeric value due to non-numeric data in 1 contract. Affected contracts: 5", html)
+        Assert.Equal("T", CStr(h.Scalar("SELECT entry_mode FROM cm_text_type WHERE text_type_id = ?", refId)))
+        ' Delete of a field that a contract holds: refused.
+        h.Menu(Ns & "contractmanager/cm_text_type")
+        h.Post("select_" & refId, "")
+        html = h.Post("delete_0", "")
+        Assert.Contains("This user-defined field may not be deleted as there are contracts which require it", html)
+        Assert.Equal(1L, CLng(h.Scalar("SELECT COUNT(*) FROM cm_text_type WHERE text_type_id = ?", refId)))
+    End Sub
+
+    <Fact>
+    Public Sub J29_ScheduleTypes()
+        Dim h As ScreenHarness = NewHarness()
+        h.Menu(Ns & "workflowmanager/wf_sched_type")
+        Assert.IsType(Of ScheduleTypeSelectionScreen)(h.Screen)
+        h.Post("select_NEW", "")
+        Assert.IsType(Of ScheduleTypeScreen)(h.Screen)
+        Dim title As String = F("wf_sched_type", "sched_type_title"), simple As String = F("wf_sched_type", "simple_date")
+        Dim html As String = h.Post("update_0", "", title, "", simple, "Y")
+        Assert.Contains("A value is required for this field", html)
+        html = h.Post("update_0", "", title, "Start Date", simple, "Y")
+        Assert.Contains("This value is already in use with another record", html)
+        html = h.Post("update_0", "", title, "Renewal", F("wf_sched_type", "sched_type_descr"), "Renewal date", simple, "Y", F("wf_sched_type", "default_reminder_text"), "Renew")
+        Assert.Contains("Record Saved", html)
+        Assert.Equal("Y", CStr(h.Scalar("SELECT simple_date FROM wf_sched_type WHERE sched_type_title = 'Renewal'")))
+        ' Deletes that a rule forbids: the end date (ScheduleTypeDeleteRule), a type that a schedule uses.
+        h.Menu(Ns & "workflowmanager/wf_sched_type")
+        h.Post("select_2", "")
+        html = h.Post("delete_0", "")
+        Assert.Contains("You may not delete the end date", html)
+        Dim id As Integer = CInt(h.Scalar("SELECT sched_type_id FROM wf_sched_type WHERE sched_type_title = 'Renewal'"))
+        h.Execute("INSERT INTO wf_schedule (sched_id, sched_type_id, simple_date) VALUES (1, ?, 'Y')", id)
+        h.Menu(Ns & "workflowmanager/wf_sched_type")
+        h.Post("select_" & id, "")
+        html = h.Post("delete_0", "")
+        Assert.Contains("This schedule type may not be deleted as there are schedules which require it", html)
+        Assert.Equal(3L, CLng(h.Scalar("SELECT COUNT(*) FROM wf_sched_type")))
+        ' A type no rule holds back is deleted.
+        h.Execute("DELETE FROM wf_schedule")
+        h.Menu(Ns & "workflowmanager/wf_sched_type")
+        h.Post("select_" & id, "")
+        h.Post("delete_0", "")
+        Assert.IsType(Of ScheduleTypeSelectionScreen)(h.Screen)
+        Assert.Equal(2L, CLng(h.Scalar("SELECT COUNT(*) FROM wf_sched_type")))
+    End Sub
+
+    <Fact>
+    Public Sub J31_WorkflowProcessing()
+        Dim h As ScreenHarness = NewHarness()
+        ' A contract whose End Date reminder (to its first user role, admin) is due today, as the batch tests seed it.
+        h.Execute("UPDATE wf_prefs SET smtp_server = ?, system_email = 'ops@example.test', email_onsuccess = 'Y', ack_url = 'http://127.0.0.1/Default.aspx?'", SmtpSink.Host)
+        h.Execute("INSERT INTO co_organisation (organisation_id, name) VALUES (1, 'Acme Ltd')")
+        h.Execute("INSERT INTO cm_contract (contract_id, title, summary, status_type_id, bus_unit_id, other_party_id) VALUES (1, 'Office lease', 'Lease', 1, 3, 1)")
+        h.Execute("INSERT INTO cm_contract_role (contract_id, role_type_id, role_ns, role_ref) VALUES (1, 1, ?, 1)", DataNode.QualifyWithHash("sec_user", "user_id"))
+        h.Execute("INSERT INTO wf_schedule (sched_id, source_ns, source_ref, sched_type_id, simple_date, start_on_type, start_on_ref, reminder_type, reminder_advance, reminder_text, next_event_date, next_reminder_date, sched_status) VALUES (1, ?, 1, 2, 'Y', 'D', ?, 'E', 7, 'The lease ends soon', ?, ?, 'O')",
+                  DataNode.QualifyWithHash("cm_contract", "contract_id"), Date.Today.AddDays(7).ToString("yyyyMMdd"), Date.Today.AddDays(7), Date.Today)
+        Dim html As String = h.Menu(Ns & "workflowmanager/wf_process")
+        Assert.IsType(Of WorkflowProcessingScreen)(h.Screen)
+        Dim processId As Integer
+        Using sink As New SmtpSink()
+            html = h.Post("run_0", "")
+            processId = CInt(h.Scalar("SELECT MAX(process_id) FROM wf_process"))
+            Assert.Equal("C", CStr(h.Scalar("SELECT process_status FROM wf_process WHERE process_id = ?", processId)))
+            Assert.Equal("End Date: Office lease - Acme Ltd", Assert.Single(sink.MessagesTo("admin@localhost")).Header("Subject"))
+            Assert.Single(sink.MessagesTo("ops@example.test"))
+        End Using
+        Assert.Contains("showevents_" & processId, html)
+        ' The run's events.
+        html = h.Post("showevents_" & processId, "")
+        Assert.IsType(Of EventListingScreen)(h.Screen)
+        Assert.Contains("The following events were logged during this process:", html)
+        Assert.Contains("Reminder sent", html)
+        Assert.Contains("to System Administrator", html)
+        Assert.DoesNotContain("The following errors were logged during this process:", html)
+        h.Post("return_0", "")
+        Assert.IsType(Of WorkflowProcessingScreen)(h.Screen)
+        ' A run whose reminder mail the server refuses (a Start Date reminder due today): the listing shows the application log's errors.
+        h.Execute("INSERT INTO wf_schedule (sched_id, source_ns, source_ref, sched_type_id, simple_date, start_on_type, start_on_ref, reminder_type, reminder_advance, reminder_text, next_event_date, next_reminder_date, sched_status) VALUES (2, ?, 1, 1, 'Y', 'D', ?, 'E', 7, 'Starts soon', ?, ?, 'O')",
+                  DataNode.QualifyWithHash("cm_contract", "contract_id"), Date.Today.AddDays(7).ToString("yyyyMMdd"), Date.Today.AddDays(7), Date.Today)
+        Using sink As New SmtpSink()
+            sink.Reject = True
+            h.Post("run_0", "")
+        End Using
+        processId = CInt(h.Scalar("SELECT MAX(process_id) FROM wf_process"))
+        html = h.Post("showevents_" & processId, "")
+        Assert.Contains("The following errors were logged during this process:", html)
+        Assert.Contains("Contract Manager failed to post email to the server '127.0.0.1'", html)
+        ' Without the wf_process Edit lock (the user's locks as read at the next log-in) the screen is denied.
+        h.Execute("DELETE FROM sec_key WHERE lock_ns = ?", Ns & "data/wf_process/locks/Edit")
+        h.Session.Options = New UserRecord2(h.Session.GetCurrentConnection(), h.Session.Caption)
+        h.Menu(Ns & "workflowmanager/wf_process")
+        Assert.True(CBool(GetType(ScreenBase).GetField("AccessDenied", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(h.Screen)))
+    End Sub
+
+    <Fact>
     Public Sub J33_J34_CounterpartiesAndContacts()
         Dim h As ScreenHarness = NewHarness()
         h.Menu(Ns & "contacts/co_organisation")
@@ -175,31 +351,15 @@ Public Class MaintenanceJobTests
         Assert.Contains("English (United Kingdom)", html)
     End Sub
 
-    ''' <summary>J24, J26-J31: each list opens from its menu entry and its "New"/Run screen opens.</summary>
+    ''' <summary>J24 and J30: the screens open from their menu entries (J30 shows the licence message with the shipped configuration).</summary>
     <Fact>
-    Public Sub J24_J26_To_J31_ScreensOpen()
+    Public Sub J24_J30_ScreensOpen()
         Dim h As ScreenHarness = NewHarness()
         h.Menu(Ns & "applicationmanager/uals")
         Assert.IsType(Of UserLicenceScreen)(h.Screen)
         Assert.Contains("save_0", h.Html)
-        h.Menu(Ns & "contractmanager/cm_role_type")
-        Assert.IsType(Of RoleTypeListScreen)(h.Screen)
-        h.Post("select_NEW", "")
-        Assert.IsType(Of RoleTypeMaintenanceScreen)(h.Screen)
-        h.Menu(Ns & "contractmanager/cm_role_type#order")
-        Assert.IsType(Of RoleListPage)(h.Screen)
-        h.Menu(Ns & "contractmanager/cm_text_type")
-        Assert.IsType(Of UserDefinedFieldScreen)(h.Screen)
-        h.Post("select_NEW", "")
-        Assert.IsType(Of UserDefinedFieldPage)(h.Screen)
-        h.Menu(Ns & "workflowmanager/wf_sched_type")
-        Assert.IsType(Of ScheduleTypeSelectionScreen)(h.Screen)
-        h.Post("select_NEW", "")
-        Assert.IsType(Of ScheduleTypeScreen)(h.Screen)
         ' Shipped configuration (not Enterprise): status types are refused with the licence message.
         Assert.Equal("Your licence does not allow for customising Contract Statuses", MenuStatus(h, Ns & "contractmanager/cm_status_type"))
-        h.Menu(Ns & "workflowmanager/wf_process")
-        Assert.IsType(Of WorkflowProcessingScreen)(h.Screen)
     End Sub
 
 End Class

@@ -1,0 +1,179 @@
+''' <summary>The contract jobs of the web site (issue 7), through the screen code as Default.aspx joins it.</summary>
+Public Class ContractJobTests
+
+    ''' <summary>The data namespace DataNode qualifies table and field names with.</summary>
+    Private Shared ReadOnly Ns As String = DataNode.QualifyName("")
+    Private Const Today As String = "http://www.priritra.com/ns/contractmanager/today"
+    Private Const Search As String = "http://www.priritra.com/ns/contractmanager/cm_contract"
+    Private Const Wizard As String = "http://www.priritra.com/ns/contractmanager/wizards/ContractEntry/Run"
+
+    ''' <summary>A contract type "Lease" (statuses Open/Closed, role type Manager held by users,
+    ''' schedule types Start/End Date, text field Rent) as the admin screens would set it up.</summary>
+    Private Shared Sub AddLeaseType(ByVal h As ScreenHarness)
+        h.Execute("INSERT INTO cm_contract_type (contract_type_id, contr_type_descr, bus_unit_id, master_contract, sub_contract, def_contr_title) VALUES (1, 'Lease', 3, 'Y', 'Y', 'Contract title')")
+        h.Execute("INSERT INTO cm_contract_type_status (contract_type_id, status_type_id, selectionOption, sortingOrder) VALUES (1, 1, 'Y', 1)")
+        h.Execute("INSERT INTO cm_contract_type_status (contract_type_id, status_type_id, selectionOption, sortingOrder) VALUES (1, 2, 'Y', 2)")
+        h.Execute("INSERT INTO cm_role_type (role_type_id, role_type_title, role_type_descr, role_ns, escalation_order, bus_unit_id) VALUES (1, 'Manager', 'Contract manager', ?, 1, 3)", Ns & "sec_user#user_id")
+        h.Execute("INSERT INTO cm_contract_type_role (contract_type_id, role_type_id, selectionOption, sortingOrder) VALUES (1, 1, 'Y', 1)")
+        h.Execute("INSERT INTO cm_contract_type_sched (contract_type_id, sched_type_id, selectionOption, sortingOrder) VALUES (1, 1, 'Y', 1)")
+        h.Execute("INSERT INTO cm_contract_type_sched (contract_type_id, sched_type_id, selectionOption, sortingOrder) VALUES (1, 2, 'Y', 2)")
+        h.Execute("INSERT INTO cm_text_type (text_type_id, text_type_title, text_type_descr, entry_mode, max_length, bus_unit_id) VALUES (1, 'Rent', 'Monthly rent', 'T', 50, 3)")
+        h.Execute("INSERT INTO cm_contract_type_text (contract_type_id, text_type_id, selectionOption, sortingOrder) VALUES (1, 1, 'Y', 1)")
+        h.Execute("INSERT INTO co_organisation (organisation_id, name, active, bus_unit_id) VALUES (1, 'Acme Properties', 'Y', 3)")
+    End Sub
+
+    ''' <summary>An open Lease contract in which the admin (user 1) is the Manager.</summary>
+    Private Shared Sub AddContract(ByVal h As ScreenHarness, ByVal id As Integer, ByVal title As String)
+        h.Execute("INSERT INTO cm_contract (contract_id, title, summary, contract_type_id, status_type_id, bus_unit_id, other_party_id) VALUES (?, ?, 'Summary of ' || ?, 1, 1, 3, 1)", id, title, title)
+        h.Execute("INSERT INTO cm_contract_role (contract_id, role_type_id, role_ns, role_ref) VALUES (?, 1, ?, 1)", id, Ns & "sec_user#user_id")
+    End Sub
+
+    <Fact>
+    Public Sub J06_J08_TodayListsMyContractAndOpensItsSummary()
+        Dim h As New ScreenHarness()
+        AddLeaseType(h)
+        AddContract(h, 5, "Office lease")
+        Assert.IsType(Of TodayContractsPanel)(h.Screen)
+        Dim html As String = h.Render()
+        Assert.Contains("Reminder Processing hasn&#39;t been run yet", html)
+        Assert.Contains("MyContracts_select_5", html)
+        Assert.Contains("Office lease", html)
+        html = h.Post("MyContracts_select_5", "")
+        Assert.IsType(Of ContractDetailsPage)(h.Screen)
+        IO.File.WriteAllText("/tmp/j7_details.html", html)
+        Assert.Contains("Office lease", html)
+        Assert.Contains("Summary of Office lease", html)
+        h.Post("view_0", "")
+        Assert.IsType(Of ContractEditPage)(h.Screen)
+    End Sub
+
+    <Fact>
+    Public Sub J12_EditSaveAndDeleteAContract()
+        Dim h As New ScreenHarness()
+        AddLeaseType(h)
+        AddContract(h, 5, "Office lease")
+        h.Post("MyContracts_select_5", "")
+        Dim html As String = h.Post("edit_0", "")
+        Assert.IsType(Of ContractEditPage)(h.Screen)
+        Assert.Contains("value=""Office lease""", html)
+        Dim Title As String = "edit_" & Ns & "cm_contract#title"
+        Dim Summary As String = "edit_" & Ns & "cm_contract#summary"
+        Dim Status As String = "edit_" & Ns & "cm_contract#status_type_id"
+        ' a required field left empty is refused with the screen's message
+        html = h.Post("update_0", "", Title, "", Summary, "s", Status, "1")
+        IO.File.WriteAllText("/tmp/j7_required.html", html)
+        Assert.Equal("Office lease", h.Scalar("SELECT title FROM cm_contract WHERE contract_id = 5"))
+        ' save
+        html = h.Post("update_0", "", Title, "Head office lease", Summary, "Ten years", Status, "2")
+        IO.File.WriteAllText("/tmp/j7_saved.html", html & h.Messages())
+        Assert.Equal("Head office lease", h.Scalar("SELECT title FROM cm_contract WHERE contract_id = 5"))
+        Assert.Equal(2L, h.Scalar("SELECT status_type_id FROM cm_contract WHERE contract_id = 5"))
+        Assert.Equal(1L, h.Scalar("SELECT COUNT(*) FROM cm_contract_role WHERE contract_id = 5"))
+        ' delete (EditScreen's delete command)
+        h.Post("edit_0", "")
+        html = h.Post("delete_0", "")
+        IO.File.WriteAllText("/tmp/j7_deleted.html", html)
+        Assert.Equal(0L, h.Scalar("SELECT COUNT(*) FROM cm_contract WHERE contract_id = 5"))
+        Assert.Equal(0L, h.Scalar("SELECT COUNT(*) FROM cm_contract_role WHERE contract_id = 5"))
+    End Sub
+
+    <Fact>
+    Public Sub J09_SearchContractsAndOpenAResult()
+        Dim h As New ScreenHarness()
+        AddLeaseType(h)
+        AddContract(h, 5, "Office lease")
+        AddContract(h, 6, "Warehouse lease")
+        Dim html As String = h.Menu(Search)
+        Assert.IsType(Of ContractSearchPage)(h.Screen)
+        Dim F As String = "edit_" & Ns & "dummy#"
+        ' simple: any field contains
+        html = h.Post("search_0", "", F & "search_value_0", "warehouse")
+        Assert.Contains("Items found: 1", html)
+        Assert.Contains("Warehouse lease", html)
+        Assert.DoesNotContain("Office lease", html)
+        ' advanced: title equals, and role "ASSIGNED"
+        h.Post("advancedmode_0", "")
+        html = h.Post("search_0", "", F & "search_type_0", "-1", F & "search_mode_0", "EQUALS", F & "search_value_0", "office LEASE", F & "status_option", "")
+        Assert.Contains("Items found: 1", html)
+        Assert.Contains("Office lease", html)
+        html = h.Post("search_0", "", F & "role_user", "-1", F & "status_option", "", F & "search_type_0", "", F & "search_mode_0", "", F & "search_value_0", "")
+        Assert.Contains("Items found: 2", html)
+        ' an event date that is no date is refused with the screen's message
+        html = h.Post("search_0", "", F & "search_type_0", "-5", F & "search_value_0", "someday", F & "status_option", "")
+        Assert.Contains("Invalid date at line 1", html)
+        ' related search, clear, then open a result
+        html = h.Post("searchrelated_5", "")
+        Assert.Contains("Items found: 1", html)
+        html = h.Post("clear_0", "")
+        Assert.DoesNotContain("value=""5""", html)
+        h.Post("search_0", "", F & "status_option", "")
+        h.Post("view_6", "")
+        Assert.IsType(Of ContractEditPage)(h.Screen)
+        Assert.Contains("Warehouse lease", h.Render())
+    End Sub
+
+    <Fact>
+    Public Sub J20_AcknowledgeAReminderFromItsEmailLink()
+        Dim h As New ScreenHarness()
+        AddLeaseType(h)
+        AddContract(h, 5, "Office lease")
+        h.Execute("INSERT INTO wf_schedule (sched_id, source_ns, source_ref, sched_type_id, simple_date, reminder_type, reminder_ref, reminder_advance, reminder_text, sched_status) VALUES (1, ?, '5', 2, ?, 'U', 'USER,1', 14, 'Renew the lease', 'O')", Ns & "cm_contract#contract_id", New Date(2030, 1, 31))
+        h.Execute("INSERT INTO wf_sched_event (event_id, sched_id, event_type_id, process_id, event_date, reminder_status, reminder_sent_to) VALUES (10, 1, 2, 1, ?, 'S', 'USER,1')", New Date(2030, 1, 31))
+        ' an unknown reminder is refused with the screen's message
+        Dim html As String = h.Command("acknowledge", "99")
+        Assert.IsType(Of AcknowledgeReminderScreen)(h.Screen)
+        Assert.Contains("99 is not a valid reminder", html)
+        h = New ScreenHarness()
+        AddLeaseType(h)
+        AddContract(h, 5, "Office lease")
+        h.Execute("INSERT INTO wf_schedule (sched_id, source_ns, source_ref, sched_type_id, simple_date, reminder_type, reminder_ref, reminder_advance, reminder_text, sched_status) VALUES (1, ?, '5', 2, ?, 'U', 'USER,1', 14, 'Renew the lease', 'O')", Ns & "cm_contract#contract_id", New Date(2030, 1, 31))
+        h.Execute("INSERT INTO wf_sched_event (event_id, sched_id, event_type_id, process_id, event_date, reminder_status, reminder_sent_to) VALUES (10, 1, 2, 1, ?, 'S', 'USER,1')", New Date(2030, 1, 31))
+        html = h.Command("acknowledge", "10")
+        IO.File.WriteAllText("/tmp/j7_ack1.html", html)
+        Assert.Contains("Office lease", html)
+        Assert.Contains("Click &#39;Acknowledge&#39;", html.Replace("'", "&#39;"))
+        html = h.Command("acknowledge", "10", "__EVENTTARGET", "acknowledge")
+        IO.File.WriteAllText("/tmp/j7_ack2.html", html)
+        Assert.Contains("has been accepted", html)
+        Assert.Equal("K", h.Scalar("SELECT reminder_status FROM wf_sched_event WHERE event_id = 10"))
+        Assert.Equal("USER,1", h.Scalar("SELECT reminder_ack_by FROM wf_sched_event WHERE event_id = 10"))
+        Assert.Equal(1L, h.Scalar("SELECT COUNT(*) FROM wf_sched_event WHERE sched_id = 1 AND event_type_id = 4"))
+        ' a second acknowledgement is refused
+        html = h.Command("acknowledge", "10", "__EVENTTARGET", "acknowledge")
+        Assert.Contains("already been acknowledged", html)
+    End Sub
+
+    <Fact>
+    Public Sub J11_NewContractWizard()
+        Dim h As New ScreenHarness()
+        AddLeaseType(h)
+        Dim html As String = h.Menu(Wizard)
+        Dim C As String = "edit_" & Ns & "cm_contract#"
+        Assert.IsType(Of WizardControl)(h.Screen)
+        Assert.Contains("1: Contract Type Selection", html)
+        h.Post("CONTINUE_8", "", C & "contract_type_id", "1")
+        html = h.Post("CONTINUE_8", "")
+        Assert.Contains("Or enter a new counterparty", html)
+        ' no counterparty chosen or entered: refused with the field's message
+        html = h.Post("CONTINUE_8", "", C & "other_party_id", "", "edit_" & Ns & "dummy#OtherPartyName", "")
+        Assert.Contains("A value is required for this field", html)
+        html = h.Post("CONTINUE_8", "", C & "other_party_id", "", "edit_" & Ns & "dummy#OtherPartyName", "Globex")
+        Assert.Contains("Contract summary", html)
+        h.Post("CONTINUE_8", "", C & "title", "Shop lease", C & "summary", "Five years")
+        h.Post("BACK_0", "")
+        h.Post("CONTINUE_8", "", C & "title", "Shop lease", C & "summary", "Five years")
+        h.Post("CONTINUE_8", "")
+        h.Post("CONTINUE_8", "")
+        html = h.Post("CONTINUE_8", "")
+        Assert.Contains("FINISH_0", html)
+        html = h.Post("FINISH_0", "")
+        ' Finish hands the entered contract to the Contract Maintenance screen, whose Save stores it
+        Assert.IsType(Of ContractEditPage)(h.Screen)
+        Assert.Contains("value=""Shop lease""", html)
+        html = h.Post("update_0", "", C & "title", "Shop lease", C & "summary", "Five years", C & "status_type_id", "1")
+        IO.File.WriteAllText("/tmp/j7_wizfinish.html", html & h.Messages())
+        Assert.Equal(1L, h.Scalar("SELECT COUNT(*) FROM cm_contract WHERE title = 'Shop lease' AND summary = 'Five years'"))
+        Assert.Equal("Globex", h.Scalar("SELECT o.name FROM cm_contract c JOIN co_organisation o ON o.organisation_id = c.other_party_id WHERE c.title = 'Shop lease'"))
+    End Sub
+
+End Class
