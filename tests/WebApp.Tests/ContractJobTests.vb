@@ -176,4 +176,109 @@ Public Class ContractJobTests
         Assert.Equal("Globex", h.Scalar("SELECT o.name FROM cm_contract c JOIN co_organisation o ON o.organisation_id = c.other_party_id WHERE c.title = 'Shop lease'"))
     End Sub
 
+    ''' <summary>Opens contract 5 for editing from the Today page.</summary>
+    Private Shared Function EditContract(ByVal h As ScreenHarness) As String
+        h.Post("MyContracts_select_5", "")
+        Return h.Post("edit_0", "")
+    End Function
+
+    Private Const L As String = "http://www.namespaces.example/ns/data/lists#"
+
+    ''' <summary>Saves the contract editor with its summary fields as they are.</summary>
+    Private Shared Function SaveContract(ByVal h As ScreenHarness) As String
+        Return h.Post("update_0", "", "edit_" & Ns & "cm_contract#title", "Office lease", "edit_" & Ns & "cm_contract#summary", "s", "edit_" & Ns & "cm_contract#status_type_id", "1")
+    End Function
+
+    <Fact>
+    Public Sub J07_TodayListOptionsSaveAndRestoreDefaults()
+        Dim h As New ScreenHarness()
+        Dim Cap As String = "edit_http://www.priritra.com/ns/data/setting/virtual#MyContracts"
+        h.Post("MyContracts_OPTIONS", "")
+        Assert.IsType(Of SettingsEditor)(h.Screen)
+        ' a value out of range is refused with the screen's message
+        Assert.Contains("Value must be between 1 and 100", h.Post("update_0", "", Cap, "0"))
+        Assert.IsType(Of SettingsEditor)(h.Screen)
+        h.Post("update_0", "", Cap, "3")
+        Assert.IsType(Of TodayContractsPanel)(h.Screen)
+        Assert.Equal("3", h.Scalar("SELECT setting_value FROM app_user_setting WHERE setting_code = 'MyContracts'"))
+        Assert.Contains("value=""3""", h.Post("MyContracts_OPTIONS", ""))
+        Assert.Contains("value=""10""", h.Post("restoredefaults_0", "", Cap, "3"))
+        h.Post("update_0", "", Cap, "10")
+        Assert.Equal("10", h.Scalar("SELECT setting_value FROM app_user_setting WHERE setting_code = 'MyContracts'"))
+    End Sub
+
+    <Fact>
+    Public Sub J13_IncludeATextFieldAndSave()
+        Dim h As New ScreenHarness()
+        AddLeaseType(h)
+        AddContract(h, 5, "Office lease")
+        EditContract(h)
+        h.Post("detailfield_" & L & "ContractTextFields_NEW", "")
+        Assert.IsType(Of TextFieldEditor)(h.Screen)
+        h.Post("update_0", "", "radiogroup_" & L & "ContractTextFields_1", "list_" & L & "ContractTextFields_1_Y", "radiogroup_" & L & "ContractTextFields_safety", "Y")
+        Assert.IsType(Of ContractEditPage)(h.Screen)
+        Dim html As String = SaveContract(h)
+        Assert.Contains("Record Saved", html)
+        Assert.Contains("Rent", html)
+        Assert.Equal(1L, h.Scalar("SELECT COUNT(*) FROM cm_contract_text WHERE contract_id = 5 AND text_type_id = 1"))
+    End Sub
+
+    <Fact>
+    Public Sub J14_RoleSelectorAndNewContactForARole()
+        Dim h As New ScreenHarness()
+        AddLeaseType(h)
+        h.Execute("INSERT INTO cm_role_type (role_type_id, role_type_title, role_type_descr, role_ns, escalation_order, bus_unit_id) VALUES (2, 'Landlord contact', 'Contact at the landlord', ?, 2, 3)", Ns & "co_contact#contact_id")
+        h.Execute("INSERT INTO cm_contract_type_role (contract_type_id, role_type_id, selectionOption, sortingOrder) VALUES (1, 2, 'S', 2)")
+        AddContract(h, 5, "Office lease")
+        EditContract(h)
+        Dim html As String = h.Post("detailfield_" & L & "ContractRoles_NEW", "")
+        Assert.IsType(Of ContractRoleSelectorPage)(h.Screen)
+        Assert.Contains("Manager", html)
+        html = h.Post("update_0", "", "radiogroup_" & L & "ContractRoles_2", "list_" & L & "ContractRoles_2_Y", "radiogroup_" & L & "ContractRoles_safety", "Y")
+        Assert.IsType(Of ContractEditPage)(h.Screen)
+        Assert.Contains("EnterRolesNewContact_2", h.Post("selecttab_RoleAssignment", ""))
+        h.Post("EnterRolesNewContact_2", "2")
+        Assert.IsType(Of AddContactRecord)(h.Screen)
+        Dim CC As String = "edit_" & Ns & "co_contact#"
+        h.Post("update_0", "", CC & "contact_name", "Jane Roe", CC & "contact_email", "jane@example.com", CC & "contact_note", "")
+        SaveContract(h)
+        Assert.Equal(1L, h.Scalar("SELECT COUNT(*) FROM co_contact WHERE contact_name = 'Jane Roe'"))
+        Assert.Equal(1L, h.Scalar("SELECT COUNT(*) FROM cm_contract_role r JOIN co_contact c ON r.role_ref = c.contact_id WHERE r.contract_id = 5 AND r.role_type_id = 2"))
+    End Sub
+
+    <Fact>
+    Public Sub J15_AddASchedule()
+        Dim h As New ScreenHarness()
+        AddLeaseType(h)
+        AddContract(h, 5, "Office lease")
+        EditContract(h)
+        h.Post("detailfield_" & L & "ContractSchedules_NEW", "")
+        Assert.IsType(Of ScheduleSelectionForm)(h.Screen)
+        h.Post("update_0", "", "radiogroup_" & L & "ContractSchedules_2", "list_" & L & "ContractSchedules_2_Y", "radiogroup_" & L & "ContractSchedules_safety", "Y")
+        Assert.IsType(Of ContractEditPage)(h.Screen)
+        Assert.Contains("Record Saved", SaveContract(h))
+        Assert.Equal(1L, h.Scalar("SELECT COUNT(*) FROM wf_schedule WHERE source_ref = '5' AND sched_type_id = 2"))
+    End Sub
+
+    <Fact>
+    Public Sub J17_LinkAMasterContract()
+        Dim h As New ScreenHarness()
+        AddLeaseType(h)
+        AddContract(h, 5, "Office lease")
+        AddContract(h, 6, "Parking lease")
+        EditContract(h)
+        Dim M As String = "edit_" & Ns & "cm_contract#master_contract_id"
+        Dim html As String = h.Post("detailfield_" & L & "MasterContracts_NEW", "")
+        Assert.IsType(Of MasterContractEditScreen)(h.Screen)
+        Assert.Contains("Parking lease", html)
+        Assert.DoesNotContain("Office lease", html)
+        ' a contract as its own master is refused with the validator's message
+        Assert.Contains("You may not select a contract as its own master", h.Post("update_0", "", M, "5"))
+        Assert.IsType(Of MasterContractEditScreen)(h.Screen)
+        h.Post("update_0", "", M, "6")
+        Assert.IsType(Of ContractEditPage)(h.Screen)
+        SaveContract(h)
+        Assert.Equal(6L, h.Scalar("SELECT master_contract_id FROM cm_contract WHERE contract_id = 5"))
+    End Sub
+
 End Class
