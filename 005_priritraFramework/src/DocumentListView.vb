@@ -3,6 +3,9 @@ Friend NotInheritable Class DocumentListView
 
 	Public Sub New(ByVal title As String, ByVal record As DataNode, ByVal context As SessionContext, ByVal screen As ScreenBase)
 		MyBase.New(title, EntityList.QualifyListName("ContractDocuments"), record, True, True, context, screen)
+		Me._isEditMode = True
+		Me.AddColumn(New ListViewBase.ColumnDefinition("View", "View Document", "VIEWDOC", True, True, ListViewBase.ColumnKind.ViewRecord))
+		Me.AddColumn(New ListViewBase.ColumnDefinition("Delete", "Remove Document", "DELETE", True, True, ListViewBase.ColumnKind.NoType))
 	End Sub
 
 	Protected Overrides Function BuildGroup(ByVal a As DataNode, ByVal b As String) As Microsoft.VisualBasic.Collection

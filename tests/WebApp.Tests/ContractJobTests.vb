@@ -281,4 +281,46 @@ Public Class ContractJobTests
         Assert.Equal(6L, h.Scalar("SELECT master_contract_id FROM cm_contract WHERE contract_id = 5"))
     End Sub
 
+    <Fact>
+    Public Sub J16_ViewAndRemoveAContractDocument()
+        Dim h As New ScreenHarness()
+        AddLeaseType(h)
+        AddContract(h, 5, "Office lease")
+        h.Execute("INSERT INTO doc_document (document_id, source_ns, source_ref, filename, description, document, dtloaded, loadedby, versionno) VALUES (1, ?, 5, 'lease.txt', 'Signed lease', ?, ?, 1, '1')", Ns & "cm_contract#contract_id", Text.Encoding.ASCII.GetBytes("LEASE TEXT"), New DateTime(2026, 1, 2))
+        EditContract(h)
+        Dim D As String = "detailfield_" & L & "ContractDocuments_"
+        Dim html As String = h.Post("selecttab_Documents", "")
+        IO.File.WriteAllText("/tmp/j16_documents.html", html)
+        Assert.Contains("Signed lease", html)
+        Assert.Contains(D & "NEW", html)
+        ' rows are keyed by their list key (a generated id), not by document_id
+        Dim Key As String = Text.RegularExpressions.Regex.Match(html, "ContractDocuments_VIEWDOC_([^""]+)""").Groups(1).Value
+        Assert.Contains(D & "DELETE_" & Key, html)
+        h.Post(D & "VIEWDOC_" & Key, "")
+        Assert.IsType(Of DocumentHandler)(h.Screen)
+        Assert.Contains("LEASE TEXT", h.ResponseText)
+        ' the next postback is passed on to the contract editor
+        h.Post(D & "DELETE_" & Key, "")
+        Assert.IsType(Of ContractEditPage)(h.Screen)
+        Assert.Contains("Record Saved", SaveContract(h))
+        Assert.Equal(0L, h.Scalar("SELECT COUNT(*) FROM doc_document WHERE document_id = 1"))
+    End Sub
+
+    <Fact>
+    Public Sub J16_UploadAContractDocument()
+        Dim h As New ScreenHarness()
+        AddLeaseType(h)
+        AddContract(h, 5, "Office lease")
+        EditContract(h)
+        Dim html As String = h.Post("detailfield_" & L & "ContractDocuments_NEW", "")
+        Assert.IsType(Of ContractFileUpload)(h.Screen)
+        IO.File.WriteAllText("/tmp/j16_upload.html", html)
+        Dim File As String = Text.RegularExpressions.Regex.Match(html, "type=file name=""([^""]+)""", Text.RegularExpressions.RegexOptions.IgnoreCase).Groups(1).Value
+        html = h.Upload("update_0", File, "C:\docs\lease.txt", "LEASE TEXT")
+        Assert.IsType(Of ContractEditPage)(h.Screen)
+        Assert.Contains("Record Saved", SaveContract(h))
+        Assert.Equal("lease.txt", h.Scalar("SELECT filename FROM doc_document WHERE source_ref = 5"))
+        Assert.Equal("LEASE TEXT", Text.Encoding.ASCII.GetString(CType(h.Scalar("SELECT document FROM doc_document WHERE source_ref = 5"), Byte())))
+    End Sub
+
 End Class

@@ -36,6 +36,9 @@ Friend Class ScreenHarness
     End Sub
 
     Private ReadOnly _login As String
+    ''' <summary>The last request's context and what its response sent (ResponseText): screens that write through Page.Response, such as DocumentHandler, get it on the render page.</summary>
+    Private _context As HttpContext
+    Private _output As IO.StringWriter
 
     Public ReadOnly Property Screen() As ScreenBase
         Get
@@ -66,10 +69,23 @@ Friend Class ScreenHarness
             If body.Length > 0 Then body.Append("&")
             body.Append(HttpUtility.UrlEncode(fields(i)) & "=" & HttpUtility.UrlEncode(fields(i + 1)))
         Next
-        Dim context As HttpContext = NewContext(_login, query, body.ToString())
+        Return Send(query, body.ToString(), "application/x-www-form-urlencoded")
+    End Function
+
+    ''' <summary>Posts __EVENTTARGET and one file as multipart/form-data (Default.aspx's form enctype), as an &lt;input type=file&gt; sends it.</summary>
+    Public Function Upload(ByVal target As String, ByVal fileField As String, ByVal fileName As String, ByVal content As String) As String
+        Dim b As String = "harnessboundary"
+        Dim body As String = "--" & b & vbCrLf & "Content-Disposition: form-data; name=""__EVENTTARGET""" & vbCrLf & vbCrLf & target & vbCrLf & _
+            "--" & b & vbCrLf & "Content-Disposition: form-data; name=""" & fileField & """; filename=""" & fileName & """" & vbCrLf & "Content-Type: application/octet-stream" & vbCrLf & vbCrLf & content & vbCrLf & "--" & b & "--" & vbCrLf
+        Return Send("", body, "multipart/form-data; boundary=" & b)
+    End Function
+
+    Private Function Send(ByVal query As String, ByVal body As String, ByVal contentType As String) As String
+        Dim context As HttpContext = NewContext(_login, query, body, contentType)
         Screen.HandleRequest(context.Request, context.Response)
         Html = Render()
         context.Response.Flush()
+        ResponseText = _output.ToString()
         Return Html
     End Function
 
@@ -77,6 +93,7 @@ Friend Class ScreenHarness
     Public Function Render() As String
         Dim page As New HarnessPage
         page.EnableEventValidation = False
+        GetType(Web.UI.Page).GetField("_response", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(page, _context.Response)
         Dim work As New Web.UI.WebControls.Panel
         work.ID = "workareaDiv"
         page.Controls.Add(work)
@@ -99,10 +116,11 @@ Friend Class ScreenHarness
         Return text.ToString()
     End Function
 
-    Private Function NewContext(ByVal login As String, ByVal query As String, ByVal body As String) As HttpContext
+    Private Function NewContext(ByVal login As String, ByVal query As String, ByVal body As String, Optional ByVal contentType As String = "application/x-www-form-urlencoded") As HttpContext
         Dim output As New IO.StringWriter
-        Dim context As New HttpContext(New WorkerRequest(query, output, login, body))
+        Dim context As New HttpContext(New WorkerRequest(query, output, login, body, contentType))
         Web.SessionState.SessionStateUtility.AddHttpSessionStateToContext(context, _state)
+        _context = context : _output = output
         ' HttpContext.Current stays Nothing: with it set, Mono reads appSettings through the web configuration and needs a hosted application path.
         Return context
     End Function
@@ -142,11 +160,13 @@ Friend Class ScreenHarness
 
         Private ReadOnly _login As String
         Private ReadOnly _body As Byte()
+        Private ReadOnly _contentType As String
 
-        Public Sub New(ByVal query As String, ByVal output As IO.TextWriter, ByVal login As String, ByVal body As String)
+        Public Sub New(ByVal query As String, ByVal output As IO.TextWriter, ByVal login As String, ByVal body As String, ByVal contentType As String)
             MyBase.New("/", IO.Path.Combine(TestDatabase.DataFolder, "site"), "Default.aspx", query, output)
             _login = login
             _body = Text.Encoding.UTF8.GetBytes(body)
+            _contentType = contentType
         End Sub
 
         Public Overrides Function GetHttpVerbName() As String
@@ -159,7 +179,7 @@ Friend Class ScreenHarness
         End Function
 
         Public Overrides Function GetKnownRequestHeader(ByVal index As Integer) As String
-            If index = HeaderContentType AndAlso _body.Length > 0 Then Return "application/x-www-form-urlencoded"
+            If index = HeaderContentType AndAlso _body.Length > 0 Then Return _contentType
             If index = HeaderContentLength Then Return _body.Length.ToString()
             Return MyBase.GetKnownRequestHeader(index)
         End Function
