@@ -1,11 +1,5 @@
 Public Class DatabaseTests
 
-    Private Shared Function Scalar(ByVal connection As String, ByVal sql As String) As Object
-        Using cxn As New OleDbConnection(connection)
-            cxn.Open()
-            Return New OleDbCommand(sql, cxn).ExecuteScalar()
-        End Using
-    End Function
 
     <Fact>
     Public Sub SchemaFilesMakeTheTablesAndSeedRows()

@@ -29,25 +29,11 @@ Public Class ReminderBatchTests
 #Region "Helpers"
 
     Private Sub Execute(ByVal sql As String, ByVal ParamArray values() As Object)
-        Using cxn As New OleDbConnection(_connection)
-            cxn.Open()
-            Dim cmd As New OleDbCommand(sql, cxn)
-            For i As Integer = 0 To values.Length - 1
-                cmd.Parameters.AddWithValue("p" & i, If(values(i), DBNull.Value))
-            Next
-            cmd.ExecuteNonQuery()
-        End Using
+        TestDatabase.Execute(_connection, sql, values)
     End Sub
 
     Private Function Scalar(ByVal sql As String, ByVal ParamArray values() As Object) As Object
-        Using cxn As New OleDbConnection(_connection)
-            cxn.Open()
-            Dim cmd As New OleDbCommand(sql, cxn)
-            For i As Integer = 0 To values.Length - 1
-                cmd.Parameters.AddWithValue("p" & i, values(i))
-            Next
-            Return cmd.ExecuteScalar()
-        End Using
+        Return TestDatabase.Scalar(_connection, sql, values)
     End Function
 
     ''' <summary>The contract's role of that type, held by a user or a contact.</summary>

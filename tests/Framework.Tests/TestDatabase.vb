@@ -43,6 +43,29 @@ Public Module TestDatabase
         End SyncLock
     End Function
 
+    ''' <summary>A parameterised command on the database (values bind to ? in order; Nothing is NULL).</summary>
+    Private Function Command(ByVal cxn As OleDbConnection, ByVal sql As String, ByVal values() As Object) As OleDbCommand
+        Dim cmd As New OleDbCommand(sql, cxn)
+        For i As Integer = 0 To values.Length - 1
+            cmd.Parameters.AddWithValue("p" & i, If(values(i), DBNull.Value))
+        Next
+        Return cmd
+    End Function
+
+    Public Function Scalar(ByVal connection As String, ByVal sql As String, ByVal ParamArray values() As Object) As Object
+        Using cxn As New OleDbConnection(connection)
+            cxn.Open()
+            Return Command(cxn, sql, values).ExecuteScalar()
+        End Using
+    End Function
+
+    Public Function Execute(ByVal connection As String, ByVal sql As String, ByVal ParamArray values() As Object) As Integer
+        Using cxn As New OleDbConnection(connection)
+            cxn.Open()
+            Return Command(cxn, sql, values).ExecuteNonQuery()
+        End Using
+    End Function
+
     ''' <summary>The Setup Assistant's DBTools.ApplyScript (a Friend module, so called by reflection).</summary>
     Public Function ApplyScript(ByVal script As String, ByVal connection As String, ByRef message As String) As Boolean
         Dim args As Object() = {script, connection, message}

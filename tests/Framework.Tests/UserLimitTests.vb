@@ -5,12 +5,6 @@
 ''' </summary>
 Public Class UserLimitTests
 
-    Private Shared Function Scalar(ByVal connection As String, ByVal sql As String) As Object
-        Using cxn As New OleDbConnection(connection)
-            cxn.Open()
-            Return New OleDbCommand(sql, cxn).ExecuteScalar()
-        End Using
-    End Function
 
     Private Shared Function ErrorTexts(ByVal messages As ItemCollection) As List(Of String)
         Dim texts As New List(Of String)

@@ -33,12 +33,6 @@ Public Class DatabaseTasksTests
         Return f
     End Function
 
-    Private Shared Function Scalar(ByVal connection As String, ByVal sql As String) As Object
-        Using cxn As New OleDbConnection(connection)
-            cxn.Open()
-            Return New OleDbCommand(sql, cxn).ExecuteScalar()
-        End Using
-    End Function
 
     Private Shared Function Master() As String
         Return LibOleDb.getSqlServerConnectionString("(local)", "master", True, "", "")

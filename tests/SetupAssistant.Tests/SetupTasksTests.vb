@@ -38,14 +38,7 @@ Public Class SetupTasksTests
     End Sub
 
     Private Sub Execute(ByVal sql As String, ByVal ParamArray values() As Object)
-        Using cxn As New OleDbConnection(_connection)
-            cxn.Open()
-            Dim cmd As New OleDbCommand(sql, cxn)
-            For i As Integer = 0 To values.Length - 1
-                cmd.Parameters.AddWithValue("p" & i, values(i))
-            Next
-            cmd.ExecuteNonQuery()
-        End Using
+        TestDatabase.Execute(_connection, sql, values)
     End Sub
 
     ''' <summary>A control shown in a form, so that its buttons can be clicked and panels seen.</summary>

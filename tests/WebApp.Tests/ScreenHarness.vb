@@ -126,25 +126,11 @@ Friend Class ScreenHarness
     End Function
 
     Public Function Scalar(ByVal sql As String, ByVal ParamArray values() As Object) As Object
-        Using cxn As New OleDbConnection(Connection)
-            cxn.Open()
-            Dim cmd As New OleDbCommand(sql, cxn)
-            For i As Integer = 0 To values.Length - 1
-                cmd.Parameters.AddWithValue("p" & i, values(i))
-            Next
-            Return cmd.ExecuteScalar()
-        End Using
+        Return TestDatabase.Scalar(Connection, sql, values)
     End Function
 
     Public Function Execute(ByVal sql As String, ByVal ParamArray values() As Object) As Integer
-        Using cxn As New OleDbConnection(Connection)
-            cxn.Open()
-            Dim cmd As New OleDbCommand(sql, cxn)
-            For i As Integer = 0 To values.Length - 1
-                cmd.Parameters.AddWithValue("p" & i, values(i))
-            Next
-            Return cmd.ExecuteNonQuery()
-        End Using
+        Return TestDatabase.Execute(Connection, sql, values)
     End Function
 
     ''' <summary>Default.aspx's form stands around the work area.</summary>
