@@ -661,10 +661,10 @@ Friend NotInheritable Class ContractSearch
 	Public Sub FilterScheduleDueInDays(ByVal days As Integer)
 		Dim currentDate As DateTime = Today
 		Dim startOfDay As DateTime = DateSerial(currentDate.Year, currentDate.Month, currentDate.Day)
-		' Matches schedules whose next_event_date is on or after midnight today plus days.
-		' Example: days = 7 gives next_event_date >= today + 7 at 00:00. Negative days move the
+		' Matches schedules whose next_event_date is on or before midnight today plus days.
+		' Example: days = 7 gives next_event_date <= today + 7 at 00:00. Negative days move the
 		' bound back.
-		Me._queryBuilder.AddExistsWithCondition("wf_schedule", "contract_id", "source_ref", "source_ns", CompareOperator.Equals, New TextProperty("dummy", DataNode.QualifyWithHash("cm_contract", "contract_id")), "next_event_date", CompareOperator.GreaterThanOrEqualTo, New DateTimeValue("dummy", startOfDay.AddDays(days)))
+		Me._queryBuilder.AddExistsWithCondition("wf_schedule", "contract_id", "source_ref", "source_ns", CompareOperator.Equals, New TextProperty("dummy", DataNode.QualifyWithHash("cm_contract", "contract_id")), "next_event_date", CompareOperator.LessThanOrEqualTo, New DateTimeValue("dummy", startOfDay.AddDays(days)))
 	End Sub
 
 	Public Sub FilterScheduleTypeDue(ByVal days As Integer, ByVal schedTypeId As Integer)

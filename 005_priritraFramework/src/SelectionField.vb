@@ -52,6 +52,8 @@ Friend NotInheritable Class SelectionField
 			If StoreAsNumber And Entity.MapFieldType(ColumnName) = "" And isNumber Then
 				Entity.AddChild(New XmlFieldValue(ColumnName, Convert.ToInt32(posted)))
 			Else
+				' Replaced like a number above, so an earlier integer does not turn a text such as "N2" into Nothing.
+				If Entity.MapFieldType(ColumnName) = "" Then Entity.RemoveChild(ColumnName)
 				Entity.SetItemValue(ColumnName, posted)
 			End If
 		End If

@@ -83,6 +83,10 @@ Public Class ContractJobTests
         AddLeaseType(h)
         AddContract(h, 5, "Office lease")
         AddContract(h, 6, "Warehouse lease")
+        ' End Date schedules: the office lease ends in 5 days, the warehouse lease in 20
+        For Each ends As Integer() In New Integer()() {New Integer() {5, 5}, New Integer() {6, 20}}
+            h.Execute("INSERT INTO wf_schedule (sched_id, source_ns, source_ref, sched_type_id, simple_date, start_on_type, next_event_date, sched_status) VALUES (?, ?, ?, 2, 'Y', 'D', ?, 'O')", ends(0), Ns & "cm_contract#contract_id", ends(0), Date.Today.AddDays(ends(1)))
+        Next
         Dim html As String = h.Menu(Search)
         Assert.IsType(Of ContractSearchPage)(h.Screen)
         Dim F As String = "edit_" & Ns & "dummy#"
@@ -94,6 +98,14 @@ Public Class ContractJobTests
         ' advanced: title equals, and role "ASSIGNED"
         h.Post("advancedmode_0", "")
         html = h.Post("search_0", "", F & "search_type_0", "-1", F & "search_mode_0", "EQUALS", F & "search_value_0", "office LEASE", F & "status_option", "")
+        Assert.Contains("Items found: 1", html)
+        Assert.Contains("Office lease", html)
+        ' the same line switched from the title to the End Date, due in 10 days
+        html = h.Post("search_0", "", F & "search_type_0", "N2", F & "search_mode_0", "DUENDAYS", F & "search_value_0", "10", F & "status_option", "")
+        Assert.Contains("Items found: 1", html)
+        Assert.Contains("Office lease", html)
+        ' any schedule due in 10 days
+        html = h.Post("search_0", "", F & "search_type_0", "-5", F & "search_mode_0", "DUENDAYS", F & "search_value_0", "10", F & "status_option", "")
         Assert.Contains("Items found: 1", html)
         Assert.Contains("Office lease", html)
         html = h.Post("search_0", "", F & "role_user", "-1", F & "status_option", "", F & "search_type_0", "", F & "search_mode_0", "", F & "search_value_0", "")
