@@ -182,11 +182,11 @@ Friend NotInheritable Class ContractTypeRecord2
     End Sub
 #End Region
     ''' <summary>
-    ''' Same codes as the AllowedValuesRule lists in OnInitialized. Labels are matched to these
-    ''' codes by position, so keep both arrays in the same order.
+    ''' Codes of the AllowedValuesRule lists in OnInitialized (a master is never mandatory, so N and A
+    ''' here). Labels are matched to these codes by position, so keep both arrays in the same order.
     ''' </summary>
     Public Shared Function GetChildContractValues() As String()
-        Return New String() {"N", "A", "M"}
+        Return New String() {"N", "A"}
 
     End Function
     Public Shared Function GetChildContractLabels() As String()

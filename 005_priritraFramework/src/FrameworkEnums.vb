@@ -33,6 +33,8 @@ Friend Enum RecordState
     update = 2
     delete = 3
     [ReadOnly] = 4
+    ''' <summary>A screen-only record: DataPersister validates it and writes nothing.</summary>
+    Unchanged = 5
     NewRecord = insert
     Created = insert
     Added = insert
@@ -51,7 +53,6 @@ Friend Enum RecordState
     Loaded = update
     Existing = update
     Modified = update
-    Unchanged = update
     NoChanges = update
     Reader = update
     ReadRecord = update
@@ -149,8 +150,9 @@ Friend Enum ScreenMode
 End Enum
 
 ''' <summary>
-''' Context of a QueryParameters message, as EditScreen shows it. The value 1 (Message) is the
-''' validation message built with CType(1, MessageKind).
+''' Context of a QueryParameters message, as EditScreen shows it. The value 0 (List) is DataPersister's
+''' database error, which UserLicenceScreen shows as details not saved; 1 (Message) is the validation
+''' message built with CType(1, MessageKind).
 ''' </summary>
 Friend Enum MessageKind
     List = 0
@@ -160,8 +162,8 @@ Friend Enum MessageKind
     Enm = List
     [Error] = Message
     DatabaseError = List
+    Validation = List
     Enw = Message
-    Validation = Message
     ValidationError = Message
     Fail = Message
     Create = NewLine

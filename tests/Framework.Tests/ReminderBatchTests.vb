@@ -85,8 +85,8 @@ Public Class ReminderBatchTests
 
     <Fact>
     Public Sub DueReminderIsMailedAndRecordedAndOverdueAcknowledgementIsEscalated()
-        AddRole(1, UserNs, 1)     ' admin@localhost, HTML
-        AddRole(2, UserNs, 2)     ' guest@localhost, text
+        AddRole(1, UserNs, 1)     ' admin@example.com, HTML
+        AddRole(2, UserNs, 2)     ' guest@example.com, text
         AddSchedule(1, 2, "E", Nothing, Nothing, _today)
         AddSchedule(2, 1, "E", Nothing, Nothing, _today.AddDays(-8), 50)
         AddOverdueReminder(50, 2)
@@ -106,8 +106,8 @@ Public Class ReminderBatchTests
             Assert.Equal("USER,1", EventValue("reminder_sent_to", "event_id = ?", reminderId))
             Assert.Equal(_today.AddDays(7), CDate(EventValue("reminder_ack_due", "event_id = ?", reminderId)))
             Assert.Equal(reminderId, CInt(Scalar("SELECT next_reminder_id FROM wf_schedule WHERE sched_id = 1")))
-            Dim reminder As SmtpSink.Message = Assert.Single(sink.MessagesTo("admin@localhost"))
-            Assert.Equal("lanrorex@localhost", reminder.From)
+            Dim reminder As SmtpSink.Message = Assert.Single(sink.MessagesTo("admin@example.com"))
+            Assert.Equal("lanrorex@example.com", reminder.From)
             Assert.Equal("End Date: Office lease - Acme Ltd", reminder.Header("Subject"))
             Assert.Contains("You are reminded that the event 'End Date'", reminder.Body)
             Assert.Contains("http://127.0.0.1/Default.aspx?cmd=acknowledge&ref=" & reminderId & "&DB=default", reminder.Body)
@@ -119,7 +119,7 @@ Public Class ReminderBatchTests
             Assert.Equal(3, CInt(EventValue("event_type_id", "event_id = ?", escalationId)))
             Assert.Equal(1, CInt(EventValue("escalation_level", "event_id = ?", escalationId)))
             Assert.Equal(50, CInt(EventValue("escalate_from_id", "event_id = ?", escalationId)))
-            Dim escalation As SmtpSink.Message = Assert.Single(sink.MessagesTo("guest@localhost"))
+            Dim escalation As SmtpSink.Message = Assert.Single(sink.MessagesTo("guest@example.com"))
             Assert.Equal("Start Date: Office lease - Acme Ltd", escalation.Header("Subject"))
             Assert.Contains("This reminder was originally sent to System Administrator but was not acknowledged", escalation.Body)
 
@@ -149,7 +149,7 @@ Public Class ReminderBatchTests
             Dim escalationId As Object = EventValue("escalate_event_id", "event_id = 50")
             Assert.Equal("A", EventValue("reminder_status", "event_id = ?", escalationId))
             Assert.Equal(_today.AddDays(2), CDate(EventValue("reminder_ack_due", "event_id = ?", escalationId)))
-            Assert.Contains("must be acknowledged on or before " & _today.AddDays(2).ToShortDateString, Assert.Single(sink.MessagesTo("guest@localhost")).Body)
+            Assert.Contains("must be acknowledged on or before " & _today.AddDays(2).ToShortDateString, Assert.Single(sink.MessagesTo("guest@example.com")).Body)
         End Using
     End Sub
 
@@ -193,7 +193,7 @@ Public Class ReminderBatchTests
             ' A contact in the reminder role follows the contract: type 7, and the subject names the database.
             Assert.Equal(7, CInt(EventValue("event_type_id", "sched_id = 2")))
             Assert.DoesNotContain("Acme Ltd", Assert.Single(sink.MessagesTo("carol@example.test")).Header("Subject"))
-            Assert.Empty(sink.MessagesTo("admin@localhost"))
+            Assert.Empty(sink.MessagesTo("admin@example.com"))
         End Using
     End Sub
 
@@ -219,7 +219,7 @@ Public Class ReminderBatchTests
         AddSchedule(1, 2, "E", Nothing, Nothing, _today)
         Using sink As New SmtpSink()
             RunForToday()
-            Dim reminder As SmtpSink.Message = Assert.Single(sink.MessagesTo("admin@localhost"))
+            Dim reminder As SmtpSink.Message = Assert.Single(sink.MessagesTo("admin@example.com"))
             Assert.Equal("mailer", reminder.AuthUser)
             Assert.Equal("s3cret", reminder.AuthPassword)
             Assert.Equal("mailer", Assert.Single(sink.MessagesTo("ops@example.test")).AuthUser)

@@ -109,6 +109,15 @@ Public Class MaintenanceJobTests
         html = h.Post("update_0", "", F("cm_contract_type", "contr_type_descr"), "Lease", F("cm_contract_type", "def_contr_title"), "Lease of", F("cm_contract_type", "def_contract_summary"), "A lease")
         Assert.Contains("Record Saved", html)
         Assert.Equal(1L, CLng(h.Scalar("SELECT COUNT(*) FROM cm_contract_type WHERE contr_type_descr = 'Lease'")))
+        ' The Master/Child tab of the stored type opens and saves.
+        h.Post("ok_0", "")
+        h.Post("select_" & CStr(h.Scalar("SELECT contract_type_id FROM cm_contract_type WHERE contr_type_descr = 'Lease'")), "")
+        h.Post("edit_0", "")
+        html = h.Post("selecttab_Master/Child", "")
+        Assert.Contains("Available (is allowed to have child contracts)", html)
+        html = h.Post("update_0", "", F("cm_contract_type", "master_contract"), "A")
+        Assert.Contains("Record Saved", html)
+        Assert.Equal("A", CStr(h.Scalar("SELECT master_contract FROM cm_contract_type WHERE contr_type_descr = 'Lease'")))
     End Sub
 
     <Fact>
@@ -256,7 +265,7 @@ Public Class MaintenanceJobTests
             html = h.Post("run_0", "")
             processId = CInt(h.Scalar("SELECT MAX(process_id) FROM wf_process"))
             Assert.Equal("C", CStr(h.Scalar("SELECT process_status FROM wf_process WHERE process_id = ?", processId)))
-            Assert.Equal("End Date: Office lease - Acme Ltd", Assert.Single(sink.MessagesTo("admin@localhost")).Header("Subject"))
+            Assert.Equal("End Date: Office lease - Acme Ltd", Assert.Single(sink.MessagesTo("admin@example.com")).Header("Subject"))
             Assert.Single(sink.MessagesTo("ops@example.test"))
         End Using
         Assert.Contains("showevents_" & processId, html)
@@ -317,6 +326,9 @@ Public Class MaintenanceJobTests
         Dim html As String = h.Menu(Ns & "workflowmanager/wf_prefs")
         Assert.IsType(Of PreferencesPage)(h.Screen)
         Assert.Contains("testemail_", html)
+        ' The seed row saves as it is.
+        Assert.Contains("Record Saved", h.Post("update_0", ""))
+        h.Post("edit_0", "")
         html = h.Post("update_0", "", F("wf_prefs", "ack_url"), "", F("wf_prefs", "email_from_addr"), "")
         Assert.Contains("A value is required for this field", html)
         ' Each tab posts only its own fields: the SMTP server is kept from its tab's refused save.
@@ -351,13 +363,18 @@ Public Class MaintenanceJobTests
         Assert.Contains("English (United Kingdom)", html)
     End Sub
 
-    ''' <summary>J24 and J30: the screens open from their menu entries (J30 shows the licence message with the shipped configuration).</summary>
+    ''' <summary>J24: user access licences within the shipped limit of 1 are saved; J30 shows the licence message with the shipped configuration.</summary>
     <Fact>
-    Public Sub J24_J30_ScreensOpen()
+    Public Sub J24_J30_UserAccessLicencesAndStatusTypes()
         Dim h As ScreenHarness = NewHarness()
         h.Menu(Ns & "applicationmanager/uals")
         Assert.IsType(Of UserLicenceScreen)(h.Screen)
-        Assert.Contains("save_0", h.Html)
+        Dim pick As String = "list_" & EntityList.QualifyListName("LicencedUsers") & "_"
+        Dim html As String = h.Post("save_0", "", pick & "safety", "Y", pick & "1", "on", pick & "2", "on")
+        Assert.Contains("Your selection exceeds the allowed number of users", html)
+        html = h.Post("save_0", "", pick & "safety", "Y", pick & "2", "on")
+        Assert.Contains("Details Saved", html)
+        Assert.Equal(2L, h.Scalar("SELECT user_id FROM app_user_access WHERE app_id = 1"))
         ' Shipped configuration (not Enterprise): status types are refused with the licence message.
         Assert.Equal("Your licence does not allow for customising Contract Statuses", MenuStatus(h, Ns & "contractmanager/cm_status_type"))
     End Sub
