@@ -740,6 +740,8 @@ Friend Module IISTools
     Public Sub StartUrl(ByVal url As String)
         Dim myStartInfo As New ProcessStartInfo(url)
         ' UseShellExecute defaults to True here, so a URL opens in the default browser.
+        ' Where there is no Windows shell (Mono on Unix), xdg-open hands it to the browser ($BROWSER).
+        If Environment.OSVersion.Platform = PlatformID.Unix Then myStartInfo = New ProcessStartInfo("xdg-open", url) With {.UseShellExecute = False}
         Process.Start(myStartInfo)
     End Sub
 

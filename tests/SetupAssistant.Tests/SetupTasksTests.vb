@@ -283,6 +283,28 @@ Public Class SetupTasksTests
         End Using
     End Sub
 
+    ' #23 Open Now hands the application URL to the browser $BROWSER names (here one that records it)
+    <Fact>
+    Public Sub OpenNowHandsTheApplicationUrlToTheBrowser()
+        TestDisplay.Ensure()
+        Dim browser As String = IO.Path.Combine(TestDatabase.DataFolder, "browser")
+        IO.File.WriteAllText(browser, "#!/bin/sh" & vbLf & "echo ""$1"" > ""$0.url""" & vbLf)
+        Process.Start("chmod", "+x " & browser).WaitForExit()
+        Environment.SetEnvironmentVariable("BROWSER", browser)
+        Using f As New frmOpenApp()
+            f.Show()
+            f.cmdOpenNow.PerformClick()
+            Assert.Equal(DialogResult.OK, f.DialogResult)
+        End Using
+        Dim url As String = ""
+        Dim until As Date = Now.AddSeconds(10)
+        Do Until url.EndsWith(vbLf) OrElse Now > until
+            Threading.Thread.Sleep(100)
+            If IO.File.Exists(browser & ".url") Then url = IO.File.ReadAllText(browser & ".url")
+        Loop
+        Assert.Equal(IISTools.ApplicationUrl & vbLf, url)
+    End Sub
+
     ' #24 data export of every contract and its documents to a folder
     <Fact>
     Public Sub DataExportWritesEveryContractWithItsDocuments()
