@@ -384,7 +384,8 @@ Public Class SiteShellTests
         settings("LANROREX_FCGI_PORT") = FreePort().ToString()
         settings("LANROREX_RUN_DIR") = IO.Path.Combine(TestDatabase.DataFolder, "web-run")
         settings(OleDbConnection.DataFolderSetting) = TestDatabase.DataFolder
-        Dim site As String = "http://127.0.0.1:" & webPort & "/"
+        ' The site under the Setup Assistant's virtual directory, LanroRex, matched in any case as IIS does.
+        Dim site As String = "http://127.0.0.1:" & webPort & "/lanrorex/"
         Dim html As String = ""
         Try
             Assert.Equal(0, RunScript(IO.Path.Combine(host, "start.sh"), settings))
@@ -400,6 +401,7 @@ Public Class SiteShellTests
             Assert.Equal("LanroRex - My Contracts Today", Title(html))
             Assert.StartsWith(LicenceMessage, WorkArea(html))
 
+            Assert.Equal(200, Fetch("http://127.0.0.1:" & webPort & "/Default.aspx", "admin:admin", New Net.CookieContainer(), Nothing, html))
             Assert.Equal(401, Fetch(site & "Default.aspx", Nothing, New Net.CookieContainer(), Nothing, html))
             Assert.Equal(200, Fetch(site & "Default.aspx?DB=nope", "admin:admin", New Net.CookieContainer(), Nothing, html))
             Assert.Contains("Invalid database option nope", html)
