@@ -4,6 +4,8 @@
 '   Provider=SQLOLEDB.1;...;Initial Catalog=X   opens X.db in the data folder, which is the
 '       LanroRexDataFolder environment variable, else the LanroRexDataFolder appSettings key,
 '       else <Program Files>\Common Files\LanroRex\CEG3\Data (under Mono: /Common Files/LanroRex/CEG3/Data).
+'       X.db must exist (CREATE DATABASE makes it), as SQL Server opens only a database it has;
+'       master, the server's own, opens without a file.
 '   Provider=Microsoft.Jet.OLEDB.4.0;Data Source=F  opens the file F, which must exist.
 ' Compiled as source into each project that uses OLE DB, so these types are used instead of the
 ' ones in System.Data.dll. Only the members the code calls are given, besides what the
@@ -18,6 +20,7 @@ Namespace Global.System.Data.OleDb
         Private _connectionString As String = ""
         Private _filePath As String = ""
         Private _database As String = ""
+        Private _master As Boolean
         Friend Inner As Global.Mono.Data.Sqlite.SqliteConnection
 
         Public Sub New()
@@ -75,7 +78,7 @@ Namespace Global.System.Data.OleDb
             OleDbSqlTranslator.RegisterFunctions()
             ' WAL lets the readers that every query opens run beside the one writer. (Mono.Data.Sqlite
             ' sets the journal mode on every Open, "Delete" unless told, which would wait for a writer.)
-            Inner = New Global.Mono.Data.Sqlite.SqliteConnection("Data Source=" & _filePath & ";Journal Mode=WAL")
+            Inner = New Global.Mono.Data.Sqlite.SqliteConnection("Data Source=" & If(_master, ":memory:", _filePath) & ";Journal Mode=WAL")
             Inner.Open()
         End Sub
 
@@ -132,6 +135,8 @@ Namespace Global.System.Data.OleDb
                 If catalog.Length = 0 Then catalog = "master"
                 _database = catalog
                 _filePath = IO.Path.Combine(GetDataFolder(), catalog & ".db")
+                _master = catalog.Equals("master", StringComparison.OrdinalIgnoreCase)
+                If Not _master AndAlso Not IO.File.Exists(_filePath) Then Throw New InvalidOperationException("Cannot open database """ & catalog & """ requested by the login. The login failed.")
             ElseIf provider.StartsWith("MICROSOFT.JET.OLEDB") Then
                 If source.Length = 0 Then Throw New ArgumentException("The connection string names no Data Source.")
                 _filePath = LocalPath(source)

@@ -35,6 +35,7 @@ Public Module TestDatabase
                 IO.File.Delete(file)
             Next
             Dim connection As String = "Provider=SQLOLEDB.1;Integrated Security=SSPI;Persist Security Info=False;Initial Catalog=" & catalog & ";Data Source=localhost"
+            Execute(connection.Replace("Initial Catalog=" & catalog, "Initial Catalog=master"), "CREATE DATABASE [" & catalog & "]")
             Dim dd As New DataManager.DMDataDictionary("CEG3")
             Dim script As String = New DataManager.DMDDUpdateScript(dd, "00.00.00", dd.applicationVersion).generateUpdateScript(DataManager.scriptOutputFormatEnum.SqlServer)
             Dim message As String = ""

@@ -126,6 +126,18 @@ Public Class DatabaseTasksTests
     End Sub
 
     <Fact>
+    Public Sub MissingSqlServerDatabaseIsRefusedAndNotMade()
+        Dim file As String = IO.Path.Combine(TestDatabase.DataFolder, "NoSuchDb.db")
+        Using f As TaskDatabaseConnectionCtl_SelectSqlServer = Shown(New TaskDatabaseConnectionCtl_SelectSqlServer())
+            f.txtDatabaseName.Text = "NoSuchDb"
+            Dim texts As List(Of String) = IisTasksTests.Prompts(Sub() f.cmdOk.PerformClick())
+            Assert.NotEqual(DialogResult.OK, f.DialogResult)
+            Assert.Contains("Cannot open database ""NoSuchDb"" requested by the login. The login failed.", texts.Single())
+        End Using
+        Assert.False(IO.File.Exists(file))
+    End Sub
+
+    <Fact>
     Public Sub ExistingAccessFileIsSelected()
         Dim file As String = IO.Path.Combine(TestDatabase.DataFolder, "Existing17.mdb")
         Dim message As String = ""

@@ -31,7 +31,7 @@ Public Class IisTasksTests
     End Sub
 
     ''' <summary>Runs action, closing each message box it shows; returns their texts.</summary>
-    Private Shared Function Prompts(ByVal action As Action) As List(Of String)
+    Friend Shared Function Prompts(ByVal action As Action) As List(Of String)
         TestDisplay.Ensure()
         Dim texts As New List(Of String)
         Dim seen As New List(Of Form)
