@@ -301,6 +301,11 @@ Friend NotInheritable Class DataPersister
                     Try
                         transaction.Commit()
                         _results.Add(New QueryParameters(MessageKind.Enf, ColumnInfo.Azz, ColumnType.Axx))
+                        ' Inserted rows now exist, so a later save of the same rows updates them.
+                        For Each pending As PendingEntry In _pendingEntries
+                            If pending.Table.State = RecordState.insert Then pending.Table.State = RecordState.update
+                        Next
+                        FinalizeEntries()
                     Catch ex As Exception
                         lastError = ex
                         _results.Add(New QueryParameters(MessageKind.Enm, ColumnInfo.Acl, ColumnType.Axx))
@@ -318,7 +323,7 @@ Friend NotInheritable Class DataPersister
                                 End If
                             Next
                         Next
-                        ' Edits are ended here only on the rollback path.
+                        ' Edits are ended here as after a commit.
                         FinalizeEntries()
                     Catch ex As Exception
                         lastError = ex

@@ -270,6 +270,8 @@ Public Class ContractJobTests
         Assert.IsType(Of ContractEditPage)(h.Screen)
         Assert.Contains("Record Saved", SaveContract(h))
         Assert.Equal(1L, h.Scalar("SELECT COUNT(*) FROM wf_schedule WHERE source_ref = '5' AND sched_type_id = 2"))
+        ' a second Save in the same editor updates the schedule it added
+        Assert.Contains("Record Saved", SaveContract(h))
     End Sub
 
     <Fact>
