@@ -73,7 +73,7 @@ Friend NotInheritable Class ScheduleWorkflow
 	''' </summary>
 	Public Overrides Sub ApplyStyle(ByVal control As System.Web.UI.WebControls.WebControl)
 		Dim display As New System.Web.UI.WebControls.Literal()
-		display.Text = BuildDateDisplay(Entity.GetText("start_on_ref"), "StartOn", False, True, "class=editfieldvalue ")
+		display.Text = BuildDateDisplay(Entity.GetDecodedString("start_on_ref"), "StartOn", False, True, "class=editfieldvalue ")
 		control.Controls.Add(display)
 	End Sub
 
@@ -93,7 +93,7 @@ Friend NotInheritable Class ScheduleWorkflow
 
 	Public Sub RenderStartOnCell(ByVal cell As System.Web.UI.WebControls.TableCell)
 		Dim display As New System.Web.UI.WebControls.Literal()
-		display.Text = BuildDateDisplay(Entity.GetText("start_on_ref"), "StartOn", True, True, "class=editfieldvalue")
+		display.Text = BuildDateDisplay(Entity.GetDecodedString("start_on_ref"), "StartOn", True, True, "class=editfieldvalue")
 		cell.Controls.Add(display)
 
 	End Sub
@@ -108,7 +108,7 @@ Friend NotInheritable Class ScheduleWorkflow
 	End Function
 
 	Public Function GetStartOnDisplay(ByVal showDetails As Boolean, ByVal attributes As String) As String
-		Return BuildDateDisplay(Entity.GetText("start_on_ref"), "StartOn", False, showDetails, attributes)
+		Return BuildDateDisplay(Entity.GetDecodedString("start_on_ref"), "StartOn", False, showDetails, attributes)
 	End Function
 
 	''' <summary>

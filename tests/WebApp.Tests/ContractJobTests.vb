@@ -272,6 +272,12 @@ Public Class ContractJobTests
         Assert.Equal(1L, h.Scalar("SELECT COUNT(*) FROM wf_schedule WHERE source_ref = '5' AND sched_type_id = 2"))
         ' a second Save in the same editor updates the schedule it added
         Assert.Contains("Record Saved", SaveContract(h))
+        ' its start date, posted as the page's script writes it (yyyyMMdd), is saved and shown as a date
+        h.Post("edit_0", "")
+        h.Post("selecttab_Schedule", "")
+        Dim html As String = h.Post("update_0", "", "sched_start_on_ref_2", "20261227")
+        Assert.Equal("20261227", h.Scalar("SELECT start_on_ref FROM wf_schedule WHERE source_ref = '5'"))
+        Assert.Contains(New Date(2026, 12, 27).ToShortDateString(), html)
     End Sub
 
     <Fact>
