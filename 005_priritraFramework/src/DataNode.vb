@@ -876,7 +876,9 @@ Friend MustInherit Class DataNode
                     ElseIf Decimal.TryParse(value.ToString(), parsed) Then
                         decField.SetValue(parsed)
                     Else
-                        decField.SetValue(Nothing)
+                        ' Text that is no number is kept, as an existing decimal field keeps it, so
+                        ' the record's number rules refuse it.
+                        decField.SetValue(value)
                     End If
                     AddChild(decField)
                 End If

@@ -233,6 +233,15 @@ Public Class ContractJobTests
         Assert.Contains("Record Saved", html)
         Assert.Contains("Rent", html)
         Assert.Equal(1L, h.Scalar("SELECT COUNT(*) FROM cm_contract_text WHERE contract_id = 5 AND text_type_id = 1"))
+        ' a number field added with text is refused
+        h.Execute("INSERT INTO cm_text_type (text_type_id, text_type_title, text_type_descr, entry_mode, significant_figures, decimal_places, bus_unit_id) VALUES (2, 'Deposit', 'Deposit paid', 'N', 10, 2, 3)")
+        h.Execute("INSERT INTO cm_contract_type_text (contract_type_id, text_type_id, selectionOption, sortingOrder) VALUES (1, 2, 'Y', 2)")
+        h.Post("edit_0", "")
+        h.Post("detailfield_" & L & "ContractTextFields_NEW", "")
+        h.Post("update_0", "", "radiogroup_" & L & "ContractTextFields_2", "list_" & L & "ContractTextFields_2_Y", "radiogroup_" & L & "ContractTextFields_safety", "Y")
+        html = h.Post("update_0", "", "edit_" & Ns & "cm_contract_text#numeric_value_2", "abc")
+        Assert.Contains("must be a valid number", html)
+        Assert.Equal(0L, h.Scalar("SELECT COUNT(*) FROM cm_contract_text WHERE contract_id = 5 AND text_type_id = 2"))
     End Sub
 
     <Fact>
