@@ -233,6 +233,15 @@ Public Class ContractJobTests
         Assert.Contains("Record Saved", html)
         Assert.Contains("Rent", html)
         Assert.Equal(1L, h.Scalar("SELECT COUNT(*) FROM cm_contract_text WHERE contract_id = 5 AND text_type_id = 1"))
+        ' a number field added with text is refused
+        h.Execute("INSERT INTO cm_text_type (text_type_id, text_type_title, text_type_descr, entry_mode, significant_figures, decimal_places, bus_unit_id) VALUES (2, 'Deposit', 'Deposit paid', 'N', 10, 2, 3)")
+        h.Execute("INSERT INTO cm_contract_type_text (contract_type_id, text_type_id, selectionOption, sortingOrder) VALUES (1, 2, 'Y', 2)")
+        h.Post("edit_0", "")
+        h.Post("detailfield_" & L & "ContractTextFields_NEW", "")
+        h.Post("update_0", "", "radiogroup_" & L & "ContractTextFields_2", "list_" & L & "ContractTextFields_2_Y", "radiogroup_" & L & "ContractTextFields_safety", "Y")
+        html = h.Post("update_0", "", "edit_" & Ns & "cm_contract_text#numeric_value_2", "abc")
+        Assert.Contains("must be a valid number", html)
+        Assert.Equal(0L, h.Scalar("SELECT COUNT(*) FROM cm_contract_text WHERE contract_id = 5 AND text_type_id = 2"))
     End Sub
 
     <Fact>
@@ -270,6 +279,14 @@ Public Class ContractJobTests
         Assert.IsType(Of ContractEditPage)(h.Screen)
         Assert.Contains("Record Saved", SaveContract(h))
         Assert.Equal(1L, h.Scalar("SELECT COUNT(*) FROM wf_schedule WHERE source_ref = '5' AND sched_type_id = 2"))
+        ' a second Save in the same editor updates the schedule it added
+        Assert.Contains("Record Saved", SaveContract(h))
+        ' its start date, posted as the page's script writes it (yyyyMMdd), is saved and shown as a date
+        h.Post("edit_0", "")
+        h.Post("selecttab_Schedule", "")
+        Dim html As String = h.Post("update_0", "", "sched_start_on_ref_2", "20261227")
+        Assert.Equal("20261227", h.Scalar("SELECT start_on_ref FROM wf_schedule WHERE source_ref = '5'"))
+        Assert.Contains(New Date(2026, 12, 27).ToShortDateString(), html)
     End Sub
 
     <Fact>
