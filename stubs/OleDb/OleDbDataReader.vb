@@ -62,7 +62,14 @@ Namespace Global.System.Data.OleDb
 
         Public Overrides Function GetValue(ByVal ordinal As Integer) As Object
             If _inner.IsDBNull(ordinal) Then Return DBNull.Value
-            Dim value As Object = _inner.GetValue(ordinal)
+            Dim value As Object
+            Try
+                value = _inner.GetValue(ordinal)
+            Catch ex As FormatException
+                ' A date the code wrote as text in the culture's format (SQL Server converts such a
+                ' literal when it stores it), which SQLite's reader does not parse.
+                Return DateTime.Parse(_inner.GetString(ordinal))
+            End Try
             Dim invariant As Globalization.CultureInfo = Globalization.CultureInfo.InvariantCulture
             Select Case DeclaredType(ordinal)
                 Case "INT", "INTEGER", "SMALLINT", "TINYINT"

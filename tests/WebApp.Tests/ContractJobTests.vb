@@ -287,6 +287,8 @@ Public Class ContractJobTests
         Dim html As String = h.Post("update_0", "", "sched_start_on_ref_2", "20261227")
         Assert.Equal("20261227", h.Scalar("SELECT start_on_ref FROM wf_schedule WHERE source_ref = '5'"))
         Assert.Contains(New Date(2026, 12, 27).ToShortDateString(), html)
+        ' the Today page reads the event date that save stored
+        Assert.Contains("Office lease", h.Menu(Today))
     End Sub
 
     <Fact>
