@@ -131,6 +131,8 @@ Namespace Global.System.Data.OleDb
                     End Select
                 End If
             Next
+            ' Only SQLOLEDB's master opens in memory; a Jet string on the same object opens its file.
+            _master = False
             If provider.StartsWith("SQLOLEDB") Then
                 If catalog.Length = 0 Then catalog = "master"
                 _database = catalog
