@@ -159,7 +159,11 @@ Module DBTools
             If hasTransaction And noFatalErrors Then
                 tx.Commit()
             ElseIf hasTransaction Then
-                tx.Rollback()
+                Try
+                    tx.Rollback()
+                Catch ex As Exception
+                    ' the server may already have ended the transaction; the batch error is already recorded
+                End Try
             End If
 
             cxn.Close()
