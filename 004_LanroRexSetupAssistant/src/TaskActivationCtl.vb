@@ -53,6 +53,7 @@ Friend Class TaskActivationCtl
                         Dim retryform As New TaskActivation_DidtWork()
                         retryform.ErrorMessage = errorMessage
                         Dim retryresult As Windows.Forms.DialogResult = retryform.ShowDialog()
+                        retryform.Dispose()
 
                         Select Case retryresult
                             Case System.Windows.Forms.DialogResult.Retry
@@ -103,6 +104,7 @@ Friend Class TaskActivationCtl
             Dim frm As New TaskActivation_RequestActivationKey()
             frm.Key = requestKey
             frm.ShowDialog()
+            frm.Dispose()
         Else
             NotificationTools.InformationPrompt("Activation Request Unsuccessful" & vbCrLf & vbCrLf & strError)
         End If
@@ -131,6 +133,7 @@ Friend Class TaskActivationCtl
                 End If
             End If
         End If
+        frm.Dispose()
     End Sub
 
 
