@@ -54,6 +54,7 @@ Friend Class TaskDatabaseConnectionCtl
                     ConfigTools.SaveConfig()
                     frmSetupAssistant.GetForm().RecheckAll()
                 End If
+                form.Dispose()
 
             Case DatabaseServerChoiceType.MsAccess
                 Dim form As New TaskDatabaseConnectionCtl_SelectAccess
@@ -63,6 +64,7 @@ Friend Class TaskDatabaseConnectionCtl
                     ConfigTools.SaveConfig()
                     frmSetupAssistant.GetForm().RecheckAll()
                 End If
+                form.Dispose()
 
         End Select
     End Sub
@@ -77,6 +79,7 @@ Friend Class TaskDatabaseConnectionCtl
                     ConfigTools.SaveConfig()
                     frmSetupAssistant.GetForm().RecheckAll()
                 End If
+                form.Dispose()
 
             Case DatabaseServerChoiceType.MsAccess
                 Dim form As New TaskDatabaseConnectionCtl_CreateNewAccessDb
@@ -86,6 +89,7 @@ Friend Class TaskDatabaseConnectionCtl
                     ConfigTools.SaveConfig()
                     frmSetupAssistant.GetForm().RecheckAll()
                 End If
+                form.Dispose()
 
         End Select
     End Sub
@@ -119,18 +123,19 @@ Friend Class TaskDatabaseConnectionCtl
     End Sub
 
     Private Function GetNewDatabaseChoice() As ConfigTools.DatabaseServerChoiceType
-        Dim dialog As TaskDatabaseConnectionCtl_ChooseDatabaseType = New TaskDatabaseConnectionCtl_ChooseDatabaseType
-        Dim rv As DialogResult = dialog.ShowDialog
-        If (rv = Windows.Forms.DialogResult.OK) Then
-            ' The chosen type is stored here, before the create or select dialog opens, so it
-            ' stays set even if that dialog is cancelled.
-            DatabaseServerChoice = dialog.databaseType
-            Return dialog.databaseType
-        End If
+        Using dialog As TaskDatabaseConnectionCtl_ChooseDatabaseType = New TaskDatabaseConnectionCtl_ChooseDatabaseType
+            Dim rv As DialogResult = dialog.ShowDialog
+            If (rv = Windows.Forms.DialogResult.OK) Then
+                ' The chosen type is stored here, before the create or select dialog opens, so it
+                ' stays set even if that dialog is cancelled.
+                DatabaseServerChoice = dialog.databaseType
+                Return dialog.databaseType
+            End If
 
-        ' A cancelled type dialog returns Unknown, which no Case in the callers matches, so
-        ' nothing further happens.
-        Return DatabaseServerChoiceType.Unknown
+            ' A cancelled type dialog returns Unknown, which no Case in the callers matches, so
+            ' nothing further happens.
+            Return DatabaseServerChoiceType.Unknown
+        End Using
     End Function
 
     Private Sub cmdEditConnectionString_Click(sender As Object, e As EventArgs) Handles cmdEditConnectionString.Click
