@@ -113,7 +113,15 @@ Friend Class TaskDatabaseConnectionCtl_ChooseSqlServer
 
         Me.Cursor = Cursors.WaitCursor
         ' In SMO's result table, column 0 is Name, 4 is Version (may be DBNull) and 5 is IsLocal.
-        Dim data As DataTable = SmoApplication.EnumAvailableSqlServers(True)
+        Dim data As DataTable = Nothing
+        Try
+            data = SmoApplication.EnumAvailableSqlServers(True)
+        Catch
+            isLocalLoading = False
+            Me.Cursor = Cursors.Default
+            cmdRefresh.Enabled = True
+            Throw
+        End Try
         listLocal.Items.Clear()
         Dim isLocalServer As Boolean
         Dim serverVersion As String
@@ -164,7 +172,15 @@ Friend Class TaskDatabaseConnectionCtl_ChooseSqlServer
         listNetwork.Refresh()
 
         Me.Cursor = Cursors.WaitCursor
-        Dim data As DataTable = SmoApplication.EnumAvailableSqlServers(False)
+        Dim data As DataTable = Nothing
+        Try
+            data = SmoApplication.EnumAvailableSqlServers(False)
+        Catch
+            isNetworkLoading = False
+            Me.Cursor = Cursors.Default
+            cmdRefresh.Enabled = True
+            Throw
+        End Try
         listNetwork.Items.Clear()
         Dim isLocalServer As Boolean
         Dim serverVersion As String
@@ -180,11 +196,11 @@ Friend Class TaskDatabaseConnectionCtl_ChooseSqlServer
                 listNetwork.Items(listNetwork.Items.Count - 1).SubItems.Add(serverVersion)
             End If
         Next
+        listNetwork.Enabled = listNetwork.Items.Count > 0
         If listNetwork.Items.Count = 0 Then
             listNetwork.Items.Add("No network servers found")
         End If
 
-        listNetwork.Enabled = data.Rows.Count > 0
         cmdOkEnableDisable()
 
         isNetworkLoaded = True
