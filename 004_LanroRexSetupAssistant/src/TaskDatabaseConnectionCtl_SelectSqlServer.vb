@@ -56,6 +56,7 @@ Public Class TaskDatabaseConnectionCtl_SelectSqlServer
         If (f.ShowDialog() = Windows.Forms.DialogResult.OK) Then
             Me.txtSqlServerServerName.Text = f.SelectedServer
         End If
+        f.Dispose()
     End Sub
     Private Sub cmdListDatabases_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdListDatabases.Click
         Dim f As TaskDatabaseConnectionCtl_ChooseSqlServer_DatabaseList = New TaskDatabaseConnectionCtl_ChooseSqlServer_DatabaseList()
@@ -67,6 +68,7 @@ Public Class TaskDatabaseConnectionCtl_SelectSqlServer
         If (f.SelectedDatabaseName.Length > 0) Then
             Me.txtDatabaseName.Text = f.SelectedDatabaseName
         End If
+        f.Dispose()
     End Sub
 
     Private Sub cmdOk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOk.Click
