@@ -18,7 +18,7 @@ Friend Class TaskDatabaseUpgrade
         If SetupTaskStatusHelper.IsValid(connectionTask.Status) Then
             LoadDatabaseVersions()
             ' Plain string comparison, so any difference, older or newer, marks the task Invalid.
-            If (currentDbVersion = requiredVersion) Then
+            If isCurrentDbVersionLoaded AndAlso (currentDbVersion = requiredVersion) Then
                 _status = SetupTaskStatus.Valid
             Else
                 _status = SetupTaskStatus.Invalid
