@@ -122,12 +122,15 @@ Partial Friend Class TaskDatabaseUpgradeCtl
         End If
 
         ' With no User ID, the server is asked which login the configured connection uses.
-        Dim conn As New System.Data.OleDb.OleDbConnection(connectionString)
-        conn.Open()
-        Dim cmd As New System.Data.OleDb.OleDbCommand("SELECT SYSTEM_USER", conn)
-        cmd.CommandType = Data.CommandType.Text
-        Dim rtn As String = CStr(cmd.ExecuteScalar)
-        conn.Close()
+        Dim rtn As String = Nothing
+        Using conn As New System.Data.OleDb.OleDbConnection(connectionString)
+            conn.Open()
+            Using cmd As New System.Data.OleDb.OleDbCommand("SELECT SYSTEM_USER", conn)
+                cmd.CommandType = Data.CommandType.Text
+                rtn = CStr(cmd.ExecuteScalar)
+            End Using
+            conn.Close()
+        End Using
         Return rtn
 
     End Function
