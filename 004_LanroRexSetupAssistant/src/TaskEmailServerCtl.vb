@@ -64,6 +64,9 @@ Friend Class TaskEmailServerCtl
             End If
         Catch ex As System.Exception
             NotificationTools.ExceptionPrompt("An error occurred", ex)
+        Finally
+            mailMsg.Dispose()
+            client.Dispose()
         End Try
     End Sub
 
