@@ -37,6 +37,16 @@ Class TaskRegisterDotNet : Inherits SetupTask
         Catch ex As Exception
             unknownMessage = ex.ToString
             _status = SetupTaskStatus.Invalid
+        Finally
+            If checkClient.State = CommunicationState.Faulted Then
+                checkClient.Abort()
+            Else
+                Try
+                    checkClient.Close()
+                Catch
+                    checkClient.Abort()
+                End Try
+            End If
         End Try
     End Sub
 
