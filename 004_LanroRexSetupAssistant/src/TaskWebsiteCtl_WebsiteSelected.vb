@@ -71,20 +71,21 @@ Friend Class TaskWebsiteCtl_WebsiteSelected
     End Sub
 
     Private Sub cmdChangeWebsite_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdChangeWebsite.Click
-        Dim dlg As New TaskWebSiteCtl_WebsiteSelected_Change
+        Using dlg As New TaskWebSiteCtl_WebsiteSelected_Change
 
-        If dlg.ShowDialog() = Windows.Forms.DialogResult.OK Then
+            If dlg.ShowDialog() = Windows.Forms.DialogResult.OK Then
 
-            Dim newSite = dlg.SelectedSite
+                Dim newSite = dlg.SelectedSite
 
-            ' Checks for a name clash on the target site before moving.
-            If WebApplicationExists(txtApplicationName.Text, newSite, True) Then
-                WarningPrompt("An application called """ & txtApplicationName.Text & """ already exists at the selected website. Please try another name or website.")
-            Else
-                MoveWebApplication(txtApplicationName.Text, currentWebsiteNumber, newSite)
-                frmSetupAssistant.GetForm().RecheckAll()
+                ' Checks for a name clash on the target site before moving.
+                If WebApplicationExists(txtApplicationName.Text, newSite, True) Then
+                    WarningPrompt("An application called """ & txtApplicationName.Text & """ already exists at the selected website. Please try another name or website.")
+                Else
+                    MoveWebApplication(txtApplicationName.Text, currentWebsiteNumber, newSite)
+                    frmSetupAssistant.GetForm().RecheckAll()
+                End If
             End If
-        End If
+        End Using
     End Sub
 
     ''' <summary>
@@ -97,8 +98,8 @@ Friend Class TaskWebsiteCtl_WebsiteSelected
             Select Case ans
                 Case Windows.Forms.DialogResult.Yes
                     Dim appname As String = txtNewApplicationName.Text
-                    ' Empty text falls back to "LanroRex".
-                    If String.IsNullOrEmpty(appname) Then
+                    ' Empty or blank text falls back to "LanroRex".
+                    If String.IsNullOrEmpty(appname.Trim) Then
                         appname = "LanroRex"
                     End If
 
