@@ -54,7 +54,7 @@ Friend Class frmOpenApp
         JustAPicture()
     End Sub
 
-    Private Sub txtUserName_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtUserName.KeyDown
+    Private Sub txtUserName_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtUserName.KeyDown, txtPassword.KeyDown
         JustAPicture()
     End Sub
 
