@@ -66,6 +66,7 @@ Friend Class frmSetupAssistant
         If Not hasAdministrativeRight Then
             NotificationTools.WarningPrompt("The LanroRex Setup Assistant Requires Administrative Privileges" & ControlChars.CrLf & ControlChars.CrLf & "Please ""Run as administrator"" via the windows start menu")
             Application.Exit()
+            Return
         End If
 
         Call RefreshGroups()
@@ -82,6 +83,7 @@ Friend Class frmSetupAssistant
         For Each lvi In Me.ListView1.Items
 
             task = CType(lvi.Tag, SetupTask)
+            If task Is Nothing Then Continue For
             lvi.ImageIndex = GetStatusIcon(task.Status)
 
             ' When the selected task has become valid, selection moves on by itself unless Next is
@@ -420,12 +422,12 @@ Friend Class frmSetupAssistant
         Dim lvi As ListViewItem
         Dim task As SetupTask
 
-        ' The upper bound comes from the top-level task count, not the number of items shown. With
+        ' The upper bound comes from the number of items shown. With
         ' no selection the search starts at item 0.
-        For j As Integer = Me.SelectedIndex + 1 To Me.NumTasks - 1
+        For j As Integer = Me.SelectedIndex + 1 To Me.ListView1.Items.Count - 1
             lvi = Me.ListView1.Items(j)
             task = CType(lvi.Tag, SetupTask)
-            If Not SetupTaskStatusHelper.IsValid(task.Status) Then
+            If task IsNot Nothing AndAlso Not SetupTaskStatusHelper.IsValid(task.Status) Then
                 Me.SelectTaskByIndex(j)
                 Exit For
             End If
@@ -462,7 +464,8 @@ Friend Class frmSetupAssistant
     End Sub
 
     Private Sub cmdDataExport_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdDataExport.Click
-        Dim exportForm As New frmDataExport()
-        exportForm.ShowDialog()
+        Using exportForm As New frmDataExport()
+            exportForm.ShowDialog()
+        End Using
     End Sub
 End Class
