@@ -55,6 +55,7 @@ Friend NotInheritable Class ActionItem
 
                     ' Show the details of the selected contract
                     Dim row As ContractRecord = DirectCast(oneContract.GetByKey(act(1)), ContractRecord)
+                    If row Is Nothing Then Exit Sub
                     Dim contract As Contract2 = DirectCast(row.GetRecord(), Contract2)
                     Dim detailsPage As New ContractDetailsPage(contract, Context, Permissions)
 
