@@ -13,46 +13,48 @@ Partial Friend NotInheritable Class AuditLogger
                                        ByVal user_id As Integer)
 
         If bo.Provider = DbConnectionSettings.ProviderKind.SqlServer Then
-            Dim conn As New OleDbConnection(bo.GetConnectionString())
-            conn.Open()
-            Dim comm As New OleDbCommand
-            comm.CommandType = CommandType.StoredProcedure
-            comm.CommandText = "prc_APP_audit_create"
-            comm.Connection = conn
+            Using conn As New OleDbConnection(bo.GetConnectionString())
+                conn.Open()
+                Using comm As New OleDbCommand
+                    comm.CommandType = CommandType.StoredProcedure
+                    comm.CommandText = "prc_APP_audit_create"
+                    comm.Connection = conn
 
-            Dim parm As OleDbParameter
-            parm = comm.Parameters.Add("@audit_source", OleDbType.VarChar)
-            parm.Direction = ParameterDirection.Input
-            parm.DbType = DbType.String
-            parm.Size = 50
-            parm.Value = audit_source
+                    Dim parm As OleDbParameter
+                    parm = comm.Parameters.Add("@audit_source", OleDbType.VarChar)
+                    parm.Direction = ParameterDirection.Input
+                    parm.DbType = DbType.String
+                    parm.Size = 50
+                    parm.Value = audit_source
 
-            parm = comm.Parameters.Add("@audit_type_id", OleDbType.Integer)
-            parm.Direction = ParameterDirection.Input
-            parm.DbType = DbType.Int32
-            ' The enum's integer value is what gets stored as the type id, so renumbering
-            ' AuditAction changes the meaning of existing rows.
-            parm.Value = Convert.ToInt32(audit_type)
+                    parm = comm.Parameters.Add("@audit_type_id", OleDbType.Integer)
+                    parm.Direction = ParameterDirection.Input
+                    parm.DbType = DbType.Int32
+                    ' The enum's integer value is what gets stored as the type id, so renumbering
+                    ' AuditAction changes the meaning of existing rows.
+                    parm.Value = Convert.ToInt32(audit_type)
 
-            parm = comm.Parameters.Add("@audit_ref", OleDbType.Integer)
-            parm.Direction = ParameterDirection.Input
-            parm.DbType = DbType.Int32
-            parm.Value = audit_ref
+                    parm = comm.Parameters.Add("@audit_ref", OleDbType.Integer)
+                    parm.Direction = ParameterDirection.Input
+                    parm.DbType = DbType.Int32
+                    parm.Value = audit_ref
 
-            parm = comm.Parameters.Add("@audit_time", OleDbType.DBTimeStamp)
-            parm.Direction = ParameterDirection.Input
-            parm.DbType = DbType.DateTime
-            ' The time is taken here when the row is written, not passed in by the caller.
-            parm.Value = DateTimeValue.GetCurrentTime()
+                    parm = comm.Parameters.Add("@audit_time", OleDbType.DBTimeStamp)
+                    parm.Direction = ParameterDirection.Input
+                    parm.DbType = DbType.DateTime
+                    ' The time is taken here when the row is written, not passed in by the caller.
+                    parm.Value = DateTimeValue.GetCurrentTime()
 
-            parm = comm.Parameters.Add("@user_id", OleDbType.Integer)
-            parm.Direction = ParameterDirection.Input
-            parm.DbType = DbType.Int32
-            parm.Value = user_id
+                    parm = comm.Parameters.Add("@user_id", OleDbType.Integer)
+                    parm.Direction = ParameterDirection.Input
+                    parm.DbType = DbType.Int32
+                    parm.Value = user_id
 
-            comm.ExecuteNonQuery()
+                    comm.ExecuteNonQuery()
+                End Using
 
-            conn.Close()
+                conn.Close()
+            End Using
         End If
     End Sub
 End Class
