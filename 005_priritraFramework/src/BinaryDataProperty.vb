@@ -33,8 +33,8 @@ Friend NotInheritable Class BinaryDataProperty
         'create a new a node
         Dim m_node As XmlNode = m_domDoc.AppendChild(m_domDoc.CreateNode(XmlNodeType.Element, DataNode.GetLastToken(FieldName), FieldName))
 
-        ' Requires the value to be a Byte array.
-        m_node.InnerText = Convert.ToBase64String(CType(GetValue(), Byte()))
+        ' Requires the value to be a Byte array or Nothing; Nothing is written as empty text.
+        m_node.InnerText = If(GetValue() Is Nothing, String.Empty, Convert.ToBase64String(CType(GetValue(), Byte())))
 
         'now add the type as an attribute
         Dim typ_attr As XmlAttribute = m_domDoc.CreateAttribute("DMPropertyType")
@@ -53,7 +53,7 @@ Friend NotInheritable Class BinaryDataProperty
         'create a new a node
         Dim m_node As XmlNode = node.AppendChild(doc.CreateNode(XmlNodeType.Element, DataNode.GetLastToken(FieldName), FieldName))
 
-        m_node.InnerText = Convert.ToBase64String(CType(GetValue(), Byte()))
+        m_node.InnerText = If(GetValue() Is Nothing, String.Empty, Convert.ToBase64String(CType(GetValue(), Byte())))
 
         'now add the type as an attribute
         Dim typ_attr As XmlAttribute = node.OwnerDocument.CreateAttribute("DMPropertyType")
