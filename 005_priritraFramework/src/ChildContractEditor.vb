@@ -135,10 +135,10 @@ Friend NotInheritable Class ChildContractEditor
         End If
 
         Me._childContracts = CType(Me.Record.GetItemValue(EntityList.QualifyListName("ChildContracts")), ContractSearch)
-        ' Existing children with an empty master_child_flag default to "Y".
+        ' Existing children with an empty master_child_flag default to "C".
         For Each possibleMaster As DataFieldBase In Me._childContracts
             If possibleMaster.GetRecord().GetItemValue(DataNode.QualifyVirtual("cm_contract", "master_child_flag")).ToString() = "" Then
-                possibleMaster.GetRecord().SetItemValue(MasterChildFlagName(), "Y")
+                possibleMaster.GetRecord().SetItemValue(MasterChildFlagName(), "C")
             End If
         Next
     End Sub
