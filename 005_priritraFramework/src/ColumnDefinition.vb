@@ -55,13 +55,14 @@ Friend Class ColumnDefinition
                         ColumnName = Me.OriginalColumnName
                     Case UpdateAction.Rename
                         ' An added or already renamed column takes the new name. An unchanged or
-                        ' modified column is only marked Renamed, and its ColumnName stays as it
-                        ' was. A dropped column ignores the rename.
+                        ' modified column is marked Renamed and also takes the new name. A dropped
+                        ' column ignores the rename.
                         Select Case UpdateState
                             Case ColumnKind.Added, ColumnKind.Renamed
                                 ColumnName = crcRDT.NewName
                             Case ColumnKind.Unchanged, ColumnKind.Modified
                                 UpdateState = ColumnKind.Renamed
+                                ColumnName = crcRDT.NewName
                             Case ColumnKind.Dropped
                             Case Else
                         End Select
