@@ -60,6 +60,14 @@ Friend NotInheritable Class OrganisationNameLookup
         _fallbackColumn = pstrFallbackColumn
     End Sub
 
+    Protected Overrides Function BuildCacheKey(ByVal pobjValue As Object, ByVal pobjNode As DataNode) As String
+        ' The result can come from the node's fallback column, so its text is part of the key.
+        If _fallbackColumn = "" Then
+            Return MyBase.BuildCacheKey(pobjValue, pobjNode)
+        End If
+        Return MyBase.BuildCacheKey(pobjValue, pobjNode) & "#" & pobjNode.GetText(_fallbackColumn)
+    End Function
+
     Protected Overrides Function ResolveValue(ByVal pobjValue As Object, ByVal pobjNode As DataNode) As String
         Dim lstrResult As String
         Dim lobjReader As IDataReader
