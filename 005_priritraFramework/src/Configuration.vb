@@ -160,11 +160,11 @@ Friend NotInheritable Class UniqueKeyAllocator
       readCmd.CommandType = CommandType.Text
       readCmd.CommandText = "UPDATE DMUniqueKey SET nextValue = nextValue + 1 WHERE keyXmlns = ?"
       Try
-        ' If the update throws, recordCount keeps its previous value. On the first attempt that is
-        ' 0, which leads to the insert path.
+        ' If the update throws, the error is passed on to the caller.
         recordCount = readCmd.ExecuteNonQuery
       Catch ex As Exception
         Dim message As String = ex.Message
+        Throw
       End Try
       If recordCount = 0 Then
         ' First use of a suffix: the row starts at 2, so 1 is returned now and 2 next time.
