@@ -24,7 +24,7 @@ Friend NotInheritable Class ConfirmLinkButton
         ' Replaces the onclick set in InitializeButton, so the postback runs only after the user
         ' confirms. The prompt sits inside single quotes and must not contain an unescaped
         ' apostrophe.
-        Me.Attributes.Add("onclick", "if (confirm('" & prompt & "')) {__doPostBack('" & Me.ID & "')};")
+        Me.Attributes.Add("onclick", "if (confirm('" & prompt & "')) {__doPostBack('" & Me.ID & "')}; return (false);")
     End Sub
 
     ''' <summary>
