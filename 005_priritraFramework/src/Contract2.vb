@@ -411,7 +411,7 @@ Friend NotInheritable Class Contract2
 
   Public Function GetContractRole() As ContractRoleCollection
 
-    Dim rcRelationship As XmlBackedProperty = DirectCast(GetItemValue(EntityList.QualifyListName("ContractRoles")), XmlBackedProperty)
+    Dim rcRelationship As XmlBackedProperty = DirectCast(FindItem(EntityList.QualifyListName("ContractRoles"), False), XmlBackedProperty)
     Dim reBusOpSet As ContractRoleCollection = CType(rcRelationship.GetValue(), ContractRoleCollection)
 
     GetContractRole = reBusOpSet
@@ -433,7 +433,7 @@ Friend NotInheritable Class Contract2
 
   Public Function GetDocument() As DocumentListing
 
-    Dim rcRelationship As XmlBackedProperty = DirectCast(GetItemValue(EntityList.QualifyListName("ContractDocuments")), XmlBackedProperty)
+    Dim rcRelationship As XmlBackedProperty = DirectCast(FindItem(EntityList.QualifyListName("ContractDocuments"), False), XmlBackedProperty)
     Dim reBusOpSet As DocumentListing = CType(rcRelationship.GetValue(), DocumentListing)
 
     GetDocument = reBusOpSet
@@ -455,7 +455,7 @@ Friend NotInheritable Class Contract2
 
   Public Function GetTextField() As ContractText2
 
-    Dim rcRelationship As XmlBackedProperty = DirectCast(GetItemValue(EntityList.QualifyListName("ContractTextFields")), XmlBackedProperty)
+    Dim rcRelationship As XmlBackedProperty = DirectCast(FindItem(EntityList.QualifyListName("ContractTextFields"), False), XmlBackedProperty)
     Dim reBusOpSet As ContractText2 = CType(rcRelationship.GetValue(), ContractText2)
 
     GetTextField = reBusOpSet
