@@ -195,6 +195,8 @@ Friend NotInheritable Class ContractDocumentLoader
 		docs = New DocumentListing(_session.Owner, EntityList.QualifyListName("ContractDocuments"))
 		_session.SetItemValue(EntityList.QualifyListName("ContractDocuments"), docs)
 
+		_loadedFileNames.Clear()
+
 		_isLoaded = False
 		_currentIndex = -1
 		_itemCount = -1
