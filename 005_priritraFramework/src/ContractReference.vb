@@ -19,6 +19,7 @@ Friend NotInheritable Class ContractReference
   Friend Sub PopulateKeyAndDescription(ByVal roCurrentColumn As DataNode, ByVal psIdPrefix As String, ByVal psDescriptionPrefix As String)
     SetValue("Key", psIdPrefix & roCurrentColumn.GetPath())
     SetValue("IdPrefix", psIdPrefix)
+    SetValue("IdValue", roCurrentColumn.GetPath())
     SetValue("FullDescription", psDescriptionPrefix & roCurrentColumn.GetSourceTag())
     SetValue("DescriptionPrefix", psDescriptionPrefix)
     SetValue("DescriptionValue", roCurrentColumn.GetSourceTag())
