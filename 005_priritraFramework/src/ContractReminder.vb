@@ -20,6 +20,7 @@ Friend NotInheritable Class ContractReminder
         If lContractReader.Read() = True Then
             LoadFromReader(lContractReader)
         End If
+        lContractReader.Close()
     End Sub
 
     Protected Overrides Function GetItemName() As String
@@ -603,6 +604,7 @@ Friend NotInheritable Class ContractReminder
         If lReader.Read() = True Then
             LoadFromReader(lReader)
         End If
+        lReader.Close()
 
         ' Added after the contract row has been loaded.
         AddChild(New ContractRoleList())
