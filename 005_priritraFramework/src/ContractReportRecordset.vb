@@ -53,7 +53,7 @@ Friend NotInheritable Class ContractReportRecordset
 
 
   Private fields() As String = New String() {"ContractId", "Title", "BusinessUnit", "ContractType", "ContractStatus", "OtherPartyName", "StartDate", "Summary", "EventDate", "EventType", "EventMessage", "EventYear", "EventMonthName", "EventDay", "EventOwner", "EventMonth"}
-  Private types() As Type = New Type() {GetType(Int32), GetType(String), GetType(String), GetType(String), GetType(String), GetType(String), GetType(DateTime), GetType(String)}
+  Private types() As Type = New Type() {GetType(Int32), GetType(String), GetType(String), GetType(String), GetType(String), GetType(String), GetType(DateTime), GetType(String), GetType(DateTime), GetType(String), GetType(String), GetType(Int32), GetType(String), GetType(Int32), GetType(String), GetType(Int32)}
 
 
   ''' <summary>
