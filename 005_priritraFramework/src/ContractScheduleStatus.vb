@@ -26,19 +26,16 @@ Friend NotInheritable Class ContractScheduleStatus
                 Dim cRollup As EntityList = CType(eInstRow.GetItemValue(EntityList.QualifyListName("ContractSchedules")), EntityList)
                 For Each kSched As DataFieldBase In cRollup
                     If kSched.GetRecord().HasNamedValue("next_event_date") Then
-                        ' The first dated schedule seeds dNextDate whatever its reminder type. A
-                        ' later one replaces it only if it is earlier and is type "E", or type "R"
-                        ' with reminder_ref equal to ReferenceId.
-                        If found Then
-                            Dim date_next As Date = CDate(kSched.GetRecord().GetRawValue("next_event_date"))
-                            Dim bMatch As Boolean = (kSched.GetRecord().GetText("reminder_type") = "E")
-                            Dim bMatch2 As Boolean = (kSched.GetRecord().GetText("reminder_type") = "R")
-                            ' reminder_ref is read only for "R" rows, so other reminder types need
-                            ' not carry it.
-                            If bMatch2 Then bMatch2 = (CInt(kSched.GetRecord().GetRawValue("reminder_ref")) = ReferenceId)
-                            If date_next < dNextDate And (bMatch Or bMatch2) Then dNextDate = date_next
-                        Else
-                            dNextDate = CDate(kSched.GetRecord().GetRawValue("next_event_date"))
+                        ' A dated schedule counts only if it is type "E", or type "R" with
+                        ' reminder_ref equal to ReferenceId; the earliest such date is kept.
+                        Dim date_next As Date = CDate(kSched.GetRecord().GetRawValue("next_event_date"))
+                        Dim bMatch As Boolean = (kSched.GetRecord().GetText("reminder_type") = "E")
+                        Dim bMatch2 As Boolean = (kSched.GetRecord().GetText("reminder_type") = "R")
+                        ' reminder_ref is read only for "R" rows, so other reminder types need
+                        ' not carry it.
+                        If bMatch2 Then bMatch2 = (CInt(kSched.GetRecord().GetRawValue("reminder_ref")) = ReferenceId)
+                        If (bMatch Or bMatch2) AndAlso (Not found OrElse date_next < dNextDate) Then
+                            dNextDate = date_next
                             found = True
                         End If
                     End If
