@@ -106,7 +106,7 @@ Friend NotInheritable Class ContractStatusTypeScreen2
         If Record.HasNamedValue("status_type_id") Then
             ' Ids 1, 2 and 3 are the primary statuses. They lock the internal code and block
             ' deletion.
-            Select Case CInt(Definition.GetRawValue("status_type_id"))
+            Select Case CInt(Record.GetRawValue("status_type_id"))
                 ' Primary Statuses not editable
                 Case 1, 2, 3
                     _isReadOnly = True
