@@ -53,7 +53,7 @@ Friend NotInheritable Class ContractTypeScreen
           Case ScreenMode.CreateNew
             session_id = Definition.GetNamespacedName + "/locks/Add"
           Case ScreenMode.Edit
-            session_id = Definition.GetNamespacedName + "/locks/Add"
+            session_id = Definition.GetNamespacedName + "/locks/Edit"
         End Select
         oBuEditForm = New BusUnitList(Session.GetCurrentConnection, EntityList.QualifyListName("AllBusUnitList"), Session.Options, session_id, "")
         ' The default group is excluded, so it can be neither the owning unit nor a listed user of
