@@ -91,7 +91,7 @@ Namespace DataManager
             Me.scriptBuilder.Append(vbCrLf)
 
             '1)	add new blank column
-            Me.scriptBuilder.Append("ALTER TABLE " & myColumn.UpdateScriptTable.tableName & " ADD " & myColumn.ColumnName)
+            Me.scriptBuilder.Append("ALTER TABLE " & myColumn.UpdateScriptTable.tableName & " ADD ")
             AppendColumnDefinition(myColumn, True)
             Me.scriptBuilder.Append(vbCrLf)
             AppendBatchSeparator()
@@ -104,12 +104,11 @@ Namespace DataManager
             '3)	drop old column
             Me.scriptBuilder.Append("ALTER TABLE " & myColumn.UpdateScriptTable.tableName & " DROP " & myColumn.OriginalColumnName)
 
-            AppendColumnDefinition(myColumn, True)
             Me.scriptBuilder.Append(vbCrLf)
             AppendBatchSeparator()
             ' NOT NULL is added only after the copy, once every row holds a value.
             If Not myColumn.AllowNull Then
-                Me.scriptBuilder.Append("ALTER TABLE " & myColumn.UpdateScriptTable.tableName & " MODIFY " & myColumn.ColumnName)
+                Me.scriptBuilder.Append("ALTER TABLE " & myColumn.UpdateScriptTable.tableName & " MODIFY ")
                 AppendColumnDefinition(myColumn)
                 Me.scriptBuilder.Append(vbCrLf)
                 AppendBatchSeparator()
