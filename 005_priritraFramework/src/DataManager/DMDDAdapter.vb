@@ -460,6 +460,9 @@ Namespace DataManager
                 scriptBuilder.Append("ALTER TABLE " & myIndex.sourceTable.tableName)
                 scriptBuilder.Append(" DROP CONSTRAINT ")
                 scriptBuilder.Append(myIndex.indexName)
+                scriptBuilder.Append(vbCrLf)
+                AppendBatchSeparator()
+                scriptBuilder.Append(vbCrLf)
             Else
 
                 scriptBuilder.Append(vbCrLf)
