@@ -211,6 +211,7 @@ Friend NotInheritable Class DataPersister
             Catch ex As Exception
                 lastError = ex
                 succeeded = False
+                canContinue = False
                 _results.Add(New QueryParameters(MessageKind.Enm, ColumnInfo.Azz, ColumnType.Axx))
             End Try
 
@@ -295,7 +296,7 @@ Friend NotInheritable Class DataPersister
         End If
         ' Finish transaction
         If connected And useTransaction Then
-            If _useTransaction Then
+            If _useTransaction AndAlso transaction IsNot Nothing Then
                 If succeeded Then
                     ' Commit and free transaction
                     Try
