@@ -120,7 +120,7 @@ Friend Class DatabaseUpdate
                     Next
                 Case Else
 
-                    Me.Parameters.Add(x.InnerXml, x.Name)
+                    If Not Me.Parameters.Contains(x.Name) Then Me.Parameters.Add(x.InnerXml, x.Name)
 
             End Select
         Next x
