@@ -118,22 +118,25 @@ Friend Class DbConnectionSettings
         If Provider = ProviderKind.SQLCLIENT Then
             Dim cn As New OleDb.OleDbConnection(GetConnectionString)
             Dim cmd As OleDb.OleDbCommand
-            Dim rdr As OleDb.OleDbDataReader
+            Dim rdr As OleDb.OleDbDataReader = Nothing
             cn.Open()
-            cmd = New OleDb.OleDbCommand("SELECT SERVERPROPERTY('productversion'),SERVERPROPERTY('productlevel'),SERVERPROPERTY('edition')")
-            cmd.Connection = cn
-            rdr = cmd.ExecuteReader
-            If rdr.Read Then
-                _version = rdr.Item(0).ToString
-                _varient = rdr.Item(1).ToString
-                _edition = rdr.Item(2).ToString
-            Else
-                _version = ""
-                _varient = ""
-                _edition = ""
-            End If
-            rdr.Close()
-            cn.Close()
+            Try
+                cmd = New OleDb.OleDbCommand("SELECT SERVERPROPERTY('productversion'),SERVERPROPERTY('productlevel'),SERVERPROPERTY('edition')")
+                cmd.Connection = cn
+                rdr = cmd.ExecuteReader
+                If rdr.Read Then
+                    _version = rdr.Item(0).ToString
+                    _varient = rdr.Item(1).ToString
+                    _edition = rdr.Item(2).ToString
+                Else
+                    _version = ""
+                    _varient = ""
+                    _edition = ""
+                End If
+            Finally
+                If rdr IsNot Nothing Then rdr.Close()
+                cn.Close()
+            End Try
         Else
             _version = ""
             _varient = ""
