@@ -42,7 +42,7 @@ Friend NotInheritable Class DependentRecordRule
         sql.Append(FormatValue(Contract.GetQualifiedName(_keyField), Contract))
         ' Extra clauses are appended verbatim after the key condition.
         For Each clause In _filterClauses
-            sql.Append("AND ")
+            sql.Append(" AND ")
             sql.Append(clause)
         Next
         Dim command As New System.Data.OleDb.OleDbCommand
