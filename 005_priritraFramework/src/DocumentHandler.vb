@@ -74,7 +74,7 @@ Friend NotInheritable Class DocumentHandler
         ' The document column must hold a byte array, or CType throws.
         bytData = CType(Record.GetItemValue(Record.GetQualifiedName("document")), Byte())
         objResponse.AppendHeader("content-length", bytData.Length.ToString())
-        objResponse.ContentType = "application/octet-stream"
+        objResponse.ContentType = strContentType
         ' "attachment" makes the browser download the file under its stored file name.
         objResponse.AddHeader("Content-Disposition", "attachment; filename=""" & strFileName & """")
         objResponse.BinaryWrite(bytData)
