@@ -251,7 +251,7 @@ Friend MustInherit Class EditField
         script.Append("  if (myField.style) myField.style.borderStyle = ""outset"";" & vbCrLf)
         script.Append("}" & vbCrLf)
         script.Append("function efOut(myField) {" & vbCrLf)
-        script.Append("  if (myField.style) myField.style.borderStyle = ""outset"";" & vbCrLf)
+        script.Append("  if (myField.style) myField.style.borderStyle = """";" & vbCrLf)
         script.Append("}" & vbCrLf)
         script.Append("function efDown(myField) {" & vbCrLf)
         script.Append("  if (myField.style) myField.style.borderStyle = ""inset"";" & vbCrLf)
