@@ -372,6 +372,7 @@ Friend MustInherit Class EditScreen
                 'refresh the message object on the edit screen
                 Messages = New ItemCollection
             Case "selecttab"
+                LoadFieldValues(request)
                 CurrentSection = DirectCast(Sections(argument), FieldCollection)
             Case "autopostback"
                 'something in one of the screen variables got changed
@@ -431,6 +432,10 @@ Friend MustInherit Class EditScreen
                     Next
                 End If
             Case "delete"
+                If Not IsDeleteAllowed() OrElse Not Session.Options.controlVisible(DataNode.QualifyName(Definition.GetName2) & "/locks/Delete", "", Record.GetBusUnitId) Then
+                    DenyAccess()
+                    Exit Sub
+                End If
                 Dim myDal As New DataPersister(Session.GetCurrentConnection(), True, Session.Options.FindIntValue)
                 Definition.BeginEdit()
                 myDal.QueueEntry(Definition, True)

@@ -69,12 +69,12 @@ Public Class ContractJobTests
         Assert.Equal("Head office lease", h.Scalar("SELECT title FROM cm_contract WHERE contract_id = 5"))
         Assert.Equal(2L, h.Scalar("SELECT status_type_id FROM cm_contract WHERE contract_id = 5"))
         Assert.Equal(1L, h.Scalar("SELECT COUNT(*) FROM cm_contract_role WHERE contract_id = 5"))
-        ' delete (EditScreen's delete command)
+        ' a delete posted on the contract page, which offers no Delete button, is refused
         h.Post("edit_0", "")
         html = h.Post("delete_0", "")
         IO.File.WriteAllText("/tmp/j7_deleted.html", html)
-        Assert.Equal(0L, h.Scalar("SELECT COUNT(*) FROM cm_contract WHERE contract_id = 5"))
-        Assert.Equal(0L, h.Scalar("SELECT COUNT(*) FROM cm_contract_role WHERE contract_id = 5"))
+        Assert.Equal(1L, h.Scalar("SELECT COUNT(*) FROM cm_contract WHERE contract_id = 5"))
+        Assert.Equal(1L, h.Scalar("SELECT COUNT(*) FROM cm_contract_role WHERE contract_id = 5"))
     End Sub
 
     <Fact>
