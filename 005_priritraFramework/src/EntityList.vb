@@ -89,18 +89,21 @@ Friend MustInherit Class EntityList
         OnBeforeLoad()
 
         Dim reader As System.Data.IDataReader = _queryBuilder.ExecuteReader()
-        Do While reader.Read
-            Dim k As DataFieldBase
-            k = CreateEntity(reader)
-            ApplyColumnValues(k)
-            If _isDeferred Then
-                ' Every deferred row gets -1 under the list key name.
-                k.GetRecord().SetItemValue(GetListKeyNamespace(), -1)
-            End If
+        Try
+            Do While reader.Read
+                Dim k As DataFieldBase
+                k = CreateEntity(reader)
+                ApplyColumnValues(k)
+                If _isDeferred Then
+                    ' Every deferred row gets -1 under the list key name.
+                    k.GetRecord().SetItemValue(GetListKeyNamespace(), -1)
+                End If
 
-            AddEntity(k)
-        Loop
-        reader.Close()
+                AddEntity(k)
+            Loop
+        Finally
+            reader.Close()
+        End Try
 
         OnAfterLoad()
     End Sub
@@ -114,20 +117,23 @@ Friend MustInherit Class EntityList
 
         Dim reader As System.Data.IDataReader = _queryBuilder.ExecuteReader()
         Dim loaded As Integer = 0
-        ' At most maxCount entities are added. Zero or less yields an empty list.
-        Do While reader.Read And loaded < maxCount
-            Dim k As DataFieldBase
-            k = CreateEntity(reader)
-            ApplyColumnValues(k)
-            If _isDeferred Then
-                k.GetRecord().SetItemValue(GetListKeyNamespace(), -1)
-            End If
+        Try
+            ' At most maxCount entities are added. Zero or less yields an empty list.
+            Do While reader.Read And loaded < maxCount
+                Dim k As DataFieldBase
+                k = CreateEntity(reader)
+                ApplyColumnValues(k)
+                If _isDeferred Then
+                    k.GetRecord().SetItemValue(GetListKeyNamespace(), -1)
+                End If
 
-            AddEntity(k)
+                AddEntity(k)
 
-            loaded += 1
-        Loop
-        reader.Close()
+                loaded += 1
+            Loop
+        Finally
+            reader.Close()
+        End Try
 
         OnAfterLoad()
     End Sub
@@ -186,7 +192,7 @@ Friend MustInherit Class EntityList
             ' Only records with a value for every path part go to the deleted set where RestoreKey
             ' can find them. Other records are dropped.
             If HasAllColumns(key) Then
-                _deletedItems.Add(key, k)
+                _deletedItems(key) = k
             End If
             _items.Remove(k)
             Me._itemsByKey.Remove(key)
@@ -510,7 +516,7 @@ Friend MustInherit Class EntityList
 
     Public ReadOnly Property IsSynchronized() As Boolean Implements System.Collections.IList.IsSynchronized
         Get
-            Dim result As Boolean = True
+            Dim result As Boolean = False
             Return result
         End Get
     End Property
