@@ -34,13 +34,12 @@ Friend NotInheritable Class ErrorDisplayControl
 #End Region  'Constructors
 
 	Protected Overrides Sub AddScreenContent(ByVal content As WebControl)
-		' UserMessageException shows only its message and AppException shows full details. Any
-		' other exception type adds no content.
+		' UserMessageException shows only its message and any other exception type shows full
+		' details.
 		If TypeOf _pendingException Is UserMessageException Then
 			Dim userEx As UserMessageException = CType(_pendingException, UserMessageException)
 			AddMessageParagraph(content, userEx.Message)
-		ElseIf TypeOf _pendingException Is AppException Then
-			Dim appEx As AppException = CType(_pendingException, AppException)
+		Else
 			RenderErrorDetails(content, _pendingException)
 		End If
 	End Sub
@@ -115,14 +114,14 @@ Friend NotInheritable Class ErrorDisplayControl
 				End If
 			End If
 			If message.Length > 0 Then
-				sb.Append("    msg += '<tr><th>Message&nbsp;" & depth.ToString() & "&nbsp;</th><th>" & message.Replace("\", "\\").Replace("'", "\'").Replace(vbCrLf, "<br>") & "</th></tr>';" & vbCrLf)
+				sb.Append("    msg += '<tr><th>Message&nbsp;" & depth.ToString() & "&nbsp;</th><th>" & message.Replace("\", "\\").Replace("'", "\'").Replace(vbCrLf, "<br>").Replace(vbCr, "<br>").Replace(vbLf, "<br>") & "</th></tr>';" & vbCrLf)
 			End If
 			If stackTrace IsNot Nothing AndAlso stackTrace.Length > 0 Then
-				sb.Append("    msg += '<tr><th>Stack&nbsp;Trace&nbsp;" & depth.ToString() & "&nbsp;</th><th>" & stackTrace.Replace("\", "\\").Replace("'", "\'").Replace(vbCrLf, "<br>") & "</th></tr>';" & vbCrLf)
+				sb.Append("    msg += '<tr><th>Stack&nbsp;Trace&nbsp;" & depth.ToString() & "&nbsp;</th><th>" & stackTrace.Replace("\", "\\").Replace("'", "\'").Replace(vbCrLf, "<br>").Replace(vbCr, "<br>").Replace(vbLf, "<br>") & "</th></tr>';" & vbCrLf)
 			End If
 			If envInfo IsNot Nothing AndAlso envInfo.Length > 0 Then
 				' Semicolon-space separators in context info become line breaks.
-				sb.Append("    msg += '<tr><th>Environment&nbsp;Info&nbsp;</th><th>" & envInfo.Replace("\", "\\").Replace("'", "\'").Replace("; ", "<br>").Replace(vbCrLf, "<br>") & "</th></tr>';" & vbCrLf)
+				sb.Append("    msg += '<tr><th>Environment&nbsp;Info&nbsp;</th><th>" & envInfo.Replace("\", "\\").Replace("'", "\'").Replace("; ", "<br>").Replace(vbCrLf, "<br>").Replace(vbCr, "<br>").Replace(vbLf, "<br>") & "</th></tr>';" & vbCrLf)
 			End If
 			current = current.InnerException
 		Loop
