@@ -275,25 +275,27 @@ Friend NotInheritable Class WorkflowScheduleEvent
                 Dim ema As String = su.ResolveDefaultValue()
 
                 '--- New code to send email
-                Dim m As System.Net.Mail.MailMessage = New System.Net.Mail.MailMessage
-                m.From = New System.Net.Mail.MailAddress(ema)
+                Using m As System.Net.Mail.MailMessage = New System.Net.Mail.MailMessage
+                    m.From = New System.Net.Mail.MailAddress(ema)
 
-                ' The first address goes in To and the rest in CC. An empty address list makes
-                ' To.Add throw, which lands in the catch below.
-                Dim toEmail() As String = addresses.Split(",".ToCharArray)
-                m.To.Add(toEmail(0))
-                For ix As Integer = 1 To toEmail.Length - 1
-                    m.CC.Add(toEmail(ix))
-                Next
+                    ' The first address goes in To and the rest in CC. An empty address list makes
+                    ' To.Add throw, which lands in the catch below.
+                    Dim toEmail() As String = addresses.Split(",".ToCharArray)
+                    m.To.Add(toEmail(0))
+                    For ix As Integer = 1 To toEmail.Length - 1
+                        m.CC.Add(toEmail(ix))
+                    Next
 
-                m.IsBodyHtml = sendAsHtml
-                m.Body = su.GetFormattedValue(sendAsHtml, trigger)
-                m.Subject = su.GetFormattedValueAlt(sendAsHtml, trigger)
+                    m.IsBodyHtml = sendAsHtml
+                    m.Body = su.GetFormattedValue(sendAsHtml, trigger)
+                    m.Subject = su.GetFormattedValueAlt(sendAsHtml, trigger)
 
-                Dim email As New System.Net.Mail.SmtpClient(mailServer)
-                ' Credentials must be applied before Send, which contacts the server.
-                c.ApplySmtpCredentials(email)
-                email.Send(m)
+                    Using email As New System.Net.Mail.SmtpClient(mailServer)
+                        ' Credentials must be applied before Send, which contacts the server.
+                        c.ApplySmtpCredentials(email)
+                        email.Send(m)
+                    End Using
+                End Using
 
             Catch ex As Exception
                 ' Other event types keep their type, but the reminder status is cleared on every
@@ -416,7 +418,7 @@ Friend NotInheritable Class ScheduleEndOn
                             Case "Y" : res &= " year"
                             Case Else : res = "after an unspecified period"
                         End Select
-                        If period <> 1 Then
+                        If period <> 1 And res <> "after an unspecified period" Then
                             res &= "s"
                         End If
                     End If
