@@ -200,10 +200,6 @@ Friend NotInheritable Class XmlBackedProperty
 
         If TypeOf (Me.GetValue()) Is EntityList Then
             node = Me.AppendXmlTo(xDoc)
-
-            Dim list As EntityList = CType(Me.GetValue(), EntityList)
-            node = list.ToXml(xDoc)
-
         Else
             node = Nothing
         End If
