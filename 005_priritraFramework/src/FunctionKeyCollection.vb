@@ -64,6 +64,7 @@ Friend NotInheritable Class FunctionKeyCollection
                 _queryBuilder.AddCondition("key_ref", CompareOperator.Equals, New TextProperty("dummyKeyXmlns", strKeyRef))
             Case FunctionKeyScope.GroupTypes
                 strKeyNS = DataNode.QualifyWithHash("sec_group", "sec_group_id")
+                _securityKeyKind = FunctionKeyKind.Group
                 _queryBuilder.AppendInClause("sec_group_id", objUser.GetValidLists(strLockNS, strLockRef))
 
         End Select
