@@ -81,7 +81,7 @@ Friend NotInheritable Class FutureEventScheduleReport
 									"</Group>" &
 									"<Group>" &
 											"<Name>Month</Name>" &
-											"<GroupBy>EventMonthName</GroupBy>" &
+											"<GroupBy>EventMonth</GroupBy>" &
 											"<Sort>1</Sort>" &
 											"<KeepTogether>2</KeepTogether>" &
 									"</Group>" &
