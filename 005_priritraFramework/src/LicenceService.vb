@@ -259,7 +259,7 @@ Public Class LicenceService
     ''' <summary>
     ''' Stores ack_url as a preference and saves it in its own batch.
     ''' </summary>
-    Public Shared Sub ReadAckUrl(ByVal ack_url As String, ByVal result As String)
+    Public Shared Sub ReadAckUrl(ByVal ack_url As String, ByRef result As String)
         Dim controller As New LanroRexApplication("default")
         Dim support As New WorkflowPreferences(controller.Owner)
         support.SetValue("ack_url", ack_url)
