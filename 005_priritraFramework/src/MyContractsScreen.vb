@@ -139,7 +139,7 @@ Friend NotInheritable Class MyContractsScreen
             ElseIf lxCont > lyCont Then
                 lRet = 1
             Else
-                lRet = 0
+                lRet = -1
             End If
         End If
 
