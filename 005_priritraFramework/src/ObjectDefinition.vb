@@ -73,7 +73,7 @@ Friend NotInheritable Class ObjectDefinition
           db = New XmlBackedProperty(Owner, node1)
 
         Case "DMPropertyUnknown"
-          db = New SqlFieldDefinition(vNode.NamespaceURI, vNode.InnerText)
+          db = New SqlFieldDefinition(node1.NamespaceURI, node1.InnerText)
 
       End Select
 
