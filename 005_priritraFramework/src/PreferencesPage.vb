@@ -65,22 +65,24 @@ Friend NotInheritable Class PreferencesPage
 
                 Dim strFromEmail As String = Record.GetText("email_from_addr")
 
-                Dim objMailClient As New SmtpClient(Record.GetText("smtp_server"))
-                WorkflowPreferences.ConfigureSmtpClient(Record, objMailClient)
+                Using objMailClient As New SmtpClient(Record.GetText("smtp_server"))
+                    WorkflowPreferences.ConfigureSmtpClient(Record, objMailClient)
 
-                Messages = New ItemCollection()
-                ResetMessages = True
-                Try
-                    ' Sent from and to the same email_from_addr. Building it inside Try lets a
-                    ' malformed address be reported like a send failure.
-                    Dim objMailMessage As New MailMessage(strFromEmail, strFromEmail, Session.Policy.GetSourceTag() & " Test Email", "This is a test email sent from " & Session.Policy.GetSourceTag())
-                    objMailClient.Send(objMailMessage)
-                    Messages.AddCreateAction("Email sent successfully to " & strFromEmail)
-                Catch objEx As Exception
-                    ' Any failure is shown on the page with the full exception text instead of
-                    ' being thrown.
-                    Messages.AddCreateAction("Test email failed." & vbCrLf & "ERROR MESSAGE: " & objEx.ToString())
-                End Try
+                    Messages = New ItemCollection()
+                    ResetMessages = True
+                    Try
+                        ' Sent from and to the same email_from_addr. Building it inside Try lets a
+                        ' malformed address be reported like a send failure.
+                        Using objMailMessage As New MailMessage(strFromEmail, strFromEmail, Session.Policy.GetSourceTag() & " Test Email", "This is a test email sent from " & Session.Policy.GetSourceTag())
+                            objMailClient.Send(objMailMessage)
+                        End Using
+                        Messages.AddCreateAction("Email sent successfully to " & strFromEmail)
+                    Catch objEx As Exception
+                        ' Any failure is shown on the page with the full exception text instead of
+                        ' being thrown.
+                        Messages.AddCreateAction("Test email failed." & vbCrLf & "ERROR MESSAGE: " & objEx.ToString())
+                    End Try
+                End Using
 
 
         End Select
