@@ -177,10 +177,10 @@ Friend NotInheritable Class PriorityListControl
             End If
         Next
 
-        If UseCodeChoices Then
+        If UseCodeChoices OrElse pEditDescriptions Then
             For Each loopRow In Items
                 Dim lobjQueryResult As String = requestObject.Form("radiogroup_" + ColumnName + "_" + loopRow.GetKeyValue)
-                If lobjQueryResult IsNot Nothing Then
+                If UseCodeChoices AndAlso lobjQueryResult IsNot Nothing Then
                     Dim parts As String() = lobjQueryResult.Split("_".ToCharArray)
                     lobjQueryResult = parts.GetValue(parts.GetUpperBound(0)).ToString
                     loopRow.GetRecord.SetItemValue(ValueKey3, lobjQueryResult)
@@ -489,7 +489,7 @@ Friend NotInheritable Class PriorityListControl
         cell = New System.Web.UI.WebControls.TableCell
         cell.ID = "tdPriority" & Me.ControlId & itemNumber.ToString
         If Me.pEditDescriptions And prmAllowDelete Then
-            cell.Text = "<input type=""text"" id=""priorityDescription" & Me.ControlId & row.GetKeyValue & """ name=""priorityDescription" & Me.ControlId & row.GetKeyValue & """ maxlength=""50"" size=""50"" value=""" & TextProperty.EscapeHtml(row.GetRecord.GetSourceTag) & """ />"
+            cell.Text = "<input type=""text"" id=""priorityDescription" & Me.ControlId & row.GetKeyValue & """ name=""priorityDescription" & Me.ControlId & row.GetKeyValue & """ maxlength=""" & If(Me.pMaxDescriptionLength.HasValue, Me.pMaxDescriptionLength.Value, 50).ToString & """ size=""50"" value=""" & TextProperty.EscapeHtml(row.GetRecord.GetSourceTag) & """ />"
         Else
             cell.Text = "<nobr>" & TextProperty.EscapeHtml(row.GetRecord.GetSourceTag) & "</nobr>"
         End If
@@ -510,6 +510,7 @@ Friend NotInheritable Class PriorityListControl
                 tableRow.Cells.Add(cell)
                 If Array.IndexOf(invalidValues, CodeChoices(loopIdx)) > -1 Then
                     cell.Text = "&nbsp;"
+                    cell.ID = "tdPriorityCode" + CodeChoices(loopIdx) + Me.ControlId + itemNumber.ToString
                 Else
                     Dim valueRadio As New System.Web.UI.WebControls.RadioButton
                     valueRadio.ID = "list_" + ColumnName + "_" + row.GetKeyValue + "_" + CodeChoices(loopIdx)
@@ -524,9 +525,12 @@ Friend NotInheritable Class PriorityListControl
             ' Add one cell for label
             cell = New System.Web.UI.WebControls.TableCell
             tableRow.Cells.Add(cell)
-            Dim currentCode As String = row.GetRecord.GetItemValue(Me.ValueKey3).ToString
+            Dim currentCode As String = row.GetRecord.GetStringOrEmpty(Me.ValueKey3)
             Dim selectedValueIdx As Integer = Array.IndexOf(CodeChoices, currentCode)
-            Dim selectedValue As String = Me.CodeLabels.GetValue(selectedValueIdx).ToString
+            Dim selectedValue As String = ""
+            If selectedValueIdx > -1 Then
+                selectedValue = Me.CodeLabels.GetValue(selectedValueIdx).ToString
+            End If
             cell.CssClass = NotAllowedValueKey
             cell.Text = "<nobr>" & selectedValue & "</nobr>"
         End If
