@@ -121,7 +121,7 @@ Friend NotInheritable Class PropertyCollection
 
 		xdDoc = xnParent.OwnerDocument
 		' The node is created in the parent's owner document so it can be attached under xnParent.
-		xnData = xdDoc.AppendChild(xdDoc.CreateNode(XmlNodeType.Element, DataNode.GetLastToken(FieldName), FieldName))
+		xnData = xnParent.AppendChild(xdDoc.CreateNode(XmlNodeType.Element, DataNode.GetLastToken(FieldName), FieldName))
 		pAttribObjectType = xnParent.OwnerDocument.CreateAttribute("DMPropertyType")
 		pAttribObjectType.InnerText = Me.GetType.ToString
 		xnData.Attributes.Append(pAttribObjectType)
@@ -147,7 +147,7 @@ Friend NotInheritable Class PropertyCollection
 			Select Case objChildNode.Attributes("DMPropertyType").InnerText
 				Case "DMPropertyString"
 					AddProperty(New TextProperty(objOM, objChildNode))
-				Case "DMPropertyCollection"
+				Case "DMPropertyCollection", GetType(PropertyCollection).ToString
 					AddProperty(New PropertyCollection(objOM, objChildNode))
 				Case "DMPropertyInteger"
 					AddProperty(New XmlFieldValue(objOM, objChildNode))
