@@ -17,6 +17,7 @@ Friend Class QueryBuilder
     Protected KeepConnection As Boolean = False
     Protected Connection As OleDbConnection
     Protected ConnectionShared As Boolean = False
+    Protected SharedTransaction As IDbTransaction
     Protected Session As DbConnectionSettings
     Protected NestingLevel As Integer = 0
 
@@ -454,18 +455,22 @@ Friend Class QueryBuilder
                 WhereClause.Append(Field & " BETWEEN " & Min.BuildValueText(CreateDataNode()) & " AND " & Max.BuildValueText(CreateDataNode()))
             End If
         Else
-            If Min.IsDirty() Then
-                WhereClause.Append(Field & " >= ? ")
-                Parameters.Add(Min.CreateParameter())
-            Else
-                WhereClause.Append(Field & " >= " & Min.BuildValueText(CreateDataNode()))
+            If Not Min.GetValue() Is Nothing Then
+                If Min.IsDirty() Then
+                    WhereClause.Append(Field & " >= ? ")
+                    Parameters.Add(Min.CreateParameter())
+                Else
+                    WhereClause.Append(Field & " >= " & Min.BuildValueText(CreateDataNode()))
+                End If
             End If
 
-            If Max.IsDirty() Then
-                WhereClause.Append(" AND " & Field & " <=  ? ")
-                Parameters.Add(Max.CreateParameter())
-            Else
-                WhereClause.Append(" AND " & Field & " <= " & Max.BuildValueText(CreateDataNode()) & " ")
+            If Not Max.GetValue() Is Nothing Then
+                If Max.IsDirty() Then
+                    WhereClause.Append(Field & " <=  ? ")
+                    Parameters.Add(Max.CreateParameter())
+                Else
+                    WhereClause.Append(Field & " <= " & Max.BuildValueText(CreateDataNode()) & " ")
+                End If
             End If
         End If
         If isPar_group = True Then WhereClause.Append(")")
@@ -583,24 +588,36 @@ Friend Class QueryBuilder
             Catch exp As System.Exception
                 Throw New DatabaseConnectionException(exp)
             End Try
+            SharedTransaction = Nothing
             If KeepConnection Then ConnectionShared = True
         End If
 
         Dim tran As IDbTransaction
-        If UseTransaction Then
+        If KeepConnection And ConnectionShared And (SharedTransaction IsNot Nothing) Then
+            tran = SharedTransaction
+        ElseIf UseTransaction Then
             tran = cmd.Connection.BeginTransaction(IsolationLevel)
         Else
             tran = cmd.Connection.BeginTransaction(System.Data.IsolationLevel.ReadUncommitted)
         End If
+        If KeepConnection Then SharedTransaction = tran
 
         cmd.Transaction = tran
 
         Dim dataReader As IDataReader
-        If KeepConnection Then
-            dataReader = cmd.ExecuteReader(CommandBehavior.Default)
-        Else
-            dataReader = cmd.ExecuteReader(CommandBehavior.CloseConnection)
-        End If
+        Try
+            If KeepConnection Then
+                dataReader = cmd.ExecuteReader(CommandBehavior.Default)
+            Else
+                dataReader = cmd.ExecuteReader(CommandBehavior.CloseConnection)
+            End If
+        Catch
+            If Not KeepConnection Then
+                tran.Dispose()
+                Connection.Close()
+            End If
+            Throw
+        End Try
 
         Return dataReader
     End Function
@@ -608,6 +625,8 @@ Friend Class QueryBuilder
     Public Sub CloseConnection()
         If (KeepConnection) And ConnectionShared Then
             Connection.Close()
+            ConnectionShared = False
+            SharedTransaction = Nothing
         End If
     End Sub
 
