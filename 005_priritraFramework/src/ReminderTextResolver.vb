@@ -48,7 +48,11 @@ Friend NotInheritable Class ReminderTextResolver
 
 	Protected Overrides Function BuildCacheKey(ByVal val As Object, ByVal row As DataNode) As String
 
-		Return "X"
+		Dim strType As String = ""
+		Dim strRef As String = ""
+		If row.HasNamedValue("reminder_type") Then strType = row.GetText("reminder_type").ToString()
+		If row.HasNamedValue("reminder_ref") Then strRef = Convert.ToString(row.GetRawValue("reminder_ref"))
+		Return strType & "|" & strRef
 
 	End Function
 
