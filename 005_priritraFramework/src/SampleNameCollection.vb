@@ -33,7 +33,7 @@ Friend NotInheritable Class SampleNameCollection
 
     Public ReadOnly Property SyncRoot As Object Implements ICollection.SyncRoot
         Get
-            Return Nothing
+            Return _names
         End Get
     End Property
 
