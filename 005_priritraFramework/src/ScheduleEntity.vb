@@ -307,6 +307,8 @@ Friend Class ScheduleEntity
     Select Case sRepeatType
       Case "D", "W", "M", "Y"
         dtResult = AddPeriods(dtStart, "+", CInt(sRepeatValue) * (intOccurrence - 1), sRepeatType, blnRollOver)
+      Case "F"
+        dtResult = AddPeriods(dtStart, "+", 2 * CInt(sRepeatValue) * (intOccurrence - 1), "W", blnRollOver)
       Case "DOM"
         blnInStartMonth = True
         intMonthDays = DateTime.DaysInMonth(dtStart.Year, dtStart.Month)
