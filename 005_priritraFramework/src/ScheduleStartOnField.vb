@@ -26,6 +26,9 @@ Friend NotInheritable Class ScheduleStartOnField
 		' GetSchedulingType returns Nothing unless exactly one schedule type matches, and the next
 		' line needs that match.
 		Dim bpSchedulingTypeTable As ScheduleType = GetSchedulingType(objInputList, CInt(objInputList.GetRawValue("sched_type_id")))
+		If bpSchedulingTypeTable Is Nothing Then
+			Return strDisplay
+		End If
 
 		Select Case bpSchedulingTypeTable.GetRawValue("simple_date").ToString
 			Case "Y"
@@ -102,10 +105,12 @@ Friend NotInheritable Class ScheduleStartOnField
 									End If
 								End If
 
-								' With no resolvable reference date, the rule is described in
+								' With a found schedule but no resolvable reference date, the rule is described in
 								' words, e.g. "+", "2", "W" gives "Relative to the <type> plus 2
 								' weeks".
-								If strRefValue.Length = 0 Then
+								If scheduleWithRefId Is Nothing Then
+									' The default text stays.
+								ElseIf strRefValue.Length = 0 Then
 									Dim strReturnValue As String = ""
 									If strOffset = "0" Then
 										If strStartOnType = "E" Then
