@@ -192,7 +192,9 @@ Friend MustInherit Class ScreenBase
 
                 Case Else
 
-                    Session.Attributes.Add(key, httpRequest.Item(key))
+                    If Not (key Is Nothing) Then
+                        Session.Attributes.Add(key, httpRequest.Item(key))
+                    End If
 
             End Select
 
