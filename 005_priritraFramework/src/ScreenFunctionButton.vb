@@ -28,7 +28,7 @@ Friend Class ScreenFunctionButton
             Me.Attributes.Add("onclick", "__doPostBack('" + Me.ID + "'); return (false);")
         Else
             ' If the user cancels the confirmation, nothing is posted.
-            Me.Attributes.Add("onclick", "if (confirm('" + strConfirmation + "')) {__doPostBack('" + Me.ID + "'); return (false);} else {return false;}")
+            Me.Attributes.Add("onclick", "if (confirm('" + System.Web.HttpUtility.JavaScriptStringEncode(strConfirmation) + "')) {__doPostBack('" + Me.ID + "'); return (false);} else {return false;}")
         End If
         Me.UseSubmitBehavior = True
     End Sub
