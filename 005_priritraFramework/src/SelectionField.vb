@@ -64,14 +64,18 @@ Friend NotInheritable Class SelectionField
 		If UsesDataSource Then
 			If Entity.HasValue(ColumnName) Then
 				' Read-only display requires the stored key to exist in Items.
-				output.Text = "<span class=" & NotAllowedValueKey & "><nobr>" & Items.GetByKey(Entity.GetItemValue(ColumnName).ToString).GetRecord().GetSourceTag() & "</nobr></span>"
+				output.Text = "<span class=" & NotAllowedValueKey & "><nobr>" & HttpUtility.HtmlEncode(Items.GetByKey(Entity.GetItemValue(ColumnName).ToString).GetRecord().GetSourceTag()) & "</nobr></span>"
 			Else
 				output.Text = "<span class=" & NotAllowedValueKey & "><nobr></nobr></span>"
 			End If
 		Else
 			' The stored value must be one of Values, or IndexOf returns -1 and the label lookup
 			' fails.
-			output.Text = "<span class=" & NotAllowedValueKey & "><nobr>" & Labels(Array.IndexOf(Values, Entity.GetItemValue(ColumnName).ToString)) & "</nobr></span>"
+			If Entity.HasValue(ColumnName) Then
+				output.Text = "<span class=" & NotAllowedValueKey & "><nobr>" & Labels(Array.IndexOf(Values, Entity.GetItemValue(ColumnName).ToString)) & "</nobr></span>"
+			Else
+				output.Text = "<span class=" & NotAllowedValueKey & "><nobr></nobr></span>"
+			End If
 		End If
 		control.Controls.Add(output)
 	End Sub
