@@ -57,9 +57,13 @@ Friend NotInheritable Class SessionBootstrap
                 If webSession Is Nothing Then
                     ' InitializeWebSession catches its own exceptions and stores them under
                     ' "sessionloadexception". If it failed, that stored exception is rendered by
-                    ' the first branch on a later request.
+                    ' the first branch straight away.
                     InitializeWebSession(session, request, appState)
                     webSession = CType(session("webappsession"), SessionContext)
+                    If webSession Is Nothing Then
+                        LoadContractSession(htmlTitle, session, sender, request, response, appState, outerPanel, leftMargin, rightMargin, topMargin, bottomMargin, errorMsg)
+                        Exit Sub
+                    End If
                 End If
 
                 ' The HttpRequest indexer searches QueryString, Form, Cookies and ServerVariables,
@@ -90,6 +94,7 @@ Friend NotInheritable Class SessionBootstrap
                     ' validated, so after a failed switch later requests with the same code skip
                     ' this block. They then go straight to NoSessionInit until the code changes or
                     ' the session is rebuilt.
+                    webSession.IsLocked = False
                     webSession.Language = strBusUnitCode.ToString
                     webSession.Policy = busUnit
                     ' The connection must point at the new unit's owner before UserRecord2 is
