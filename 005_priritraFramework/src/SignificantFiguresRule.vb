@@ -55,7 +55,7 @@ Friend NotInheritable Class SignificantFiguresRule
                     str = ""
                 End If
 
-                Dim dec As String = System.Threading.Thread.CurrentThread.CurrentCulture.NumberFormat.CurrencyDecimalSeparator
+                Dim dec As String = System.Threading.Thread.CurrentThread.CurrentCulture.NumberFormat.NumberDecimalSeparator
                 Dim cult_dec As String = System.Threading.Thread.CurrentThread.CurrentCulture.NumberFormat.CurrencyDecimalSeparator
 
                 'remove the decimal separator and count the digits from the first to the last non-zero digit
@@ -64,7 +64,7 @@ Friend NotInheritable Class SignificantFiguresRule
                 Dim last_sig As Integer = -1
 
                 For ctr As Integer = 0 To num.Length - 1
-                    If num(ctr) <> "0" Then
+                    If Char.IsDigit(num(ctr)) AndAlso num(ctr) <> "0" Then
                         If first_sig = -1 Then
                             first_sig = ctr
                         End If
