@@ -64,8 +64,8 @@ Friend NotInheritable Class SqlServerAdapter
 
         scriptBuilder.Append(vbCrLf)
         scriptBuilder.Append("sp_rename '" & column.UpdateScriptTable.tableName & "." & column.OriginalColumnName & _
-        " TO " & column.ColumnName)
-        Me.AppendColumnDefinition(column, False)
+        "', '" & column.ColumnName & "', 'COLUMN'")
+        scriptBuilder.Append(vbCrLf)
         Call Me.AppendBatchSeparator()
 
     End Sub
