@@ -17,7 +17,7 @@ Friend Class StatusType
     End Sub
 
     Public Sub FilterBySystemCode(ByVal system_code As String)
-        _queryBuilder.AddCondition("system_code", CompareOperator.None, New TextProperty("dummy", system_code))
+        _queryBuilder.AddCondition("system_code", CompareOperator.Equals, New TextProperty("dummy", system_code))
     End Sub
 
     Private Sub AddRrecurringSampleLocation()
