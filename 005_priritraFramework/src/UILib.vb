@@ -123,6 +123,9 @@ Friend MustInherit Class ReportPage
   Protected Overrides Function GetFieldLink(ByVal item As DataFieldBase, ByVal format As String) As String
     ' The Dictionary indexer throws KeyNotFoundException if the source tag was never registered.
     Dim reportAttr As FormatOptions = reportAttributeList(item.GetRecord().GetSourceTag())
+    If Not reportAttr.HasFormats Then
+      Return ""
+    End If
     Dim reportFormat As String = "PDF"
     ' Any format not listed, including "Pdf", falls through to PDF. Example: Excel on report Sales
     ' gives Report.aspx?ReportName=Sales&ReportFormat=XLS.
