@@ -321,7 +321,7 @@ Friend NotInheritable Class UserDefinedFieldPage
                 For Each newText As String In tempTextList
                     'New entries will be inserted at the bottom.
                     Dim cnewTextText As String = newText.ToUpper
-                    If Not newTemplateItems.ContainsKey(cnewTextText) Then
+                    If newText.Trim <> "" AndAlso Not newTemplateItems.ContainsKey(cnewTextText) Then
 
                         Dim newTextItem As New DropDownItem2(Session.GetCurrentConnection())
                         displorder += 1
