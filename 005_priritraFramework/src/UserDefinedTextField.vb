@@ -10,7 +10,7 @@ Friend NotInheritable Class UserDefinedTextField
         Me.SetValue("max_length", "50")
         Me.SetValue("entry_mode", "T")
         Me.SetValue("significant_figures", 10)
-        Me.SetValue("decimal_Places", 2)
+        Me.SetValue("decimal_places", 2)
         Me.SetValue("display_format", "C")
         ' This default must still satisfy the sec_group relation below, which requires a group
         ' whose is_bus_unit is "Y".
