@@ -31,10 +31,9 @@ Friend NotInheritable Class UserMaintenanceScreen
         ' Prepare the user business unit group lists.
         For Each lobjGroupEntry In pobjDefinition.GetBusinessUnits()
             lobjGroup = CType(lobjGroupEntry.GetRecord(), SecurityGroupRecord)
-            ' One list per security group, named by its sec_group_id; an id of 12 gives
-            ' UserBusinessUnitGroups12. ExecuteLoad looks these lists up by bus unit id, so a list
-            ' is only saved when that id produces the same name.
-            lstrListName = EntityList.QualifyListName("UserBusinessUnitGroups" & CStr(lobjGroup.GetRawValue("sec_group_id")))
+            ' One list per security group, named by its bus unit id; an id of 12 gives
+            ' UserBusinessUnitGroups12. ExecuteLoad looks these lists up by the same bus unit id.
+            lstrListName = EntityList.QualifyListName("UserBusinessUnitGroups" & CStr(lobjGroup.GetBusUnitId()))
             lobjGroupList = New UserGroup2(pobjDefinition.Owner, lstrListName)
             lobjGroupList.SetBusUnitId(lobjGroup.GetBusUnitId())
             Record.AddChild(New XmlBackedProperty(lstrListName, CType(lobjGroupList, EntityList)))
