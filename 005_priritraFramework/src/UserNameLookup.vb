@@ -13,13 +13,16 @@ Friend NotInheritable Class UserNameLookup
         ' CInt fails on a col that cannot be converted. When no row matches, the result stays
         ' empty.
         Dim dr As IDataReader = f.ReadByNumber("sec_user", "user_id", CInt(col))
-        If dr.Read Then
-            Dim name As New UserRecord2(e.Owner, dr)
+        Try
+            If dr.Read Then
+                Dim name As New UserRecord2(e.Owner, dr)
 
-            result = name.GetSourceTag()
-        End If
-        ' The reader is closed whether or not a row was found.
-        dr.Close()
+                result = name.GetSourceTag()
+            End If
+        Finally
+            ' The reader is closed whether or not a row was found.
+            dr.Close()
+        End Try
         Return result
     End Function
 
