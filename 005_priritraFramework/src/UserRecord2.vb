@@ -36,6 +36,7 @@ Friend NotInheritable Class UserRecord2
             If reader.Read() Then
                 Me.LoadFromReader(reader)
             Else
+                reader.Close()
                 Throw New NoSuchUserException(Me.login, Me.ToString())
             End If
         End If
@@ -285,6 +286,8 @@ Friend NotInheritable Class UserRecord2
     ''' Drops the cached lists and flags them again so the next processing reloads them.
     ''' </summary>
     Public Sub ForceReload()
+        Me.lockHash.Clear()
+        Me.refNsHash.Clear()
         Me.RemoveChild(EntityList.QualifyListName("UserGroups"))
         Me.RemoveChild(EntityList.QualifyListName("UserBusinessUnits"))
         Me.RemoveChild(EntityList.QualifyListName("UserFunctionKeys"))
@@ -380,12 +383,13 @@ Friend NotInheritable Class UserRecord2
 
             If Me.lockHash.ContainsKey(uflock) Then
                 mylock = CType(Me.lockHash(uflock), locks)
+            ElseIf Me.refNsHash.ContainsKey(locknamespace & "_" & lockRef) Then
+                mylock = CType(Me.refNsHash(locknamespace & "_" & lockRef), locks)
             Else
                 mylock = New locks(uflock, locknamespace, lockRef)
                 Me.lockHash.Add(uflock, mylock)
                 ' The key must match the one built in controlVisible and GetValidLists. Two lock
-                ' ids with the same namespace and ref make this Add throw, because only lockHash
-                ' is checked first.
+                ' ids with the same namespace and ref share the lock stored here.
                 Me.refNsHash.Add(locknamespace & "_" & lockRef, mylock)
             End If
             mylock.ProcessGrant(busUnitId, grantOrDeny)
