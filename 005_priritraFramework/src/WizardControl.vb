@@ -89,13 +89,15 @@ Friend NotInheritable Class WizardControl
                 i += 1
                 _visibleSteps.Add(dc, i.ToString(), Nothing, Nothing)
 
-                ' If the current step itself was disabled, no id matches and the index keeps its
-                ' old number.
+                ' If the current step itself was disabled, the index moves to the next enabled
+                ' step after it.
                 If Not String.IsNullOrEmpty(currentId) Then
                     If currentId = dc.GetStepId().ToString() Then
                         _currentStepIndex = i
                     End If
                 End If
+            ElseIf Not String.IsNullOrEmpty(currentId) AndAlso currentId = dc.GetStepId().ToString() Then
+                _currentStepIndex = i + 1
             End If
         Next
 
@@ -415,7 +417,9 @@ Friend NotInheritable Class WizardControl
                 ' are after the commit. The index is re-keyed by id before it is incremented, so a
                 ' step newly enabled just after this one becomes the next step.
                 RefreshVisibleSteps()
-                _currentStepIndex += 1
+                If dc.IsEnabled() Then
+                    _currentStepIndex += 1
+                End If
             End If
         End If
 
