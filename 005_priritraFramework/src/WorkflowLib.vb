@@ -94,41 +94,43 @@ Friend NotInheritable Class ReminderProcessor2
 				Dim smtpServer As String = preferences.GetSmtpServer()
 				Try
 					' Instantiate a new instance of MailMessage
-					Dim mail As New MailMessage
+					Using mail As New MailMessage
 
-					' Set the sender address of the mail message
-					mail.From = New MailAddress(preferences.GetEmailFromAddress())
+						' Set the sender address of the mail message
+						mail.From = New MailAddress(preferences.GetEmailFromAddress())
 
-					' Set the recipient address of the mail message
-					mail.To.Add(preferences.GetPrimaryEmail())
+						' Set the recipient address of the mail message
+						mail.To.Add(preferences.GetPrimaryEmail())
 
-					' Every additional address is added as CC.
-					For index = 0 To preferences.GetAdditionalEmails().Length - 1
-						mail.CC.Add(preferences.GetAdditionalEmails()(index))
-					Next
+						' Every additional address is added as CC.
+						For index = 0 To preferences.GetAdditionalEmails().Length - 1
+							mail.CC.Add(preferences.GetAdditionalEmails()(index))
+						Next
 
-					' Send the body as HTML
-					mail.IsBodyHtml = True
+						' Send the body as HTML
+						mail.IsBodyHtml = True
 
-					' Set the body of the mail message
-					mail.Body = BuildSummaryBody(message, process, eventCounts, eventTypeNames)
+						' Set the body of the mail message
+						mail.Body = BuildSummaryBody(message, process, eventCounts, eventTypeNames)
 
-					' Set the subject of the mail message
-					mail.Subject = subject.Replace("{DATE}", processingDate).Replace("{STATUS}", status)
+						' Set the subject of the mail message
+						mail.Subject = subject.Replace("{DATE}", processingDate).Replace("{STATUS}", status)
 
-					' Set the priority
-					If success Then
-						mail.Priority = MailPriority.Normal
-					Else
-						' Both ERROR and FAILED go out as high priority.
-						mail.Priority = MailPriority.High
-					End If
+						' Set the priority
+						If success Then
+							mail.Priority = MailPriority.Normal
+						Else
+							' Both ERROR and FAILED go out as high priority.
+							mail.Priority = MailPriority.High
+						End If
 
-					' Instantiate a new instance of SmtpClient
-					Dim client As New SmtpClient(smtpServer)
-					' Credentials must be applied before Send for the server login to take effect.
-					preferences.ApplySmtpCredentials(client)
-					client.Send(mail)
+						' Instantiate a new instance of SmtpClient
+						Using client As New SmtpClient(smtpServer)
+							' Credentials must be applied before Send for the server login to take effect.
+							preferences.ApplySmtpCredentials(client)
+							client.Send(mail)
+						End Using
+					End Using
 
 				Catch ex As Exception
 				End Try
