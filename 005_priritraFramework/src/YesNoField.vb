@@ -43,7 +43,7 @@ Friend Class YesNoField
         Dim lit As Literal
 
         lit = New Literal
-        lit.Text = "<span class=" & NotAllowedValueKey & "><span>" & _
+        lit.Text = "<span class=" & NotAllowedValueKey & "><nobr>" & _
             GetDisplayText(Entity.GetItemValue(ColumnName).ToString()) & "</nobr></span>"
         aControlContainer.Controls.Add(lit)
     End Sub
