@@ -73,13 +73,13 @@ Friend NotInheritable Class ContractRoleControl
         ' Options are added in a fixed order, user then contact, and the value and label lists
         ' must grow together.
         If RoleType.IsUserRoleFor(GetRoleTypeId(), Context.GetCurrentConnection()) Then
-            v_RoleSelection_NV.Add(DataNode.QualifyWithHash("sec_user", "user_id"))
+            v_RoleSelection_NV.Add("USER")
             v_RoleSelection_Str.Add("Internal User")
             hasUser = True
         End If
 
         If RoleType.IsContactRoleFor(GetRoleTypeId(), Context.GetCurrentConnection()) Then
-            v_RoleSelection_NV.Add(DataNode.QualifyWithHash("co_contact", "contact_id"))
+            v_RoleSelection_NV.Add("CONTACT")
             v_RoleSelection_Str.Add("Counterparty Contact")
             hasContact = True
         End If
@@ -110,10 +110,10 @@ Friend NotInheritable Class ContractRoleControl
 
         'Create your web control
         lit = New Literal
-        ' The onchange script also passes the page element whose id is "roleSelector" followed by
+        ' The onchange script also passes the page element whose id is "roleselector" followed by
         ' the role type id. That id has to use the same role type id as the select.
         lit.Text = BuildSelectHtml(DataNode.QualifyWithHash("cm_contract_role", "role_ns"), SelectionType, v_RoleSelection_NV.ToArray, v_RoleSelection_Str.ToArray(), _
-            "doContractRoleSelectionChange(this,document.getElementById(""roleSelector" & GetRoleTypeId().ToString & """));")
+            "doContractRoleSelectionChange(this,document.getElementById(""roleselector" & GetRoleTypeId().ToString & """));")
         ctrlParent.Controls.Add(lit)
 
     End Sub
