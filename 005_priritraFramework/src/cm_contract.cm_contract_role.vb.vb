@@ -56,7 +56,7 @@ Friend NotInheritable Class ContractRoleEntity
                 qc.FilterByRoleType(CInt(GetRawValue("role_type_id")))
                 qc.Load()
                 _contractTypeRole = CType(qc.GetByKey(GetRawValue("role_type_id").ToString()).GetRecord(), ContractTypeRoleEntity)
-            ElseIf HasNamedValue("contract_type_id") Then
+            ElseIf HasNamedValue("contract_id") Then
                 qc.FilterByContract(CInt(GetRawValue("contract_id")))
                 qc.FilterByRoleType(CInt(GetRawValue("role_type_id")))
                 qc.Load()
@@ -132,7 +132,7 @@ Friend NotInheritable Class ContractRoleEntity
         ' ContractSchedules is Nothing, an empty list is returned.
         If field IsNot Nothing Then
             Dim group As EntityList = field.Group
-            Dim schema As EntityField = group._schema
+            Dim schema As EntityField = If(group IsNot Nothing, group._schema, Nothing)
             If schema IsNot Nothing Then
                 Dim owner As DataNode = schema._owner
                 If owner IsNot Nothing Then
