@@ -49,16 +49,18 @@ Friend NotInheritable Class OrganisationListPage
         End If
         Select Case button
             Case "select"
-                Dim counterpartyEditor As CounterpartyScreen
-                ' "NEW" opens an empty entity in create mode. Any other row id must exist in the
-                ' current _records, because GetByKey is called without a check.
+                Dim counterpartyEditor As CounterpartyScreen = Nothing
+                ' "NEW" opens an empty entity in create mode. Any other row id that is not in the
+                ' current _records is ignored.
                 If rowid = "NEW" Then
                     Dim thisbef As New CounterpartyEntity(Session.GetCurrentConnection())
                     counterpartyEditor = New CounterpartyScreen(thisbef, Session, Me, ScreenMode.CreateNew)
-                Else
+                ElseIf _records.ContainsKey(rowid) Then
                     counterpartyEditor = New CounterpartyScreen(DirectCast(_records.GetByKey(rowid).GetRecord(), CounterpartyEntity), Session, Me, ScreenMode.Edit)
                 End If
-                Session.SetTemplate(counterpartyEditor)
+                If counterpartyEditor IsNot Nothing Then
+                    Session.SetTemplate(counterpartyEditor)
+                End If
             Case "view"
                 ' A row id that is not in the current results is ignored.
                 If _records.ContainsKey(rowid) Then
