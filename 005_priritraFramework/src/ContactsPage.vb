@@ -69,17 +69,19 @@ Friend NotInheritable Class ContactsPage
 
         Select Case controlName
             Case "select"
-                Dim ct As ContactScreen
+                Dim ct As ContactScreen = Nothing
 
                 ' A new contact is prefilled with the counterparty currently in the filter.
                 If eventName = "NEW" Then
                     Dim sevDescr As New ContactPerson(Session.GetCurrentConnection())
                     sevDescr.SetValue("organisation_id", _filterRecord.GetRawValue("organisation_id"))
                     ct = New ContactScreen(sevDescr, Session, Me, ScreenMode.CreateNew)
-                Else
+                ElseIf _records.ContainsKey(eventName) Then
                     ct = New ContactScreen(CType(_records.GetByKey(eventName).GetRecord(), ContactPerson), Session, Me, ScreenMode.Edit)
                 End If
-                Session.SetTemplate(ct)
+                If ct IsNot Nothing Then
+                    Session.SetTemplate(ct)
+                End If
 
             Case "view"
                 If _records.ContainsKey(eventName) Then

@@ -119,7 +119,7 @@ Friend NotInheritable Class ContractSearchPage
 
                     editPage = New ContractEditPage(Me.Session, Me)
 
-                Else
+                ElseIf Me._records.ContainsKey(selectedId) Then
                     editPage = New ContractEditPage(Me._records.GetByKey(selectedId).GetRecord(), Me.Session, Me, ScreenMode.Edit)
 
                 End If

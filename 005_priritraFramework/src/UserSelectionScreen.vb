@@ -62,23 +62,25 @@ Friend NotInheritable Class UserSelectionScreen
 
     Protected Overrides Sub HandleAction(ByVal httpRequest As System.Web.HttpRequest, ByVal arg As String, ByVal eventTarget As String, ByVal eventArgument As String)
 
-        Dim objForm As UserMaintenanceScreen
+        Dim objForm As UserMaintenanceScreen = Nothing
         Dim strAction As String
 
         strAction = arg
         Select Case strAction
             Case "select"
                 ' The "NEW" target creates a user prefilled with the session's own business unit.
-                ' Any other target is treated as a key in the loaded list.
+                ' Any other target is looked up in the loaded list; one that is not there is ignored.
                 If eventTarget = "NEW" Then
                     Dim objUser As New UserRecord2(Session.GetCurrentConnection())
                     objUser.SetValue("bus_unit_id", Session.Options.GetRawValue("bus_unit_id"))
                     objForm = New UserMaintenanceScreen(objUser, Session, Me, ScreenMode.CreateNew)
-                Else
+                ElseIf Me._records.ContainsKey(eventTarget) Then
                     objForm = New UserMaintenanceScreen(CType(Me._records.GetByKey(eventTarget).GetRecord(), UserRecord2), Session, Me, ScreenMode.Edit)
                 End If
 
-                Session.SetTemplate(objForm)
+                If objForm IsNot Nothing Then
+                    Session.SetTemplate(objForm)
+                End If
         End Select
     End Sub
 
