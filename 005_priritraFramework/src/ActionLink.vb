@@ -20,7 +20,7 @@ Friend NotInheritable Class ActionLink
     Public Sub SetConfirmPrompt(ByVal strMsg As String)
         ' Replaces the onclick set by SetButton, so the postback happens only after the user
         ' confirms.
-        Attributes("onclick") = "if (confirm('" + strMsg + "')) {__doPostBack('" + ID + "')}; return (false);"
+        Attributes("onclick") = "if (confirm('" + System.Web.HttpUtility.JavaScriptStringEncode(strMsg) + "')) {__doPostBack('" + ID + "')}; return (false);"
 
     End Sub
     Private Sub SetButton(ByVal methodName As String, ByVal strCaption As String, ByVal strToolTip As String, ByVal recordID As String)

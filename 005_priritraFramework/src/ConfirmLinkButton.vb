@@ -22,9 +22,8 @@ Friend NotInheritable Class ConfirmLinkButton
     ''' <remarks></remarks>
     Public Sub SetConfirmMessage(ByVal prompt As String)
         ' Replaces the onclick set in InitializeButton, so the postback runs only after the user
-        ' confirms. The prompt sits inside single quotes and must not contain an unescaped
-        ' apostrophe.
-        Me.Attributes.Add("onclick", "if (confirm('" & prompt & "')) {__doPostBack('" & Me.ID & "')}; return (false);")
+        ' confirms. The prompt is encoded for the single-quoted script string.
+        Me.Attributes.Add("onclick", "if (confirm('" & System.Web.HttpUtility.JavaScriptStringEncode(prompt) & "')) {__doPostBack('" & Me.ID & "')}; return (false);")
     End Sub
 
     ''' <summary>
