@@ -43,7 +43,7 @@ Friend NotInheritable Class CheckListField
 				d = New System.Web.UI.WebControls.TableCell
 				c.Cells.Add(d)
 
-				d.Text = ("<nobr>" & "- " & e.GetRecord().GetSourceTag()) + "</nobr>"
+				d.Text = ("<nobr>" & "- " & System.Web.HttpUtility.HtmlEncode(e.GetRecord().GetSourceTag())) + "</nobr>"
 			End If
 		Next e
 

@@ -109,7 +109,7 @@ Friend NotInheritable Class ContractRoleField
     cDescRow.Cells.Add(cDescCell)
     cDescCell.CssClass = TitleKey
     ' NOBR keeps the role type on one line inside the title cell.
-    cDescCell.Text = "<NOBR>" & Entity.GetDecodedString("role_type_id") & "</NOBR>"
+    cDescCell.Text = "<NOBR>" & HttpUtility.HtmlEncode(Entity.GetDecodedString("role_type_id")) & "</NOBR>"
 
     cDetailsCell = New TableCell
     cDescRow.Cells.Add(cDetailsCell)
@@ -118,7 +118,7 @@ Friend NotInheritable Class ContractRoleField
     ' A reference is shown only when the role has been assigned; otherwise a fixed message takes
     ' its place.
     If IsRoleAssigned() Then
-      cDetailsCell.Text = "<NOBR>" & Entity.GetDecodedString("role_ref") & "</NOBR>"
+      cDetailsCell.Text = "<NOBR>" & HttpUtility.HtmlEncode(Entity.GetDecodedString("role_ref")) & "</NOBR>"
     Else
       cDetailsCell.Text = "<NOBR>This role has not been assigned</NOBR>"
     End If
