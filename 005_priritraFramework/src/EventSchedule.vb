@@ -93,6 +93,11 @@ Friend NotInheritable Class EventSchedule
                         Dim repeat_forwards As Boolean = bo.GetText("repeat_option") = "F"
                         next_date = ScheduleEntity.AddPeriods(start_date, "+", CInt(repeat_ref), repeat_type, repeat_forwards)
 
+                    Case "F"
+                        valid_next_date = True
+                        Dim repeat_forwards As Boolean = bo.GetText("repeat_option") = "F"
+                        next_date = ScheduleEntity.AddPeriods(start_date, "+", 2 * CInt(repeat_ref), "W", repeat_forwards)
+
                     Case "DOM"
                         valid_next_date = True
                         Dim repeat_forwards As Boolean = bo.GetText("repeat_option") = "F"
