@@ -33,6 +33,9 @@ Public Class ContractJobTests
         Dim h As New ScreenHarness()
         AddLeaseType(h)
         AddContract(h, 5, "Office lease")
+        ' a review date set relative to a schedule the contract does not have
+        h.Execute("INSERT INTO wf_sched_type (sched_type_id, sched_type_title, sched_type_descr, simple_date, bus_unit_id) VALUES (3, 'Review', 'Rent review', 'N', 3)")
+        h.Execute("INSERT INTO wf_schedule (sched_id, source_ns, source_ref, sched_type_id, simple_date, start_on_type, start_on_ref, sched_status) VALUES (1, ?, '5', 3, 'N', 'R', 'RELATIVE,9,+,2,W', 'O')", Ns & "cm_contract#contract_id")
         Assert.IsType(Of TodayContractsPanel)(h.Screen)
         Dim html As String = h.Render()
         Assert.Contains("Reminder Processing hasn&#39;t been run yet", html)
@@ -45,6 +48,7 @@ Public Class ContractJobTests
         Assert.Contains("Summary of Office lease", html)
         h.Post("view_0", "")
         Assert.IsType(Of ContractEditPage)(h.Screen)
+        Assert.Contains("Review", h.Post("selecttab_Schedule", ""))
     End Sub
 
     <Fact>
@@ -69,6 +73,11 @@ Public Class ContractJobTests
         Assert.Equal("Head office lease", h.Scalar("SELECT title FROM cm_contract WHERE contract_id = 5"))
         Assert.Equal(2L, h.Scalar("SELECT status_type_id FROM cm_contract WHERE contract_id = 5"))
         Assert.Equal(1L, h.Scalar("SELECT COUNT(*) FROM cm_contract_role WHERE contract_id = 5"))
+        ' an edit is kept when another tab is opened before Save
+        h.Post("edit_0", "")
+        h.Post("selecttab_Schedule", "", Title, "Main office lease")
+        h.Post("update_0", "")
+        Assert.Equal("Main office lease", h.Scalar("SELECT title FROM cm_contract WHERE contract_id = 5"))
         ' a delete posted on the contract page, which offers no Delete button, is refused
         h.Post("edit_0", "")
         html = h.Post("delete_0", "")
@@ -242,6 +251,10 @@ Public Class ContractJobTests
         html = h.Post("update_0", "", "edit_" & Ns & "cm_contract_text#numeric_value_2", "abc")
         Assert.Contains("must be a valid number", html)
         Assert.Equal(0L, h.Scalar("SELECT COUNT(*) FROM cm_contract_text WHERE contract_id = 5 AND text_type_id = 2"))
+        ' a negative amount of ten figures is saved
+        html = h.Post("update_0", "", "edit_" & Ns & "cm_contract_text#numeric_value_2", "-123456789.5")
+        Assert.Contains("Record Saved", html)
+        Assert.Equal(1L, h.Scalar("SELECT COUNT(*) FROM cm_contract_text WHERE contract_id = 5 AND text_type_id = 2"))
     End Sub
 
     <Fact>

@@ -217,6 +217,8 @@ Public Class SiteShellTests
         Assert.Contains(">User: System Administrator</span>", html)
         Assert.Equal("LanroRex - My Contracts Today", Title(html))
         Assert.True(admin.Session.Options.controlVisible(MenuLock, "", 0))
+        ' A query segment without "=" is no parameter.
+        Assert.Equal("LanroRex - My Contracts Today", Title(admin.Open("x")))
 
         ' An unknown log-in is the GUEST row: its session is not let in.
         Dim bob As New Visitor("bob")
@@ -234,6 +236,8 @@ Public Class SiteShellTests
         Dim html As String = nobody.Open()
         Assert.Null(nobody.Session)
         Assert.Contains("&lt;Blank&gt;", html)
+        ' The next request shows the same message.
+        Assert.Contains("&lt;Blank&gt;", nobody.Open())
     End Sub
 
     <Fact>
