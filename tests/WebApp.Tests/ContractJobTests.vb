@@ -43,7 +43,6 @@ Public Class ContractJobTests
         Assert.Contains("Office lease", html)
         html = h.Post("MyContracts_select_5", "")
         Assert.IsType(Of ContractDetailsPage)(h.Screen)
-        IO.File.WriteAllText("/tmp/j7_details.html", html)
         Assert.Contains("Office lease", html)
         Assert.Contains("Summary of Office lease", html)
         h.Post("view_0", "")
@@ -64,12 +63,10 @@ Public Class ContractJobTests
         Dim Summary As String = "edit_" & Ns & "cm_contract#summary"
         Dim Status As String = "edit_" & Ns & "cm_contract#status_type_id"
         ' a required field left empty is refused with the screen's message
-        html = h.Post("update_0", "", Title, "", Summary, "s", Status, "1")
-        IO.File.WriteAllText("/tmp/j7_required.html", html)
+        h.Post("update_0", "", Title, "", Summary, "s", Status, "1")
         Assert.Equal("Office lease", h.Scalar("SELECT title FROM cm_contract WHERE contract_id = 5"))
         ' save
-        html = h.Post("update_0", "", Title, "Head office lease", Summary, "Ten years", Status, "2")
-        IO.File.WriteAllText("/tmp/j7_saved.html", html & h.Messages())
+        h.Post("update_0", "", Title, "Head office lease", Summary, "Ten years", Status, "2")
         Assert.Equal("Head office lease", h.Scalar("SELECT title FROM cm_contract WHERE contract_id = 5"))
         Assert.Equal(2L, h.Scalar("SELECT status_type_id FROM cm_contract WHERE contract_id = 5"))
         Assert.Equal(1L, h.Scalar("SELECT COUNT(*) FROM cm_contract_role WHERE contract_id = 5"))
@@ -80,8 +77,7 @@ Public Class ContractJobTests
         Assert.Equal("Main office lease", h.Scalar("SELECT title FROM cm_contract WHERE contract_id = 5"))
         ' a delete posted on the contract page, which offers no Delete button, is refused
         h.Post("edit_0", "")
-        html = h.Post("delete_0", "")
-        IO.File.WriteAllText("/tmp/j7_deleted.html", html)
+        h.Post("delete_0", "")
         Assert.Equal(1L, h.Scalar("SELECT COUNT(*) FROM cm_contract WHERE contract_id = 5"))
         Assert.Equal(1L, h.Scalar("SELECT COUNT(*) FROM cm_contract_role WHERE contract_id = 5"))
     End Sub
@@ -150,11 +146,9 @@ Public Class ContractJobTests
         h.Execute("INSERT INTO wf_schedule (sched_id, source_ns, source_ref, sched_type_id, simple_date, reminder_type, reminder_ref, reminder_advance, reminder_text, sched_status) VALUES (1, ?, '5', 2, ?, 'U', 'USER,1', 14, 'Renew the lease', 'O')", Ns & "cm_contract#contract_id", New Date(2030, 1, 31))
         h.Execute("INSERT INTO wf_sched_event (event_id, sched_id, event_type_id, process_id, event_date, reminder_status, reminder_sent_to) VALUES (10, 1, 2, 1, ?, 'S', 'USER,1')", New Date(2030, 1, 31))
         html = h.Command("acknowledge", "10")
-        IO.File.WriteAllText("/tmp/j7_ack1.html", html)
         Assert.Contains("Office lease", html)
         Assert.Contains("Click &#39;Acknowledge&#39;", html.Replace("'", "&#39;"))
         html = h.Command("acknowledge", "10", "__EVENTTARGET", "acknowledge")
-        IO.File.WriteAllText("/tmp/j7_ack2.html", html)
         Assert.Contains("has been accepted", html)
         Assert.Equal("K", h.Scalar("SELECT reminder_status FROM wf_sched_event WHERE event_id = 10"))
         Assert.Equal("USER,1", h.Scalar("SELECT reminder_ack_by FROM wf_sched_event WHERE event_id = 10"))
@@ -191,8 +185,7 @@ Public Class ContractJobTests
         ' Finish hands the entered contract to the Contract Maintenance screen, whose Save stores it
         Assert.IsType(Of ContractEditPage)(h.Screen)
         Assert.Contains("value=""Shop lease""", html)
-        html = h.Post("update_0", "", C & "title", "Shop lease", C & "summary", "Five years", C & "status_type_id", "1")
-        IO.File.WriteAllText("/tmp/j7_wizfinish.html", html & h.Messages())
+        h.Post("update_0", "", C & "title", "Shop lease", C & "summary", "Five years", C & "status_type_id", "1")
         Assert.Equal(1L, h.Scalar("SELECT COUNT(*) FROM cm_contract WHERE title = 'Shop lease' AND summary = 'Five years'"))
         Assert.Equal("Globex", h.Scalar("SELECT o.name FROM cm_contract c JOIN co_organisation o ON o.organisation_id = c.other_party_id WHERE c.title = 'Shop lease'"))
     End Sub
@@ -334,7 +327,6 @@ Public Class ContractJobTests
         EditContract(h)
         Dim D As String = "detailfield_" & L & "ContractDocuments_"
         Dim html As String = h.Post("selecttab_Documents", "")
-        IO.File.WriteAllText("/tmp/j16_documents.html", html)
         Assert.Contains("Signed lease", html)
         Assert.Contains(D & "NEW", html)
         ' rows are keyed by their list key (a generated id), not by document_id
@@ -358,7 +350,6 @@ Public Class ContractJobTests
         EditContract(h)
         Dim html As String = h.Post("detailfield_" & L & "ContractDocuments_NEW", "")
         Assert.IsType(Of ContractFileUpload)(h.Screen)
-        IO.File.WriteAllText("/tmp/j16_upload.html", html)
         Dim File As String = Text.RegularExpressions.Regex.Match(html, "type=file name=""([^""]+)""", Text.RegularExpressions.RegexOptions.IgnoreCase).Groups(1).Value
         html = h.Upload("update_0", File, "C:\docs\lease.txt", "LEASE TEXT")
         Assert.IsType(Of ContractEditPage)(h.Screen)
