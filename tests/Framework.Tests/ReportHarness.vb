@@ -184,12 +184,12 @@ Friend Module ReportHarness
         Return worker
     End Function
 
-    ''' <summary>The search screen's report list (J10).</summary>
+    ''' <summary>The search screen's report list.</summary>
     Public Function SearchReports(ByVal session As SessionContext) As ReportPage
         Return New ContractSearchDataSource(AllContracts(session), session.GetTemplate(), session)
     End Function
 
-    ''' <summary>The report list of one contract (J18), built on the record as the edit page holds it.</summary>
+    ''' <summary>The report list of one contract, built on the record as the edit page holds it.</summary>
     Public Function ContractReportsOf(ByVal contractId As Integer) As Func(Of SessionContext, ReportPage)
         Return Function(session As SessionContext) New ContractReports(AllContracts(session).GetByKey(contractId.ToString()).GetRecord(), session.GetTemplate(), session)
     End Function

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issue 12's database jobs of the Setup Assistant (#11 to #19), through its task and dialog classes,
+''' The database jobs of the Setup Assistant, through its task and dialog classes,
 ''' on databases the OLE DB stand-in keeps in TestDatabase's temporary data folder. Each test gives back
 ''' the installed AppConfig.xml as it found it.
 ''' </summary>

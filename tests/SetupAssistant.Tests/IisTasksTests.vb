@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issue 12's IIS jobs of the Setup Assistant (#5 to #9), through IISTools and the task classes on
+''' The IIS jobs of the Setup Assistant, through IISTools and the task classes on
 ''' a fresh metabase of the IIS stand-in (a temporary copy of stubs/IIS/MetaBase.xml). The Windows
 ''' programs and NTLM permissions the code uses are not here: their failures are reported in message
 ''' boxes, which the tests answer and read.

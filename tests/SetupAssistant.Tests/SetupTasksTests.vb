@@ -3,7 +3,7 @@
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' Issue 11's jobs of the Setup Assistant, through its task and control classes as the wizard joins
+''' The jobs of the Setup Assistant, through its task and control classes as the wizard joins
 ''' them: start and splash, the task list, the installation summary, the Windows version check, the
 ''' product licence, the e-mail server, the finish, opening the web application, the data export and
 ''' the script runner. Each test works on a fresh database (TestDatabase) and gives back the
@@ -76,7 +76,7 @@ Public Class SetupTasksTests
         End Property
     End Class
 
-    ' #1 start and splash
+    ' start and splash
     <Fact>
     Public Sub SplashShowsTheVersionAndOnlyTheStartupCheckAsks()
         TestDisplay.Ensure()
@@ -96,7 +96,7 @@ Public Class SetupTasksTests
         End Using
     End Sub
 
-    ' #2 the task list shell and #3 "Continue Setup" of the summary
+    ' the task list shell and "Continue Setup" of the summary
     <Fact>
     Public Sub TaskListMovesWithNextAndBackAndContinueGoesToTheNextError()
         TestDisplay.Ensure()
@@ -128,7 +128,7 @@ Public Class SetupTasksTests
         End Using
     End Sub
 
-    ' #3 installation summary: the worst status of the other tasks, and its page
+    ' installation summary: the worst status of the other tasks, and its page
     <Fact>
     Public Sub SummaryTakesTheWorstStatusOfTheOtherTasks()
         Dim summary As New TaskInstallationSummary(New SetupTask() {})
@@ -151,7 +151,7 @@ Public Class SetupTasksTests
         Assert.Equal("LanroRex can not be installed", invalidPage.lblOverallStatus.Text)
     End Sub
 
-    ' #4 the Windows version check: a system it does not know passes
+    ' the Windows version check: a system it does not know passes
     <Fact>
     Public Sub WindowsVersionCheckPassesASystemItDoesNotKnow()
         Dim task As New TaskOsVersion()
@@ -161,7 +161,7 @@ Public Class SetupTasksTests
         Assert.Equal(SetupTaskStatus.Valid, task.Status)
     End Sub
 
-    ' #10 product licence: the pasted e-mail is saved, and no key of ours is valid
+    ' product licence: the pasted e-mail is saved, and no key of ours is valid
     <Fact>
     Public Sub PastedLicenceIsSavedAndStaysRefused()
         TestDisplay.Ensure()
@@ -199,7 +199,7 @@ Public Class SetupTasksTests
         End Using
     End Sub
 
-    ' #21 e-mail server: valid only with a server, a real reply address and, when asked for, a login
+    ' e-mail server: valid only with a server, a real reply address and, when asked for, a login
     <Fact>
     Public Sub EmailTaskIsValidOnlyWithCompleteSettings()
         Dim connection As New TaskDatabaseConnection()
@@ -235,7 +235,7 @@ Public Class SetupTasksTests
         Assert.Equal(SetupTaskStatus.Unknown, noDatabase.Status)
     End Sub
 
-    ' #22 finish: a fresh installation asks for the acknowledgement URL, which then completes it
+    ' finish: a fresh installation asks for the acknowledgement URL, which then completes it
     <Fact>
     Public Sub FinishAsksForTheAcknowledgementUrlOfAFreshInstallation()
         TestDisplay.Ensure()
@@ -265,7 +265,7 @@ Public Class SetupTasksTests
         Assert.False(theEnd.urlRequired)
     End Sub
 
-    ' #23 open the web application: the -USER name shows on the form the links open
+    ' open the web application: the -USER name shows on the form the links open
     <Fact>
     Public Sub OpenAppShowsTheUserNamedOnTheCommandLine()
         TestDisplay.Ensure()
@@ -283,7 +283,7 @@ Public Class SetupTasksTests
         End Using
     End Sub
 
-    ' #23 Open Now hands the application URL to the browser $BROWSER names (here one that records it)
+    ' Open Now hands the application URL to the browser $BROWSER names (here one that records it)
     <Fact>
     Public Sub OpenNowHandsTheApplicationUrlToTheBrowser()
         TestDisplay.Ensure()
@@ -305,7 +305,7 @@ Public Class SetupTasksTests
         Assert.Equal(IISTools.ApplicationUrl & vbLf, url)
     End Sub
 
-    ' #24 data export of every contract and its documents to a folder
+    ' data export of every contract and its documents to a folder
     <Fact>
     Public Sub DataExportWritesEveryContractWithItsDocuments()
         Execute("INSERT INTO co_organisation (organisation_id, name, active, bus_unit_id) VALUES (?, ?, 'Y', 7)", 1, "Acme Property")
@@ -328,7 +328,7 @@ Public Class SetupTasksTests
         Assert.True(IO.File.Exists(IO.Path.Combine(folder, "2", "contract.xml")))
     End Sub
 
-    ' #25 the script runner: each script runs to its end, one after the other, then it closes
+    ' the script runner: each script runs to its end, one after the other, then it closes
     <Fact>
     Public Sub ScriptRunnerRunsEachScriptAndClosesItself()
         TestDisplay.Ensure()

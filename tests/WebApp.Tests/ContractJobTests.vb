@@ -1,4 +1,4 @@
-''' <summary>The contract jobs of the web site (issue 7), through the screen code as Default.aspx joins it.</summary>
+''' <summary>The contract jobs of the web site, through the screen code as Default.aspx joins it.</summary>
 Public Class ContractJobTests
 
     ''' <summary>The data namespace DataNode qualifies table and field names with.</summary>
@@ -29,7 +29,7 @@ Public Class ContractJobTests
     End Sub
 
     <Fact>
-    Public Sub J06_J08_TodayListsMyContractAndOpensItsSummary()
+    Public Sub TodayListsMyContractAndOpensItsSummary()
         Dim h As New ScreenHarness()
         AddLeaseType(h)
         AddContract(h, 5, "Office lease")
@@ -51,7 +51,7 @@ Public Class ContractJobTests
     End Sub
 
     <Fact>
-    Public Sub J12_EditSaveAndDeleteAContract()
+    Public Sub EditAndSaveAContract()
         Dim h As New ScreenHarness()
         AddLeaseType(h)
         AddContract(h, 5, "Office lease")
@@ -83,7 +83,7 @@ Public Class ContractJobTests
     End Sub
 
     <Fact>
-    Public Sub J09_SearchContractsAndOpenAResult()
+    Public Sub SearchContractsAndOpenAResult()
         Dim h As New ScreenHarness()
         AddLeaseType(h)
         AddContract(h, 5, "Office lease")
@@ -130,7 +130,7 @@ Public Class ContractJobTests
     End Sub
 
     <Fact>
-    Public Sub J20_AcknowledgeAReminderFromItsEmailLink()
+    Public Sub AcknowledgeAReminderFromItsEmailLink()
         Dim h As New ScreenHarness()
         AddLeaseType(h)
         AddContract(h, 5, "Office lease")
@@ -159,7 +159,7 @@ Public Class ContractJobTests
     End Sub
 
     <Fact>
-    Public Sub J11_NewContractWizard()
+    Public Sub NewContractWizard()
         Dim h As New ScreenHarness()
         AddLeaseType(h)
         Dim html As String = h.Menu(Wizard)
@@ -204,7 +204,7 @@ Public Class ContractJobTests
     End Function
 
     <Fact>
-    Public Sub J07_TodayListOptionsSaveAndRestoreDefaults()
+    Public Sub TodayListOptionsSaveAndRestoreDefaults()
         Dim h As New ScreenHarness()
         Dim Cap As String = "edit_http://www.priritra.com/ns/data/setting/virtual#MyContracts"
         h.Post("MyContracts_OPTIONS", "")
@@ -222,7 +222,7 @@ Public Class ContractJobTests
     End Sub
 
     <Fact>
-    Public Sub J13_IncludeATextFieldAndSave()
+    Public Sub IncludeATextFieldAndSave()
         Dim h As New ScreenHarness()
         AddLeaseType(h)
         AddContract(h, 5, "Office lease")
@@ -251,7 +251,7 @@ Public Class ContractJobTests
     End Sub
 
     <Fact>
-    Public Sub J14_RoleSelectorAndNewContactForARole()
+    Public Sub RoleSelectorAndNewContactForARole()
         Dim h As New ScreenHarness()
         AddLeaseType(h)
         h.Execute("INSERT INTO cm_role_type (role_type_id, role_type_title, role_type_descr, role_ns, escalation_order, bus_unit_id) VALUES (2, 'Landlord contact', 'Contact at the landlord', ?, 2, 3)", Ns & "co_contact#contact_id")
@@ -274,7 +274,7 @@ Public Class ContractJobTests
     End Sub
 
     <Fact>
-    Public Sub J15_AddASchedule()
+    Public Sub AddASchedule()
         Dim h As New ScreenHarness()
         AddLeaseType(h)
         AddContract(h, 5, "Office lease")
@@ -298,7 +298,7 @@ Public Class ContractJobTests
     End Sub
 
     <Fact>
-    Public Sub J17_LinkAMasterContract()
+    Public Sub LinkAMasterContract()
         Dim h As New ScreenHarness()
         AddLeaseType(h)
         AddContract(h, 5, "Office lease")
@@ -319,7 +319,7 @@ Public Class ContractJobTests
     End Sub
 
     <Fact>
-    Public Sub J16_ViewAndRemoveAContractDocument()
+    Public Sub ViewAndRemoveAContractDocument()
         Dim h As New ScreenHarness()
         AddLeaseType(h)
         AddContract(h, 5, "Office lease")
@@ -343,7 +343,7 @@ Public Class ContractJobTests
     End Sub
 
     <Fact>
-    Public Sub J16_UploadAContractDocument()
+    Public Sub UploadAContractDocument()
         Dim h As New ScreenHarness()
         AddLeaseType(h)
         AddContract(h, 5, "Office lease")

@@ -1,5 +1,5 @@
 ''' <summary>
-''' The maintenance, workflow and contact screens of the web site (issue 9, J21-J35), through the
+''' The maintenance, workflow and contact screens of the web site, through the
 ''' screen code as Default.aspx joins it: a main-menu choice (EditHandlerFactory's action URIs),
 ''' then the screen's own command names. Behind the licence check (ScreenHarness).
 ''' </summary>
@@ -36,7 +36,7 @@ Public Class MaintenanceJobTests
     End Function
 
     <Fact>
-    Public Sub J21_J22_SecurityGroupsAndBusinessUnits()
+    Public Sub SecurityGroupsAndBusinessUnits()
         Dim h As ScreenHarness = NewHarness()
         ' Shipped configuration (UALS without the Enterprise value): custom security groups are refused.
         Assert.Equal("Your licence does not allow for customising security groups", MenuStatus(h, Ns & "security/sec_group"))
@@ -71,7 +71,7 @@ Public Class MaintenanceJobTests
     End Sub
 
     <Fact>
-    Public Sub J23_Users()
+    Public Sub Users()
         Dim h As ScreenHarness = NewHarness()
         Dim html As String = h.Menu(Ns & "security/sec_user")
         Assert.IsType(Of UserSelectionScreen)(h.Screen)
@@ -98,7 +98,7 @@ Public Class MaintenanceJobTests
     End Sub
 
     <Fact>
-    Public Sub J25_ContractTypes()
+    Public Sub ContractTypes()
         Dim h As ScreenHarness = NewHarness()
         h.Menu(Ns & "contractmanager/cm_contract_type")
         Assert.IsType(Of ContractTypeScreen2)(h.Screen)
@@ -121,7 +121,7 @@ Public Class MaintenanceJobTests
     End Sub
 
     <Fact>
-    Public Sub J26_RoleTypes()
+    Public Sub RoleTypes()
         Dim h As ScreenHarness = NewHarness()
         h.Menu(Ns & "contractmanager/cm_role_type")
         Assert.IsType(Of RoleTypeListScreen)(h.Screen)
@@ -133,7 +133,7 @@ Public Class MaintenanceJobTests
         html = h.Post("update_0", "", F("cm_role_type", "role_type_title"), "Owner", F("cm_role_type", "role_type_descr"), "Contract owner", F("cm_role_type", "role_ns"), userRole)
         Assert.Contains("Record Saved", html)
         Assert.Equal(userRole, CStr(h.Scalar("SELECT role_ns FROM cm_role_type WHERE role_type_title = 'Owner'")))
-        ' After a create, OK leads on to the reminder order of the role types (J27).
+        ' After a create, OK leads on to the reminder order of the role types.
         html = h.Post("ok_0", "")
         Assert.IsType(Of RoleListPage)(h.Screen)
         Assert.Contains("Owner", html)
@@ -154,7 +154,7 @@ Public Class MaintenanceJobTests
     End Sub
 
     <Fact>
-    Public Sub J27_RoleOrder()
+    Public Sub RoleOrder()
         Dim h As ScreenHarness = NewHarness()
         h.Execute("INSERT INTO cm_role_type (role_type_id, role_type_title, role_type_descr, role_ns, escalation_order, bus_unit_id) VALUES (11, 'Owner', '', ?, 1, 7)", DataNode.QualifyWithHash("sec_user", "user_id"))
         h.Execute("INSERT INTO cm_role_type (role_type_id, role_type_title, role_type_descr, role_ns, escalation_order, bus_unit_id) VALUES (12, 'Supplier', '', ?, 2, 7)", DataNode.QualifyWithHash("co_contact", "contact_id"))
@@ -169,7 +169,7 @@ Public Class MaintenanceJobTests
     End Sub
 
     <Fact>
-    Public Sub J28_UserDefinedFields()
+    Public Sub UserDefinedFields()
         Dim h As ScreenHarness = NewHarness()
         h.Menu(Ns & "contractmanager/cm_text_type")
         Assert.IsType(Of UserDefinedFieldScreen)(h.Screen)
@@ -213,7 +213,7 @@ Public Class MaintenanceJobTests
     End Sub
 
     <Fact>
-    Public Sub J29_ScheduleTypes()
+    Public Sub ScheduleTypes()
         Dim h As ScreenHarness = NewHarness()
         h.Menu(Ns & "workflowmanager/wf_sched_type")
         Assert.IsType(Of ScheduleTypeSelectionScreen)(h.Screen)
@@ -249,7 +249,7 @@ Public Class MaintenanceJobTests
     End Sub
 
     <Fact>
-    Public Sub J31_WorkflowProcessing()
+    Public Sub WorkflowProcessing()
         Dim h As ScreenHarness = NewHarness()
         ' A contract whose End Date reminder (to its first user role, admin) is due today, as the batch tests seed it.
         h.Execute("UPDATE wf_prefs SET smtp_server = ?, system_email = 'ops@example.test', email_onsuccess = 'Y', ack_url = 'http://127.0.0.1/Default.aspx?'", SmtpSink.Host)
@@ -297,7 +297,7 @@ Public Class MaintenanceJobTests
     End Sub
 
     <Fact>
-    Public Sub J33_J34_CounterpartiesAndContacts()
+    Public Sub CounterpartiesAndContacts()
         Dim h As ScreenHarness = NewHarness()
         h.Menu(Ns & "contacts/co_organisation")
         Assert.IsType(Of OrganisationListPage)(h.Screen)
@@ -321,7 +321,7 @@ Public Class MaintenanceJobTests
     End Sub
 
     <Fact>
-    Public Sub J32_PreferencesAndTestEmail()
+    Public Sub PreferencesAndTestEmail()
         Dim h As ScreenHarness = NewHarness()
         Dim html As String = h.Menu(Ns & "workflowmanager/wf_prefs")
         Assert.IsType(Of PreferencesPage)(h.Screen)
@@ -351,7 +351,7 @@ Public Class MaintenanceJobTests
     End Sub
 
     <Fact>
-    Public Sub J35_AboutAndEnvironment()
+    Public Sub AboutAndEnvironment()
         Dim h As ScreenHarness = NewHarness()
         Dim html As String = h.Menu(Ns & "contractmanager/about")
         Assert.IsType(Of AboutPanel)(h.Screen)
@@ -363,9 +363,9 @@ Public Class MaintenanceJobTests
         Assert.Contains("English (United Kingdom)", html)
     End Sub
 
-    ''' <summary>J24: user access licences within the shipped limit of 1 are saved; J30 shows the licence message with the shipped configuration.</summary>
+    ''' <summary>User access licences within the shipped limit of 1 are saved; the status types screen shows the licence message with the shipped configuration.</summary>
     <Fact>
-    Public Sub J24_J30_UserAccessLicencesAndStatusTypes()
+    Public Sub UserAccessLicencesAndStatusTypes()
         Dim h As ScreenHarness = NewHarness()
         h.Menu(Ns & "applicationmanager/uals")
         Assert.IsType(Of UserLicenceScreen)(h.Screen)

@@ -1,7 +1,7 @@
 ''' <summary>
-''' The site's shell jobs (issue 6): log-in and session start (J01), the database chosen by ?DB= (J02),
-''' the culture per request (J03), the page shell, main menu and navigation (J04), the licence check
-''' on every screen (J05) and the InstallCheck service (J37, J38). The requests go through
+''' The site's shell jobs: log-in and session start, the database chosen by ?DB=,
+''' the culture per request, the page shell, main menu and navigation, the licence check
+''' on every screen and the InstallCheck service. The requests go through
 ''' Default.aspx's own class (LanroRex.WebApp._Default) with the controls its markup declares, on a
 ''' session started as Global.asax's Session_Start starts it; ScreenHarness starts sessions and
 ''' renders screens without the page, so it does not fit this path.
@@ -15,7 +15,7 @@ Public Class SiteShellTests
     Friend Class DefaultPage
         Inherits LanroRex.WebApp._Default
 
-        ''' <summary>The thread culture right after InitializeCulture (J03).</summary>
+        ''' <summary>The thread culture right after InitializeCulture.</summary>
         Public CultureSeen As String
 
         Protected Overrides Sub FrameworkInitialize()
@@ -207,7 +207,7 @@ Public Class SiteShellTests
     End Function
 
     <Fact>
-    Public Sub J01_LoginStartsTheSessionAsTheWebServerUser()
+    Public Sub LoginStartsTheSessionAsTheWebServerUser()
         TestDatabase.Create()
         Dim admin As New Visitor("admin")
         Dim html As String = admin.Open()
@@ -230,7 +230,7 @@ Public Class SiteShellTests
     End Sub
 
     <Fact>
-    Public Sub J01_NoWebServerUserIsNoSession()
+    Public Sub NoWebServerUserIsNoSession()
         TestDatabase.Create()
         Dim nobody As New Visitor("")
         Dim html As String = nobody.Open()
@@ -241,7 +241,7 @@ Public Class SiteShellTests
     End Sub
 
     <Fact>
-    Public Sub J02_DatabaseChosenByTag()
+    Public Sub DatabaseChosenByTag()
         TestDatabase.Create()
         Dim admin As New Visitor("admin")
         admin.Open()
@@ -262,7 +262,7 @@ Public Class SiteShellTests
         Assert.Contains("Invalid database option nope", LastLoggedError())
     End Sub
 
-    ''' <summary>Runs the culture path in an application domain; J03 makes it a hosted one with the site's Web.config.</summary>
+    ''' <summary>Runs the culture path in an application domain; CulturePerRequestFromWebConfig makes it a hosted one with the site's Web.config.</summary>
     Public Class CultureProbe
         Inherits MarshalByRefObject
 
@@ -287,7 +287,7 @@ Public Class SiteShellTests
     End Class
 
     <Fact>
-    Public Sub J03_CulturePerRequestFromWebConfig()
+    Public Sub CulturePerRequestFromWebConfig()
         TestDatabase.Create()
         Dim root As String = AppDomain.CurrentDomain.BaseDirectory
         Do Until IO.File.Exists(IO.Path.Combine(root, "LanroRex.sln"))
@@ -309,7 +309,7 @@ Public Class SiteShellTests
     End Sub
 
     <Fact>
-    Public Sub J04_J05_ShellMenuAndNavigationWithTheLicenceMessageOnEveryScreen()
+    Public Sub ShellMenuAndNavigationWithTheLicenceMessageOnEveryScreen()
         TestDatabase.Create()
         Dim admin As New Visitor("admin")
         Dim html As String = admin.Open()
@@ -362,7 +362,7 @@ Public Class SiteShellTests
     End Sub
 
     <Fact>
-    Public Sub J37_J38_InstallCheck()
+    Public Sub InstallCheck()
         TestDatabase.InstallConfiguration()
         Dim service As New LanroRex.WebApp.InstallCheck()
         Assert.Equal(6, service.IntMultiply(2, 3))
@@ -375,7 +375,7 @@ Public Class SiteShellTests
     ''' Basic authentication (REMOTE_USER), and stop.sh in the end.
     ''' </summary>
     <Fact>
-    Public Sub Host_J01_J02_J05_J37_J38_OverHttp()
+    Public Sub SiteOverHttp()
         TestDatabase.Create()
         Dim root As String = AppDomain.CurrentDomain.BaseDirectory
         Do Until IO.File.Exists(IO.Path.Combine(root, "LanroRex.sln"))
