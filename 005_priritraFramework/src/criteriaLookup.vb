@@ -5,21 +5,21 @@ Friend Class CriteriaLookup
   Inherits CachedFieldBase
 
   Protected ReferenceName As String
-  Protected SortColumn As String
+  Protected LookupTable As String
   Protected KeyColumn As String
-  Protected FromTable As String
+  Protected ValueColumn As String
   Protected Criteria As Collection = New Collection
 
   Public Sub New(ByVal sName As String, _
                  ByVal sReferenceName As String, _
-                 ByVal sSortColumn As String, _
+                 ByVal sLookupTable As String, _
                  ByVal sKeyColumn As String, _
-                 ByVal sFromTable As String)
+                 ByVal sValueColumn As String)
     MyBase.New(sName, True)
     ReferenceName = sReferenceName
-    SortColumn = sSortColumn
+    LookupTable = sLookupTable
     KeyColumn = sKeyColumn
-    FromTable = sFromTable
+    ValueColumn = sValueColumn
   End Sub
 
   ''' <summary>Builds the key under which the looked-up value is cached.</summary>
@@ -36,8 +36,8 @@ Friend Class CriteriaLookup
     Dim oReader As IDataReader
 
     oQuery = New QueryBuilder(oNode.Owner)
-    oQuery.AddSelectColumn(Me.FromTable)
-    oQuery.SetFrom(SortColumn)
+    oQuery.AddSelectColumn(Me.ValueColumn)
+    oQuery.SetFrom(LookupTable)
     ' The key column must equal the node's item named by ReferenceName; each criterion adds one
     ' more condition.
     oQuery.AddCondition(KeyColumn, CompareOperator.Equals, oNode.FindItem(ReferenceName, False))
