@@ -407,7 +407,7 @@ Friend MustInherit Class EditScreen
 
                     If WorkedOut Then
                         myRep.OnInitialize2()
-                        Record.CopyFrom(Definition)
+                        Record.CopyTo(Definition)
                         NavigateBack()
                     End If
                 Else
@@ -423,7 +423,7 @@ Friend MustInherit Class EditScreen
                         If myMessage.Context = MessageKind.RecordSaved Then
                             Parent.MarkDirty()
                             Mode = ScreenMode.DisplayOnly
-                            Record.CopyFrom(Definition)
+                            Record.CopyTo(Definition)
                             OnSaveCompleted()
                         Else
                             Mode = DefaultMode 'do this ONLY after checking for record saved 

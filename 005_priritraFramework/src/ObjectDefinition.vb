@@ -131,10 +131,10 @@ Friend NotInheritable Class ObjectDefinition
 #Region "    Methods     "
 
   ''' <summary>
-  ''' Me is passed as the source, so values flow from this object into the argument.
+  ''' Values flow from this object into the target.
   ''' </summary>
-  Public Sub CopyFrom(ByVal source As DataNode)
-    CopyProperties(Me, source)
+  Public Sub CopyTo(ByVal target As DataNode)
+    CopyProperties(Me, target)
   End Sub
 
   ''' <summary>

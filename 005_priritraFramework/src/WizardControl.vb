@@ -426,7 +426,7 @@ Friend NotInheritable Class WizardControl
     End Sub
 
     ''' <summary>
-    ''' Order matters: commit the step, save the source, copy its data node into the target object,
+    ''' Order matters: commit the step, save the source, copy the target object into its data node,
     ''' clear _isDirty, then leave.
     ''' </summary>
     Private Sub DoFinishCommand(ByVal request As System.Web.HttpRequest)
@@ -444,7 +444,7 @@ Friend NotInheritable Class WizardControl
 
                 Dim target As ObjectDefinition
                 target = CType(_stepSource.GetTargetObject(), ObjectDefinition)
-                target.CopyFrom(_stepSource.GetDataNode())
+                target.CopyTo(_stepSource.GetDataNode())
 
                 _isDirty = False
 
