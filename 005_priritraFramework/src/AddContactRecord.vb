@@ -69,8 +69,8 @@ Friend NotInheritable Class AddContactRecord
 
     End Sub
 
-    Public Overrides Sub OnCommitted()
-        ' Closes the dialog once the record has been committed.
+    Public Overrides Sub OnCancelled()
+        ' Closes the dialog when it is cancelled.
         Me.Definition.State = RecordState.Close
     End Sub
 

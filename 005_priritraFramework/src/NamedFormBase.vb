@@ -79,10 +79,10 @@ Friend MustInherit Class NamedFormBase
 
     Public Overrides Sub NavigateBack()
         MyBase.NavigateBack()
-        ' After base navigation, a cancelled form calls OnCommitted and any other return calls
+        ' After base navigation, a cancelled form calls OnCancelled and any other return calls
         ' OnReturned.
         If Me.IsCancelled Then
-            Me.OnCommitted()
+            Me.OnCancelled()
         Else
             OnReturned()
         End If
@@ -94,7 +94,7 @@ Friend MustInherit Class NamedFormBase
     Public Overridable Sub OnReturned()
     End Sub
 
-    Public Overridable Sub OnCommitted()
+    Public Overridable Sub OnCancelled()
     End Sub
 
     Public Overrides Function HasReports() As Boolean
