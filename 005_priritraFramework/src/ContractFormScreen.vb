@@ -59,9 +59,9 @@ Friend Class ContractFormScreen
 
         lPersister = New DataPersister(Screen.GetCurrentConnection(), False)
         lPersister.AddEntry(Session)
-        ' The title column is on the persister's skip list, so only the other entry is written
-        ' from this screen.
-        lPersister.SetSkipList(New String() {DataNode.QualifyWithHash("cm_contract", "title")})
+        ' The title column is the only populated field, so only the title's checks run on this
+        ' screen.
+        lPersister.SetPopulatedFields(New String() {DataNode.QualifyWithHash("cm_contract", "title")})
         Return lPersister.ApplyChanges()
     End Function
 

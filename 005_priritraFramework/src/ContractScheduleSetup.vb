@@ -189,11 +189,11 @@ Friend NotInheritable Class ContractScheduleSetup
     Public Overrides Function GetMessages() As ItemCollection
         Dim persister As New DataPersister(_workflowContext.GetCurrentConnection(), False)
         persister.AddEntry(_reportContext)
-        Dim skipList(0) As String
-        ' ContractSchedules is on the skip list, so the persister does not save it with the
-        ' contract here.
-        skipList(0) = EntityList.QualifyListName("ContractSchedules")
-        persister.SetSkipList(skipList)
+        Dim populatedFields(0) As String
+        ' ContractSchedules is the only populated field, so only its checks run here; the persister
+        ' validates and does not save.
+        populatedFields(0) = EntityList.QualifyListName("ContractSchedules")
+        persister.SetPopulatedFields(populatedFields)
         Return persister.ApplyChanges()
     End Function
 

@@ -113,8 +113,8 @@ Friend NotInheritable Class ContractTypeSelector
   Public Overrides Function GetMessages() As ItemCollection
     Dim lPersister As New DataPersister(Context.GetCurrentConnection(), False)
     lPersister.AddEntry(Session)
-    Dim lSkipList As String() = New String() {DataNode.QualifyWithHash("cm_contract", "contract_type_id")}
-    lPersister.SetSkipList(lSkipList)
+    Dim lPopulatedFields As String() = New String() {DataNode.QualifyWithHash("cm_contract", "contract_type_id")}
+    lPersister.SetPopulatedFields(lPopulatedFields)
     Return lPersister.ApplyChanges()
   End Function
 

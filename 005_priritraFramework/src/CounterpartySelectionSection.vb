@@ -70,7 +70,7 @@ Friend NotInheritable Class CounterpartySelectionSection
 
     ' The typed name has no column of its own, so it is kept out of the saved changes. This string
     ' must match the key used for the text field above.
-    roFilter.SetSkipList(New String() {"http://www.priritra.com/ns/data/dummy#OtherPartyName"})
+    roFilter.SetPopulatedFields(New String() {"http://www.priritra.com/ns/data/dummy#OtherPartyName"})
 
     GetMessages = roFilter.ApplyChanges()
 

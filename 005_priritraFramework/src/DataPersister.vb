@@ -14,8 +14,8 @@ Friend NotInheritable Class DataPersister
     Protected _results As ItemCollection
     Protected _keyCache As New Hashtable
     Protected _identityValues As New Hashtable
-    Protected _hasSkipList As Boolean = False
-    Protected _skippedNames As New Hashtable
+    Protected _hasPopulatedFields As Boolean = False
+    Protected _populatedFields As New Hashtable
     Public _connectionSource As DbConnectionSettings
     Private _auditUserId As Integer
     Private _auditEnabled As Boolean = False
@@ -374,7 +374,7 @@ Friend NotInheritable Class DataPersister
                 item.Aliases = _identityValues
                 item.Lookup = _keyCache
                 If Not item.IsSuppressed Then
-                    If IsNotSkipped(item) Then
+                    If IsPopulated(item) Then
                         If Not item.CanDelete(node, _results, connection, transaction) Then isValid = False
                     End If
                 End If
@@ -387,7 +387,7 @@ Friend NotInheritable Class DataPersister
                     item.Aliases = _identityValues
                     item.Lookup = _keyCache
                     If Not item.IsSuppressed Then
-                        If Me.IsNotSkipped(item) Then
+                        If Me.IsPopulated(item) Then
                             If Not item.CanDelete(node, _results, connection, transaction) Then isValid = False
                         End If
                     End If
@@ -737,11 +737,11 @@ Friend NotInheritable Class DataPersister
     ''' Hashtable.Add throws on a duplicate or Nothing name, including a name added by an earlier
     ''' call, because names accumulate across calls.
     ''' </summary>
-    Public Sub SetSkipList(ByVal names As String())
+    Public Sub SetPopulatedFields(ByVal names As String())
         '' Setup List of populated Fields
-        _hasSkipList = True
+        _hasPopulatedFields = True
         For Each name As String In names
-            _skippedNames.Add(name, name)
+            _populatedFields.Add(name, name)
         Next
     End Sub
 
@@ -749,16 +749,16 @@ Friend NotInheritable Class DataPersister
     ''' Unless control variable is switched on, all rows are allowed.
     ''' Currently only the first value is checked.
     ''' </summary>
-    Protected Function IsNotSkipped(ByVal item As SqlEntityBase) As Boolean
+    Protected Function IsPopulated(ByVal item As SqlEntityBase) As Boolean
         ' Once a list is set, this acts as an allow-list. An item passes only if its first value
         ' is in the list, and an item without values never passes. Values must then hold at least
         ' one element.
-        If _hasSkipList Then
+        If _hasPopulatedFields Then
             If item.Values Is Nothing Then
                 Return False
             End If
 
-            Return _skippedNames.ContainsKey(item.Values(0))
+            Return _populatedFields.ContainsKey(item.Values(0))
         Else
             Return True
         End If

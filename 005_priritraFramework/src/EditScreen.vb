@@ -394,7 +394,7 @@ Friend MustInherit Class EditScreen
                         WorkedOut = False
                         Dim myDal As New DataPersister(Session.GetCurrentConnection(), True, Session.Options.FindIntValue)
                         myDal.QueueEntry(Record, True)
-                        myDal.SetSkipList(myRep.GetColumnNames)
+                        myDal.SetPopulatedFields(myRep.GetColumnNames)
                         IsDeleting = False 'off to begin with
                         Messages = myDal.ApplyChanges
 

@@ -472,7 +472,7 @@ Friend NotInheritable Class DetailsPanel
             Dim cRoleValues As ContractRoleEntity = CType(cRoles.GetByKey(_selectedRoles(_currentIndex).ToString).GetRecord, ContractRoleEntity)
             Dim tSel As New DataPersister(_database.GetCurrentConnection(), False)
             tSel.AddEntry(cRoleValues)
-            tSel.SetSkipList(New String() {DataNode.QualifyVirtual("cm_contract_role", "mandatory"), DataNode.QualifyWithHash("cm_contract_role", "role_ref")})
+            tSel.SetPopulatedFields(New String() {DataNode.QualifyVirtual("cm_contract_role", "mandatory"), DataNode.QualifyWithHash("cm_contract_role", "role_ref")})
             Return tSel.ApplyChanges
         Else
             Dim tSel As New DataPersister(_database.GetCurrentConnection(), False)

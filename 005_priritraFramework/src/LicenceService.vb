@@ -232,7 +232,7 @@ Public Class LicenceService
         returnFields.Add(support.GetQualifiedName("smtp_login_userid"))
         returnFields.Add(support.GetQualifiedName("smtp_login_password"))
         returnFields.Add(support.GetQualifiedName("smtp_login_domain"))
-        batchConfig.SetSkipList(returnFields.ToArray)
+        batchConfig.SetPopulatedFields(returnFields.ToArray)
         batchConfig.SaveChanges()
 
         Dim item2 As ItemCollection = batchConfig.SaveChanges()
@@ -267,7 +267,7 @@ Public Class LicenceService
         batchConfig.AddEntry(support)
         Dim returnFields As New List(Of String)
         returnFields.Add(support.GetQualifiedName("ack_url"))
-        batchConfig.SetSkipList(returnFields.ToArray)
+        batchConfig.SetPopulatedFields(returnFields.ToArray)
         Dim item2 As ItemCollection = batchConfig.SaveChanges()
         For Each returnValue As QueryParameters In item2.FilterInactive
             If returnValue.Context <> MessageKind.NotFound Then

@@ -131,7 +131,7 @@ Friend NotInheritable Class MasterContractField
         Dim persister As New DataPersister(_dataSource.GetCurrentConnection, False)
         persister.AddEntry(_contract)
         ' master_contract_id is excluded from this save and is left to SetMasterContract.
-        persister.SetSkipList(New String() {DataNode.QualifyWithHash("cm_contract", "master_contract_id")})
+        persister.SetPopulatedFields(New String() {DataNode.QualifyWithHash("cm_contract", "master_contract_id")})
         Return persister.ApplyChanges
     End Function
 

@@ -311,8 +311,8 @@ Friend NotInheritable Class ContractTextFieldList
     Public Overrides Function GetMessages() As ItemCollection
         Dim result As ItemCollection
 
-        ' Only the field at the current index is persisted. The three value columns are passed as
-        ' the skip list. With no fields, an empty persister is applied so a result is always
+        ' Only the field at the current index is checked. The three value columns are passed as
+        ' the populated fields. With no fields, an empty persister is applied so a result is always
         ' returned.
         If _lastIndex > -1 Then
             Dim contractDetailsList As ContractText2 = CType(Record.GetItemValue(EntityList.QualifyListName("ContractTextFields")), ContractText2)
@@ -320,7 +320,7 @@ Friend NotInheritable Class ContractTextFieldList
             Dim persister As New DataPersister(Session.GetCurrentConnection(), False)
             persister.AddEntry(currentText)
             With persister
-                .SetSkipList(New String() {DataNode.QualifyWithHash("cm_contract_text", "numeric_value"), DataNode.QualifyWithHash("cm_contract_text", "text_value"), DataNode.QualifyWithHash("cm_contract_text", "drop_down_item_id")})
+                .SetPopulatedFields(New String() {DataNode.QualifyWithHash("cm_contract_text", "numeric_value"), DataNode.QualifyWithHash("cm_contract_text", "text_value"), DataNode.QualifyWithHash("cm_contract_text", "drop_down_item_id")})
             End With
             result = persister.ApplyChanges()
         Else
