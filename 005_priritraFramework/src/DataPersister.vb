@@ -141,7 +141,7 @@ Friend NotInheritable Class DataPersister
                 connected = True
             Catch ex As Exception
                 lastError = ex
-                _results.Add(New QueryParameters(MessageKind.Enm, ColumnInfo.af, ColumnType.Axx))
+                _results.Add(New QueryParameters(MessageKind.DatabaseError, ColumnInfo.ConnectionFailed, ColumnType.Active))
                 canContinue = False
             End Try
         End If
@@ -154,7 +154,7 @@ Friend NotInheritable Class DataPersister
                 transaction = connection.BeginTransaction
             Catch ex As Exception
                 lastError = ex
-                _results.Add(New QueryParameters(MessageKind.Enm, ColumnInfo.ah, ColumnType.Axx))
+                _results.Add(New QueryParameters(MessageKind.DatabaseError, ColumnInfo.TransactionFailed, ColumnType.Active))
                 canContinue = False
             End Try
         End If
@@ -199,11 +199,11 @@ Friend NotInheritable Class DataPersister
                     If useTransaction Then
                         '' Do not log. Log after Commit
                     Else
-                        _results.Add(New QueryParameters(MessageKind.Enf, ColumnInfo.Azz, ColumnType.Axx))
+                        _results.Add(New QueryParameters(MessageKind.RecordSaved, ColumnInfo.Save, ColumnType.Active))
                     End If
                 Else
                     'Validation failed, reject changes
-                    _results.Add(New QueryParameters(MessageKind.Enw, ColumnInfo.Azz, ColumnType.Axx, "", "", node))
+                    _results.Add(New QueryParameters(MessageKind.ValidationError, ColumnInfo.Save, ColumnType.Active, "", "", node))
                     canContinue = False      ' no database action
                     succeeded = False      ' validation failed
                 End If
@@ -212,7 +212,7 @@ Friend NotInheritable Class DataPersister
                 lastError = ex
                 succeeded = False
                 canContinue = False
-                _results.Add(New QueryParameters(MessageKind.Enm, ColumnInfo.Azz, ColumnType.Axx))
+                _results.Add(New QueryParameters(MessageKind.DatabaseError, ColumnInfo.Save, ColumnType.Active))
             End Try
 
         End If
@@ -275,7 +275,7 @@ Friend NotInheritable Class DataPersister
                 lastError = ex
                 succeeded = False
 
-                _results.Add(New QueryParameters(MessageKind.Enm, ColumnInfo.Azz, ColumnType.Axx))
+                _results.Add(New QueryParameters(MessageKind.DatabaseError, ColumnInfo.Save, ColumnType.Active))
             End Try
 
         End If
@@ -290,7 +290,7 @@ Friend NotInheritable Class DataPersister
                 Catch ex As Exception
                     lastError = ex
                     succeeded = False
-                    _results.Add(New QueryParameters(MessageKind.Enm, ColumnInfo.Azz, ColumnType.Axx))
+                    _results.Add(New QueryParameters(MessageKind.DatabaseError, ColumnInfo.Save, ColumnType.Active))
                 End Try
             Next
         End If
@@ -301,7 +301,7 @@ Friend NotInheritable Class DataPersister
                     ' Commit and free transaction
                     Try
                         transaction.Commit()
-                        _results.Add(New QueryParameters(MessageKind.Enf, ColumnInfo.Azz, ColumnType.Axx))
+                        _results.Add(New QueryParameters(MessageKind.RecordSaved, ColumnInfo.Save, ColumnType.Active))
                         ' Inserted rows now exist, so a later save of the same rows updates them.
                         For Each pending As PendingEntry In _pendingEntries
                             If pending.Table.State = RecordState.insert Then pending.Table.State = RecordState.update
@@ -309,7 +309,7 @@ Friend NotInheritable Class DataPersister
                         FinalizeEntries()
                     Catch ex As Exception
                         lastError = ex
-                        _results.Add(New QueryParameters(MessageKind.Enm, ColumnInfo.Acl, ColumnType.Axx))
+                        _results.Add(New QueryParameters(MessageKind.DatabaseError, ColumnInfo.CommitFailed, ColumnType.Active))
                     End Try
                 Else
                     ' Rollback transaction and free transaction
@@ -328,7 +328,7 @@ Friend NotInheritable Class DataPersister
                         FinalizeEntries()
                     Catch ex As Exception
                         lastError = ex
-                        _results.Add(New QueryParameters(MessageKind.Enm, ColumnInfo.Acm, ColumnType.Axx))
+                        _results.Add(New QueryParameters(MessageKind.DatabaseError, ColumnInfo.RollbackFailed, ColumnType.Active))
                     End Try
                 End If
             End If
@@ -495,7 +495,7 @@ Friend NotInheritable Class DataPersister
                 command.ExecuteNonQuery()
                 succeeded = True
             Catch ex As Exception
-                _results.Add(New QueryParameters(MessageKind.Enm, ColumnInfo.Abi, ColumnType.Axx, "", "Message: " & ex.Message & " | Stack Trace: " _
+                _results.Add(New QueryParameters(MessageKind.DatabaseError, ColumnInfo.StatementFailed, ColumnType.Active, "", "Message: " & ex.Message & " | Stack Trace: " _
                                    & ex.StackTrace & " | Command: " & sql, node))
             End Try
         End If
@@ -626,7 +626,7 @@ Friend NotInheritable Class DataPersister
                 command.ExecuteNonQuery()
                 succeeded = True
             Catch ex As Exception
-                _results.Add(New QueryParameters(MessageKind.Enm, ColumnInfo.Abi, ColumnType.Axx, "", "Message: " & ex.Message & " | Stack Trace: " _
+                _results.Add(New QueryParameters(MessageKind.DatabaseError, ColumnInfo.StatementFailed, ColumnType.Active, "", "Message: " & ex.Message & " | Stack Trace: " _
                                & ex.StackTrace & " | Command: " & sql, node))
             End Try
 
@@ -686,7 +686,7 @@ Friend NotInheritable Class DataPersister
             command.ExecuteNonQuery()
             succeeded = True
         Catch ex As Exception
-            _results.Add(New QueryParameters(MessageKind.Enm, ColumnInfo.Abi, ColumnType.Axx, "", "Message: " & ex.Message & " | Stack Trace: " _
+            _results.Add(New QueryParameters(MessageKind.DatabaseError, ColumnInfo.StatementFailed, ColumnType.Active, "", "Message: " & ex.Message & " | Stack Trace: " _
                                & ex.StackTrace & " | Command: " & sql, node))
         End Try
 

@@ -159,16 +159,13 @@ Friend Enum MessageKind
     Message = 1
     NewLine = 2
     RecordSaved = 3
-    Enm = List
     [Error] = Message
     DatabaseError = List
     Validation = List
-    Enw = Message
     ValidationError = Message
     Fail = Message
     Create = NewLine
     Edit = NewLine
-    Enf = RecordSaved
     Success = RecordSaved
     NotFound = RecordSaved
 End Enum
@@ -182,7 +179,6 @@ Friend Enum ColumnType
     Active = 1
     Inactive = None
     Validation = None
-    Axx = Active
     Standard = Active
     Text = Active
 End Enum
@@ -220,12 +216,12 @@ End Enum
 ''' </summary>
 Friend Enum ColumnInfo
     None = 0
-    af = 1
-    ah = 2
-    Azz = 3
-    Acl = 4
-    Acm = 5
-    Abi = 6
+    ConnectionFailed = 1
+    TransactionFailed = 2
+    Save = 3
+    CommitFailed = 4
+    RollbackFailed = 5
+    StatementFailed = 6
 End Enum
 
 ''' <summary>
