@@ -196,7 +196,7 @@ Friend NotInheritable Class ContractReminder
 
             ' Only the first linked source event is reported because the loop exits after one
             ' entry. If none is found, no escalation note is added.
-            lCollection = New ScheduleEventQuery(Owner, EntityList.QualifyListName("EscalatedFrom"), CInt(_schedule.GetRawValue("escalate_from_id")), ScheduleEventQuery.na.EventId)
+            lCollection = New ScheduleEventQuery(Owner, EntityList.QualifyListName("EscalatedFrom"), CInt(_schedule.GetRawValue("escalate_from_id")), ScheduleEventQuery.FilterField.EventId)
             lCollection.Load()
             For Each lEntry In lCollection
                 lSourceEvent = CType(lEntry.GetRecord(), WorkflowScheduleEvent)

@@ -412,7 +412,7 @@ Partial Class ScheduleEventQuery
     ''' <summary>
     ''' The field a ScheduleEventQuery filters on.
     ''' </summary>
-    Public Enum na
+    Public Enum FilterField
         EventId = 0
         ProcessId = 1
         ScheduleId = 2

@@ -68,7 +68,7 @@ Friend NotInheritable Class ProcessEntity
             Dim b As ScheduleEventQuery
             ' Loads the scheduled events owned by this process. CInt needs process_id to hold a
             ' numeric value by this point.
-            b = New ScheduleEventQuery(MyBase.Owner, EntityList.QualifyListName("ProcessEvents"), CInt(MyBase.GetRawValue("process_id")), ScheduleEventQuery.na.ProcessId)
+            b = New ScheduleEventQuery(MyBase.Owner, EntityList.QualifyListName("ProcessEvents"), CInt(MyBase.GetRawValue("process_id")), ScheduleEventQuery.FilterField.ProcessId)
             b.Load()
             ' Stored under the same list name that GetProcessEvent reads back.
             MyBase.SetItemValue(EntityList.QualifyListName("ProcessEvents"), b)

@@ -341,7 +341,7 @@ Friend NotInheritable Class ReminderProcessor
 
     Dim list As ScheduleEventQuery
 
-    list = New ScheduleEventQuery(_dataContext, EntityList.QualifyListName("NextScheduleEvent"), pSchedId, ScheduleEventQuery.na.ScheduleId)
+    list = New ScheduleEventQuery(_dataContext, EntityList.QualifyListName("NextScheduleEvent"), pSchedId, ScheduleEventQuery.FilterField.ScheduleId)
     list.Load()
     ' Returns the first event, or Nothing when the list is empty.
     For Each ev As WorkflowScheduleEvent2 In list

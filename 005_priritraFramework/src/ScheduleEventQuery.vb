@@ -6,17 +6,17 @@ Partial Friend NotInheritable Class ScheduleEventQuery
         MyBase.New(settings, listName, "wf_sched_event", "event_id", LoadMode.All)
     End Sub
 
-    Public Sub New(ByVal settings As DbConnectionSettings, ByVal listName As String, ByVal keyValue As Integer, ByVal filterType As na)
+    Public Sub New(ByVal settings As DbConnectionSettings, ByVal listName As String, ByVal keyValue As Integer, ByVal filterType As FilterField)
         MyBase.New(settings, listName, "wf_sched_event", "event_id", LoadMode.Filtered)
         Dim fieldName As String = ""
 
         ' Work out which field to filter on
         Select Case filterType
-            Case na.EventId
+            Case FilterField.EventId
                 fieldName = "event_id"
-            Case na.ProcessId
+            Case FilterField.ProcessId
                 fieldName = "process_id"
-            Case na.ScheduleId
+            Case FilterField.ScheduleId
                 fieldName = "sched_id"
         End Select
 

@@ -332,7 +332,7 @@ Friend NotInheritable Class AcknowledgeReminderScreen
             Dim listName As String = EntityList.QualifyListName("AcknowledgeEvent")
             ' GetReminder runs CInt on the id, so IsValidReminder must check IsNumeric before
             ' calling it or a non-numeric id would throw. Only the first row of the query is kept.
-            Dim query As ScheduleEventQuery = New ScheduleEventQuery(connection, listName, CInt(_reminderId), ScheduleEventQuery.na.EventId)
+            Dim query As ScheduleEventQuery = New ScheduleEventQuery(connection, listName, CInt(_reminderId), ScheduleEventQuery.FilterField.EventId)
             query.Load()
             For Each entry As WorkflowScheduleEvent2 In query
                 _cachedRecord = CType(entry.GetRecord(), WorkflowScheduleEvent)
