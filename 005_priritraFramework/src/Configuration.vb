@@ -159,13 +159,8 @@ Friend NotInheritable Class UniqueKeyAllocator
       nbTry = nbTry + 1
       readCmd.CommandType = CommandType.Text
       readCmd.CommandText = "UPDATE DMUniqueKey SET nextValue = nextValue + 1 WHERE keyXmlns = ?"
-      Try
-        ' If the update throws, the error is passed on to the caller.
-        recordCount = readCmd.ExecuteNonQuery
-      Catch ex As Exception
-        Dim message As String = ex.Message
-        Throw
-      End Try
+      ' If the update throws, the error is passed on to the caller.
+      recordCount = readCmd.ExecuteNonQuery
       If recordCount = 0 Then
         ' First use of a suffix: the row starts at 2, so 1 is returned now and 2 next time.
         readCmd.CommandText = "INSERT INTO DMUniqueKey (keyXmlns, nextValue) VALUES (?, 2)"

@@ -63,7 +63,7 @@ Friend NotInheritable Class EditableTextField
         ' The label div is emitted only for editable fields.
         If IsEditable2 Then
             Dim lChild As New System.Web.UI.WebControls.Literal
-            lChild.Text = "<div class=" & EditField.NotAllowedValueKey & " style=""width: " & GetWidth().ToString & "; overflow: visible;"">" & System.Web.HttpUtility.HtmlEncode(Convert.ToString(Entity.ResolveName(MyBase.ColumnName))) & "</div>"
+            lChild.Text = "<div class=" & EditField.NotAllowedValueKey & " style=""width: " & GetWidth().ToString & "; overflow: visible;"">" & System.Web.HttpUtility.HtmlEncode(Entity.ResolveName(MyBase.ColumnName)) & "</div>"
             wcParent.Controls.Add(lChild)
         End If
     End Sub

@@ -50,7 +50,7 @@ Friend NotInheritable Class ReminderTextResolver
 
 		Dim strType As String = ""
 		Dim strRef As String = ""
-		If row.HasNamedValue("reminder_type") Then strType = row.GetText("reminder_type").ToString()
+		If row.HasNamedValue("reminder_type") Then strType = row.GetText("reminder_type")
 		If row.HasNamedValue("reminder_ref") Then strRef = Convert.ToString(row.GetRawValue("reminder_ref"))
 		Return strType & "|" & strRef
 
