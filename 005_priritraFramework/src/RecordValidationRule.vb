@@ -92,7 +92,7 @@ Friend NotInheritable Class RecordValidationRule
                     Else
                         sbJoinCriteria.Append(" AND")
                     End If
-                    sbJoinCriteria.Append(" " & DataNode.GetLastToken(strFilterColumn) & " = " & ResolveDisplayText(strColumn, eRow))
+                    sbJoinCriteria.Append(" " & DataNode.GetLastToken(strFilterColumn) & " = " & ResolveValueText(strColumn, eRow))
                     ' False here means at least one WHERE term exists, so the query can run.
                     bFoundOneRecord = False
                 End If

@@ -36,7 +36,7 @@ Friend MustInherit Class SqlEntityBase
     w.Add(New QueryParameters(CType(journalFlag, MessageKind), CType(operationType, ColumnType), keyText, GetDeleteMessage, Context))
   End Sub
 
-  Public Function ResolveDisplayText(ByVal name As String, ByVal tab As DataNode) As String
+  Public Function ResolveValueText(ByVal name As String, ByVal tab As DataNode) As String
     Dim field As EntityField = tab.FindItem(name, False)
     Dim result As String
     If TypeOf field Is CachedFieldBase Then
