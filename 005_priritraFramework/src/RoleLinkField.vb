@@ -1,5 +1,5 @@
 Friend NotInheritable Class RoleLinkField
-    Inherits hf
+    Inherits RoleLinkFieldBase
 
     Protected _primaryEntity As WorkflowScheduleEvent
     Protected _secondaryEntity As WorkflowScheduleEvent
@@ -24,5 +24,5 @@ End Class
 ''' <summary>
 ''' Base of RoleLinkField, which is used nowhere; it adds nothing.
 ''' </summary>
-Friend Class hf
+Friend Class RoleLinkFieldBase
 End Class
