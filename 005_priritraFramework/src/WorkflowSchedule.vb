@@ -163,8 +163,8 @@ Partial Friend Class WorkflowSchedule
         Dim refOrder As Integer
 
         ' Repeats until nothing changes, raising each order above the one it refers to. If A
-        ' refers to B and B to nothing, B stays 1 and A becomes 2. A cycle or a self-reference
-        ' never settles, so the loop never ends.
+        ' refers to B and B to nothing, B stays 1 and A becomes 2. No order rises past the number
+        ' of schedules, so a cycle or a self-reference ends the loop there.
         While AnotherTime
             AnotherTime = False
             For Each DependentTC As DataFieldBase In SourceSchedules
@@ -174,7 +174,7 @@ Partial Friend Class WorkflowSchedule
                 If SourceSchedules.ContainsKey(OrderReference) Then
                     tmp = CInt(TargetTC.GetItemValue(OrderField))
                     refOrder = CInt(SourceSchedules.GetByKey(OrderReference).GetRecord.GetItemValue(OrderField))
-                    If refOrder >= tmp Then
+                    If refOrder >= tmp And refOrder < SourceSchedules.Count Then
                         AnotherTime = True
                         TargetTC.SetItemValue(OrderField, refOrder + 1)
                     End If

@@ -295,6 +295,12 @@ Public Class ContractJobTests
         Assert.Contains(New Date(2026, 12, 27).ToShortDateString(), html)
         ' the Today page reads the event date that save stored
         Assert.Contains("Office lease", h.Menu(Today))
+        ' two schedules set relative to each other are refused with the screen's message
+        h.Execute("INSERT INTO wf_schedule (sched_id, source_ns, source_ref, sched_type_id, simple_date, start_on_type, start_on_ref, sched_status) VALUES (9, ?, '5', 1, 'N', 'R', 'RELATIVE,2,+,2,W', 'O')", Ns & "cm_contract#contract_id")
+        h.Execute("UPDATE wf_schedule SET start_on_type = 'R', start_on_ref = 'RELATIVE,1,+,2,W' WHERE source_ref = '5' AND sched_type_id = 2")
+        EditContract(h)
+        SaveContract(h)
+        Assert.Contains("The end date has a circular reference", h.Post("selecttab_Schedule", ""))
     End Sub
 
     <Fact>
