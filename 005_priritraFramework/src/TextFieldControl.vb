@@ -139,9 +139,10 @@ Friend NotInheritable Class TextFieldControl
         box.MaxLength = _maxLengthValue
         If IsPassword = True Then
             If Not String.IsNullOrEmpty(box.Text) Then
-                ' A password-mode TextBox does not render its Text, so the stored value is written
-                ' as the value attribute to keep it in the box across posts.
-                box.Attributes.Add("value", box.Text)
+                ' A password-mode TextBox does not render its Text. The read-only view's fixed mask
+                ' stands in the box for the stored value, which never reaches the page;
+                ' LoadPostedValue keeps the stored value when the mask comes back.
+                box.Attributes.Add("value", "**********")
             End If
             box.TextMode = System.Web.UI.WebControls.TextBoxMode.Password
         End If
@@ -160,10 +161,10 @@ Friend NotInheritable Class TextFieldControl
     End Sub
 
     Public Overrides Sub LoadPostedValue(ByVal request As System.Web.HttpRequest)
-        ' A missing field leaves the stored value unchanged; presence is checked in the combined
-        ' request collections, while the value is read from Form.
+        ' A missing field, or a password's mask, leaves the stored value unchanged; presence is
+        ' checked in the combined request collections, while the value is read from Form.
         Dim posted As String = request(Me.BuildControlId())
-        If posted IsNot Nothing Then
+        If posted IsNot Nothing And Not (IsPassword And posted = "**********") Then
             Entity.SetItemValue(ColumnName, request.Form(Me.BuildControlId()))
         End If
     End Sub

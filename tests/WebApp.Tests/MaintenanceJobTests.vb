@@ -348,6 +348,15 @@ Public Class MaintenanceJobTests
             Assert.Contains("Email sent successfully to reminders@example.test", html)
             Assert.Equal(1, sink.MessagesTo("reminders@example.test").Count)
         End Using
+        ' The stored SMTP password stays out of the page, and the box posted as shown keeps it.
+        h.Execute("UPDATE wf_prefs SET smtp_login_required = 'Y', smtp_login_password = 's3cret'")
+        h.Menu(Ns & "workflowmanager/wf_prefs")
+        h.Post("edit_0", "")
+        html = h.Post("selecttab_SMTPServer", "")
+        Dim box As String = Text.RegularExpressions.Regex.Match(html, "<input[^>]*type=""password""[^>]*>").Value
+        Assert.DoesNotContain("s3cret", html)
+        h.Post("update_0", "", F("wf_prefs", "smtp_login_password"), Text.RegularExpressions.Regex.Match(box, "value=""([^""]*)""").Groups(1).Value)
+        Assert.Equal("s3cret", CStr(h.Scalar("SELECT smtp_login_password FROM wf_prefs")))
     End Sub
 
     <Fact>
