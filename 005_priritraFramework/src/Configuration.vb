@@ -183,9 +183,10 @@ Friend NotInheritable Class UniqueKeyAllocator
       Dim controlOpenOK As Boolean = False
       Dim controlTransaction As Boolean = False
 
-      ' The suffix is split into the table name and the column that must not already hold the key.
-      Dim controlTable As String = DataNode.GetLocalName(uniKeySuffix)
-      Dim controlField As String = DataNode.GetLocalSuffix(uniKeySuffix)
+      ' The suffix is split into the table name and the column that must not already hold the key,
+      ' each bracket-quoted as an identifier, since the suffix may come from record data.
+      Dim controlTable As String = "[" & DataNode.GetLocalName(uniKeySuffix).Replace("]", "]]") & "]"
+      Dim controlField As String = "[" & DataNode.GetLocalSuffix(uniKeySuffix).Replace("]", "]]") & "]"
 
       Try
         controlConnection = New OleDb.OleDbConnection(_connectionString)
