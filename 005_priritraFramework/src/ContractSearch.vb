@@ -189,7 +189,7 @@ Friend NotInheritable Class ContractSearch
 	End Sub
 
 	Public Sub FilterTextBelow(ByVal value As String)
-		Me.AddTextCondition(CompareOperator.GreaterThanOrEqualTo, value, value, False)
+		Me.AddTextCondition(CompareOperator.LessThan, value, value, False)
 	End Sub
 
 	Public Sub FilterTextAtMost(ByVal value As String)
@@ -201,7 +201,7 @@ Friend NotInheritable Class ContractSearch
 	End Sub
 
 	Public Sub FilterTextAtLeast(ByVal value As String)
-		Me.AddTextCondition(CompareOperator.LessThan, value, value, False)
+		Me.AddTextCondition(CompareOperator.GreaterThanOrEqualTo, value, value, False)
 	End Sub
 
 	Public Sub SearchContractText(ByVal fromValue As String, ByVal toValue As String)
@@ -276,6 +276,10 @@ Friend NotInheritable Class ContractSearch
 		If (Me.ParseDate(value).HasValue) Then
 			Dim dateOperator As CompareOperator
 			dateOperator = compareOp
+			' As for numeric_value, a LIKE or contains pattern becomes Equals for the dates.
+			If (compareOp = CompareOperator.Contains Or compareOp = CompareOperator.LikeString) Then
+				dateOperator = CompareOperator.Equals
+			End If
 			Me.AddScheduleCondition(Me.ParseDate(value).Value, Me._queryBuilder.GetOperatorSymbol(dateOperator))
 		End If
 		Dim searchText As New TextProperty("dummy", searchValue)
@@ -327,11 +331,11 @@ Friend NotInheritable Class ContractSearch
 	End Sub
 
 	Public Sub FilterTypedTextBelow(ByVal value As String, ByVal textTypeId As Integer)
-		Me.AddTypedTextCondition(CompareOperator.GreaterThanOrEqualTo, value, value, textTypeId)
+		Me.AddTypedTextCondition(CompareOperator.LessThan, value, value, textTypeId)
 	End Sub
 
 	Public Sub FilterTypedTextAtLeast(ByVal value As String, ByVal textTypeId As Integer)
-		Me.AddTypedTextCondition(CompareOperator.LessThan, value, value, textTypeId)
+		Me.AddTypedTextCondition(CompareOperator.GreaterThanOrEqualTo, value, value, textTypeId)
 	End Sub
 
 	Public Sub FilterTypedTextAbove(ByVal value As String, ByVal textTypeId As Integer)

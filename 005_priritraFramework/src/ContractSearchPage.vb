@@ -390,16 +390,16 @@ Friend NotInheritable Class ContractSearchPage
                         rv.SearchContractText(_searchCriteria.GetText(f3name), _searchCriteria.GetText(f4name))
 
                     Case "LESSTHANOREQUALTO"
-                        rv.FilterTextBelow(_searchCriteria.GetText(f3name))
+                        rv.FilterTextAtMost(_searchCriteria.GetText(f3name))
 
                     Case "GREATERTHANOREQUALTO"
                         rv.FilterTextAtLeast(_searchCriteria.GetText(f3name))
 
                     Case "LESSTHAN"
-                        rv.FilterTextAbove(_searchCriteria.GetText(f3name))
+                        rv.FilterTextBelow(_searchCriteria.GetText(f3name))
 
                     Case "GREATERTHAN"
-                        rv.FilterTextAtMost(_searchCriteria.GetText(f3name))
+                        rv.FilterTextAbove(_searchCriteria.GetText(f3name))
 
                 End Select
 
@@ -629,16 +629,16 @@ Friend NotInheritable Class ContractSearchPage
                                     rv.SearchTypedText(fieldvalue, fieldvalueto, fieldid)
 
                                 Case "LESSTHANOREQUALTO"
-                                    rv.FilterTypedTextBelow(fieldvalue, fieldid)
+                                    rv.FilterTypedTextAtMost(fieldvalue, fieldid)
 
                                 Case "GREATERTHANOREQUALTO"
                                     rv.FilterTypedTextAtLeast(fieldvalue, fieldid)
 
                                 Case "LESSTHAN"
-                                    rv.FilterTypedTextAbove(fieldvalue, fieldid)
+                                    rv.FilterTypedTextBelow(fieldvalue, fieldid)
 
                                 Case "GREATERTHAN"
-                                    rv.FilterTypedTextAtMost(fieldvalue, fieldid)
+                                    rv.FilterTypedTextAbove(fieldvalue, fieldid)
 
                                 Case "ISNULL"
                                     rv.RequireTextType(fieldid)

@@ -113,6 +113,16 @@ Public Class ContractJobTests
         html = h.Post("search_0", "", F & "search_type_0", "-5", F & "search_mode_0", "DUENDAYS", F & "search_value_0", "10", F & "status_option", "")
         Assert.Contains("Items found: 1", html)
         Assert.Contains("Office lease", html)
+        ' any field at least "T": only the warehouse lease's title
+        html = h.Post("search_0", "", F & "search_type_0", "", F & "search_mode_0", "GREATERTHANOREQUALTO", F & "search_value_0", "T", F & "status_option", "")
+        Assert.Contains("Items found: 1", html)
+        Assert.Contains("Warehouse lease", html)
+        ' the Rent text below "K": only the warehouse lease's "High"
+        h.Execute("INSERT INTO cm_contract_text (contract_id, text_type_id, text_value) VALUES (5, 1, 'Low')")
+        h.Execute("INSERT INTO cm_contract_text (contract_id, text_type_id, text_value) VALUES (6, 1, 'High')")
+        html = h.Post("search_0", "", F & "search_type_0", "U1", F & "search_mode_0", "LESSTHAN", F & "search_value_0", "K", F & "status_option", "")
+        Assert.Contains("Items found: 1", html)
+        Assert.Contains("Warehouse lease", html)
         html = h.Post("search_0", "", F & "role_user", "-1", F & "status_option", "", F & "search_type_0", "", F & "search_mode_0", "", F & "search_value_0", "")
         Assert.Contains("Items found: 2", html)
         ' an event date that is no date is refused with the screen's message
