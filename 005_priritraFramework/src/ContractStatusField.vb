@@ -10,17 +10,20 @@ Friend NotInheritable Class ContractStatusField
   End Function
 
   ''' <summary>
-  ''' Yields "Y" only when the referenced table has contract_id and the last record returned by the
-  ''' search has system status "O". An empty search or a missing contract_id yields "N".
+  ''' Yields "Y" only when the referenced table has contract_id and that contract has system status
+  ''' "O". A contract not found or a missing contract_id yields "N".
   ''' </summary>
   Protected Overrides Function CreateField(ByVal referencedTable As DataNode) As EntityField
 
     Dim bFound As Boolean = False
 
     If referencedTable.HasNamedValue("contract_id") Then
-      Dim oneContractId As Integer = -1
+      Dim oneContractId As Integer = CInt(referencedTable.GetRawValue("contract_id"))
       Dim oneContractStatus As ContractRecord
-      For Each oneContractStatus In New ContractSearch(oneContractId, referencedTable.Owner, EntityList.QualifyListName("OneContract"))
+      Dim oneContract As New ContractSearch(-1, referencedTable.Owner, EntityList.QualifyListName("OneContract"))
+      oneContract.FilterContractId(oneContractId)
+      oneContract.Load()
+      For Each oneContractStatus In oneContract
         Dim x As String = oneContractStatus.GetRecord().GetItemValue(DataNode.QualifyVirtual("cm_contract", "system_status_code")).ToString
         ' Each pass overwrites bFound, so earlier records do not affect the result.
         bFound = (x = "O")
