@@ -80,7 +80,7 @@ Module DBTools
     Private Function GetAccessRules() As System.Security.AccessControl.FileSystemAccessRule()
         Dim list As New List(Of System.Security.AccessControl.FileSystemAccessRule)
 
-        list.Add(New System.Security.AccessControl.FileSystemAccessRule("EVERYONE", System.Security.AccessControl.FileSystemRights.FullControl, System.Security.AccessControl.InheritanceFlags.None, Security.AccessControl.PropagationFlags.None, Security.AccessControl.AccessControlType.Allow))
+        list.Add(New System.Security.AccessControl.FileSystemAccessRule("NT AUTHORITY\NETWORK SERVICE", System.Security.AccessControl.FileSystemRights.Modify, System.Security.AccessControl.InheritanceFlags.None, Security.AccessControl.PropagationFlags.None, Security.AccessControl.AccessControlType.Allow))
 
         Return list.ToArray
     End Function
