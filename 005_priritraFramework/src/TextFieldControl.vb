@@ -15,6 +15,11 @@ Friend NotInheritable Class TextFieldControl
     Public IsPassword As Boolean = False
 
     ''' <summary>
+    ''' The fixed text every view shows for a stored password; posted back, it keeps the stored value.
+    ''' </summary>
+    Private Const PasswordMask As String = "**********"
+
+    ''' <summary>
     ''' Read-only rendering: each value becomes one div, and several values are stacked as table
     ''' rows.
     ''' </summary>
@@ -33,7 +38,7 @@ Friend NotInheritable Class TextFieldControl
         ' page.
         If IsPassword Then
             Dim masked(0) As String
-            masked(0) = "**********"
+            masked(0) = PasswordMask
             values = masked
         ElseIf SplitValues Then
             ' Each comma-separated part gets its own row, so "a,b" gives two rows. Split always
@@ -142,7 +147,7 @@ Friend NotInheritable Class TextFieldControl
                 ' A password-mode TextBox does not render its Text. The read-only view's fixed mask
                 ' stands in the box for the stored value, which never reaches the page;
                 ' LoadPostedValue keeps the stored value when the mask comes back.
-                box.Attributes.Add("value", "**********")
+                box.Attributes.Add("value", PasswordMask)
             End If
             box.TextMode = System.Web.UI.WebControls.TextBoxMode.Password
         End If
@@ -164,7 +169,7 @@ Friend NotInheritable Class TextFieldControl
         ' A missing field, or a password's mask, leaves the stored value unchanged; presence is
         ' checked in the combined request collections, while the value is read from Form.
         Dim posted As String = request(Me.BuildControlId())
-        If posted IsNot Nothing And Not (IsPassword And posted = "**********") Then
+        If posted IsNot Nothing And Not (IsPassword And posted = PasswordMask) Then
             Entity.SetItemValue(ColumnName, request.Form(Me.BuildControlId()))
         End If
     End Sub
@@ -175,7 +180,7 @@ Friend NotInheritable Class TextFieldControl
         If record.HasValue(ColumnName) = True Then
             If IsPassword Then
                 ' Same fixed mask as the read-only view.
-                box.Text = "**********"
+                box.Text = PasswordMask
             Else
                 box.Text = Entity.GetItemValue(ColumnName).ToString
             End If
