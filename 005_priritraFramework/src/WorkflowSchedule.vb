@@ -38,9 +38,9 @@ Partial Friend Class WorkflowSchedule
     End Sub
 
     ''' <summary>
-    ''' Loads schedules with status O (O or S with Open_OR_Snoozed) in Events mode. Only a Date EarliestEOD uses the range form
-    ''' with KnowledgeDate; any other value compares both dates as less than or equal to
-    ''' KnowledgeDate, which must convert to Date.
+    ''' Loads schedules with status O (O or S with Open_OR_Snoozed) in Events mode. Only a Date
+    ''' EarliestEOD uses the range form with KnowledgeDate; any other value compares both dates as
+    ''' less than or equal to KnowledgeDate, which must convert to Date.
     ''' </summary>
     Public Sub New(ByVal base As DbConnectionSettings, ByVal BUPName As String, ByVal EarliestEOD As Object, ByVal KnowledgeDate As Object, ByVal AddClosed As ScheduleOption)
         MyBase.New(base, BUPName, "wf_schedule", "sched_id", Nothing)
